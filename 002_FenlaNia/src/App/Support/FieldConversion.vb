@@ -1,0 +1,264 @@
+Imports System.Data.OleDb
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.ADF
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.System
+Imports ESRI.ArcGIS.esriSystem
+Imports System.Collections.Generic
+Imports parserClass.exprParser
+Imports ESRI.ArcGIS.AnalysisTools
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.DataSourcesRaster
+Imports ESRI.ArcGIS.Geoprocessing
+Imports ESRI.ArcGIS.Catalog
+Imports ESRI.ArcGIS.CatalogUI
+Imports ESRI.ArcGIS.GeoAnalyst
+Imports ESRI.ArcGIS.DataManagementTools
+
+Namespace App.Support
+Partial Module FieldConversion
+
+#Region "pgdb to dbf"
+
+    ''' <summary>
+    ''' Returns the path of the workspace holding the feature class, or an empty string if any step
+    ''' fails, including when the object is not an IDataset.
+    ''' </summary>
+    Public Function ET_WSNameAsString(ByVal pFC As IFeatureClass) As String
+
+        Try
+            Dim pDataSet As IDataset
+            pDataSet = pFC
+
+            Dim pWorkspace As IWorkspace
+            pWorkspace = pDataSet.Workspace
+            Return pWorkspace.PathName
+        Catch
+            Return ""
+        End Try
+
+
+    End Function
+
+
+    ''' <summary>
+    ''' Copies every field in its original order and renames colons to underscores. For each source
+    ''' name, fieldDic keeps the first new name it is given. On error it logs and returns Nothing.
+    ''' </summary>
+    Public Function ET_ConvertToPGDBFields(ByVal pFields As IFields, ByRef fieldDic As Dictionary(Of String, String), ByVal sOutFName As String) As IFields
+
+        Dim bTrunc As Boolean = False
+
+        Try
+            Dim dFNameDic As Dictionary(Of Integer, String) = ET_DefineFieldsNameDic(sOutFName, pFields, bTrunc)
+
+            Dim pRetFields As IFields = New Fields
+            Dim pRetFieldsEdit As IFieldsEdit
+            pRetFieldsEdit = pRetFields
+            pRetFieldsEdit.FieldCount = pFields.FieldCount
+
+            Dim fieldNameList As New List(Of String)
+
+            Dim iCount As Integer
+            Dim pField As IField
+            Dim pTrunFName As String
+            For iCount = 0 To pFields.FieldCount - 1
+                pField = pFields.Field(iCount)
+
+                Dim pOldField As String = pField.Name
+                Dim pNewField As String
+
+                ' Names from dFNameDic apply only when bTrunc is True after the call. Indexes
+                ' missing from the dictionary keep their own name.
+                If bTrunc Then
+                    If dFNameDic.ContainsKey(iCount) Then
+                        pNewField = dFNameDic(iCount)
+                    Else
+                        pNewField = pOldField
+                    End If
+                Else
+                    pNewField = pOldField
+                End If
+
+                pTrunFName = pNewField
+                If InStr(pTrunFName, ":") <> 0 Then
+                    pTrunFName = Replace(pTrunFName, ":", "_")
+                End If
+                If Not fieldNameList.Contains(pTrunFName) Then
+                    fieldNameList.Add(pTrunFName)
+                End If
+
+                If Not fieldDic.ContainsKey(pOldField) Then
+                    fieldDic.Add(pOldField, pTrunFName)
+                End If
+
+
+                Dim pClone As IClone
+                Dim pNewClone As IField
+
+                ' The field is cloned and the clone renamed, so the source field and its name stay
+                ' unchanged.
+                pClone = pField
+                pNewClone = pClone.Clone
+
+                Dim pNewFieldEdit As IFieldEdit
+                pNewFieldEdit = pNewClone
+                pNewFieldEdit.Name = pTrunFName
+
+                pRetFieldsEdit.Field(iCount) = pNewClone
+
+            Next
+
+
+            Dim pUID As New UID
+            pUID.Generate()
+
+
+            Return pRetFields
+
+        Catch ex As Exception
+            ET_WriteLogEntry(Err.Description & ET_GetVerString(), "ET_ConvertToDbfFields", False)
+            Return Nothing
+        End Try
+
+    End Function
+
+
+    ''' <summary>
+    ''' Builds dBase-ready fields and skips raster, blob, GUID and GlobalID types. Names are cut to
+    ''' ten characters and made unique against those already added.
+    ''' </summary>
+    Public Function ET_ConvertToDbfFields(ByVal pFields As IFields, ByRef fieldDic As Dictionary(Of String, String), ByVal sOutFName As String) As IFields
+
+        Dim bTrunc As Boolean = False
+
+        Try
+            Dim dFNameDic As Dictionary(Of Integer, String) = ET_DefineFieldsNameDic(sOutFName, pFields, bTrunc)
+
+            Dim pRetFields As IFields = New Fields
+            Dim pRetFieldsEdit As IFieldsEdit
+            pRetFieldsEdit = pRetFields
+
+
+            Dim nofdigits As Integer = 0
+
+            For i As Integer = 0 To pFields.FieldCount - 1
+                Dim ipField As IField = pFields.Field(i)
+                ' This filter must match the one in the copy loop. FieldCount is sized from it,
+                ' and j fills exactly that many slots.
+                If Not (ipField.Type = esriFieldType.esriFieldTypeRaster Or ipField.Type = esriFieldType.esriFieldTypeBlob Or ipField.Type = esriFieldType.esriFieldTypeGUID Or ipField.Type = esriFieldType.esriFieldTypeGlobalID) Then
+                    nofdigits += 1
+                End If
+            Next
+            pRetFieldsEdit.FieldCount = nofdigits
+            Dim fieldNameList As New List(Of String)
+
+            Dim iCount As Integer
+            Dim pField As IField
+            Dim pTrunFName As String
+            ' Output index, separate from iCount because skipped fields leave no slot.
+            Dim j As Integer = 0
+            For iCount = 0 To pFields.FieldCount - 1
+                pField = pFields.Field(iCount)
+                If Not (pField.Type = esriFieldType.esriFieldTypeRaster Or pField.Type = esriFieldType.esriFieldTypeBlob Or pField.Type = esriFieldType.esriFieldTypeGUID Or pField.Type = esriFieldType.esriFieldTypeGlobalID) Then
+
+                    Dim pOldField As String = pField.Name
+                    Dim pNewField As String
+
+                    If bTrunc Then
+                        If dFNameDic.ContainsKey(iCount) Then
+                            pNewField = dFNameDic(iCount)
+                        Else
+                            pNewField = pOldField
+                        End If
+                    Else
+                        pNewField = pOldField
+                    End If
+
+                    ' Truncation runs before colon replacement. The swap is one character for one,
+                    ' so the length stays at ten.
+                    If Len(pNewField) > 10 Then
+                        pTrunFName = Left(pNewField, 10)
+
+                        If InStr(pTrunFName, ":") <> 0 Then
+                            pTrunFName = Replace(pTrunFName, ":", "_")
+                        End If
+
+                        If fieldNameList.Contains(pTrunFName) Then
+                            Dim fieldcounter As Integer = 1
+                            Do While fieldNameList.Contains(pTrunFName)
+                                ' A clash keeps eight characters plus a counter from 1 to 98. For
+                                ' example, ELEVATION_MAX becomes ELEVATION_, then ELEVATIO1, then
+                                ' ELEVATIO2.
+                                pTrunFName = Left(pNewField, 8) & CStr(fieldcounter)
+                                fieldcounter += 1
+                                If fieldcounter > 98 Then
+                                    Exit Do
+                                End If
+                            Loop
+                        End If
+
+                    Else
+                        pTrunFName = pNewField
+                        If InStr(pTrunFName, ":") <> 0 Then
+                            pTrunFName = Replace(pTrunFName, ":", "_")
+                        End If
+                        If fieldNameList.Contains(pTrunFName) Then
+                            Dim fieldcounter As Integer = 1
+                            Do While fieldNameList.Contains(pTrunFName)
+                                pTrunFName = Left(pNewField, 8) & CStr(fieldcounter)
+                                fieldcounter += 1
+                                If fieldcounter > 98 Then
+                                    Exit Do
+                                End If
+                            Loop
+                        End If
+                    End If
+                    fieldNameList.Add(pTrunFName)
+                    ' Add throws if the caller's dictionary already holds this source name. The
+                    ' catch then logs the error and the function returns Nothing.
+                    fieldDic.Add(pOldField, pTrunFName)
+                    Dim pClone As IClone
+                    Dim pNewClone As IField
+
+                    pClone = pField
+                    pNewClone = pClone.Clone
+
+                    Dim pNewFieldEdit As IFieldEdit
+                    pNewFieldEdit = pNewClone
+                    pNewFieldEdit.Name = pTrunFName
+
+                    pRetFieldsEdit.Field(j) = pNewClone
+
+                    j += 1
+                End If
+
+            Next
+
+
+            Dim pUID As New UID
+            pUID.Generate()
+
+
+            Return pRetFields
+
+        Catch ex As Exception
+            ET_WriteLogEntry(Err.Description & ET_GetVerString(), "ET_ConvertToDbfFields", False)
+            Return Nothing
+        End Try
+
+
+
+
+    End Function
+
+#End Region
+
+
+
+End Module
+End Namespace
