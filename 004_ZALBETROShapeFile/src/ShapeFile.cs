@@ -442,6 +442,7 @@ namespace ZALBETRO.ShapeFile
 
                 //generate the index file
                 CreateIndexFile();
+                outputStream = null;
             }
         }
 
@@ -494,7 +495,7 @@ namespace ZALBETRO.ShapeFile
             // Five unused ints are written as 20 zero bytes.
             for (int i = 0; i < 20; i++) //5 unused ints
                 binWriter.Write((byte)0);
-            WriteInt32BigEn(totalSize); //file length
+            WriteInt32BigEn(50 + totalSize); //file length in words, header included
             binWriter.Write(1000); //version
             binWriter.Write(internalShapeType); //shape type
             binWriter.Write(minX); //minX
@@ -564,7 +565,7 @@ namespace ZALBETRO.ShapeFile
             recordLength += 16 * polyline.NumPoints;
             //write the header info in big-endian
             WriteInt32BigEn(currentRecord);
-            WriteInt32BigEn(recordLength);
+            WriteInt32BigEn(recordLength / 2); //content length in 16-bit words
 
             // The type is written per record regardless of the writer's shapeType, so the header
             // type should match the records written.
@@ -604,13 +605,13 @@ namespace ZALBETRO.ShapeFile
                 maxX = Math.Max(maxX, polyline.BoundingBox.Max.X);
                 maxY = Math.Max(maxY, polyline.BoundingBox.Max.Y);
                 // Records sit back to back, so each offset is the previous offset plus the
-                // previous length in words. With polyline lengths of 62 words each, the offsets
-                // run 50, 112, 174.
-                indexOffset.Add(indexOffset.Last() + indexLength.Last());
+                // previous content length and the 4-word record header. With polyline contents of
+                // 58 words each, the offsets run 50, 112, 174.
+                indexOffset.Add(indexOffset.Last() + indexLength.Last() + 4);
             }
-            // The index length counts the 8-byte record header plus the content, halved into
-            // words. For a polyline with 2 parts and 4 points that is (8 + 116) / 2 = 62.
-            indexLength.Add((8 + recordLength) / 2);
+            // The index length is the content length in words, without the record header. For a
+            // polyline with 2 parts and 4 points that is 116 / 2 = 58.
+            indexLength.Add(recordLength / 2);
         }
 
         public void WritePoint(Point point)
@@ -621,7 +622,7 @@ namespace ZALBETRO.ShapeFile
             int recordLength = 20;
             //write the header info in big-endian
             WriteInt32BigEn(currentRecord);
-            WriteInt32BigEn(recordLength);
+            WriteInt32BigEn(recordLength / 2); //content length in 16-bit words
 
             binWriter.Write(1); //shapeType 1 == point
             WriteSinglePoint(point);
@@ -644,10 +645,10 @@ namespace ZALBETRO.ShapeFile
                 minY = Math.Min(minY, point.Y);
                 maxX = Math.Max(maxX, point.X);
                 maxY = Math.Max(maxY, point.Y);
-                indexOffset.Add(indexOffset.Last() + indexLength.Last());
+                indexOffset.Add(indexOffset.Last() + indexLength.Last() + 4);
             }
-            // As for polylines, this is (8 + 20) / 2 = 14 words per point record.
-            indexLength.Add((8 + recordLength) / 2);
+            // As for polylines, this is 20 / 2 = 10 words per point record.
+            indexLength.Add(recordLength / 2);
         }
     }
 
