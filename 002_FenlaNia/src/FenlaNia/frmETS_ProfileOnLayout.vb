@@ -2222,13 +2222,13 @@ Public Class frmETS_ProfileOnLayout
                 ' same symbol objects to width 1.
                 pMainLine.Width = Configuration2.Settings.VisLineWidth
                 pBackLine.Width = Configuration2.Settings.VisLineWidth
-                ' "Dscr1" is drawn in the visible color and "Dscr2" in the invisible color. Any
+                ' ES_LINESIGHT gets the visible color and ES_LINEOBSTRUCT the invisible color. Any
                 ' other description draws no main line.
-                If vProf.Description = "Dscr1" Then
+                If vProf.Description = ETprofile.ES_LINESIGHT Then
                     Call GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
-                ElseIf vProf.Description = "Dscr2" Then
+                ElseIf vProf.Description = ETprofile.ES_LINEOBSTRUCT Then
                     Call GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
-                ElseIf vProf.Description = "Dscr3" Then
+                ElseIf vProf.Description = ETprofile.ES_DEPRESSION Then
                 End If
 
                 If Configuration2.Settings.VisDrawBreaklines Then
@@ -2251,9 +2251,9 @@ Public Class frmETS_ProfileOnLayout
                         Next
                         pMainLine.Width = 1
                         pBackLine.Width = 1
-                        If vProf.Description = "Dscr1" Then
+                        If vProf.Description = ETprofile.ES_LINESIGHT Then
                             Call GraphicsHelper.ETS_DrawPolyline1(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
-                        ElseIf vProf.Description = "Dscr2" Then
+                        ElseIf vProf.Description = ETprofile.ES_LINEOBSTRUCT Then
                             Call GraphicsHelper.ETS_DrawPolyline1(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
                         End If
                     End If

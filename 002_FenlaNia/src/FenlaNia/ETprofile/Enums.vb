@@ -20,8 +20,10 @@ Namespace FenlaNia.ETprofile
         TriangleDown
     End Enum
 
-    ''' <summary>Label placements that are not a position 1-9: shown while the mouse is over the point.</summary>
+    ''' <summary>The default label placement of the chart's series: above right of the point, where a
+    ''' label under the mouse pointer would sit (position 3 of the 1-9 grid, anchored at a line's
+    ''' start), so the chart and the layout place it alike.</summary>
     Public Enum esriLabelType
-        MouseOver
+        MouseOver = 3
     End Enum
 End Namespace

@@ -35,7 +35,7 @@ Public Class chartControl
     Private m_tool As String 'Herramienta seleccionada
     Private m_chartLine As BaseLine 'Línea del chart
     Private m_chartFill As Fill 'Relleno del chart
-    Private wheelZoomFactor As Single 'Factor de zoom de la rueda
+    Private wheelZoomFactor As Single = 1.25F 'Factor de zoom de la rueda
     ''' <summary>
     ''' Set by configExtent to 1000 times and 1/1000 of the fitted scaleX. ApplyZoom refuses steps
     ''' beyond them.
@@ -208,6 +208,7 @@ Public Class chartControl
             Dim gRect As RectangleF = New RectangleF(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
             m_controlPane.Rect = gRect
             m_controlPane.Draw(e.Graphics)
+            m_chartTitle.Draw(e.Graphics)
 
             'Calcular márgenes a partir del rectángulo de dibujo
             Dim msMax As SizeF
@@ -273,8 +274,8 @@ Public Class chartControl
             m_chartPane.paneHeight = m_controlPane.Rect.Height - m_controlPane.Margin.Top - m_controlPane.Margin.Bottom
             m_chartPane.pxRight = m_chartPane.pxLeft + m_chartPane.paneWidth
             m_chartPane.pxBottom = m_chartPane.pxTop + m_chartPane.paneHeight
-            m_chartPane.midX = Round((m_chartPane.pxLeft + m_chartPane.paneWidth) / 2)
-            m_chartPane.midY = Round((m_chartPane.pxTop + m_chartPane.paneHeight) / 2)
+            m_chartPane.midX = Round(m_chartPane.pxLeft + m_chartPane.paneWidth / 2)
+            m_chartPane.midY = Round(m_chartPane.pxTop + m_chartPane.paneHeight / 2)
 
             Dim rectPresentation As New RectangleF(m_chartPane.pxLeft, m_chartPane.pxTop, m_chartPane.paneWidth, m_chartPane.paneHeight)
 
@@ -450,11 +451,11 @@ Public Class chartControl
         ' offsets untouched. The limits come from configExtent.
         If d > maxScaleX Then
             'Establecer limites para el zoom
-            MsgBox("Se ha llegado al mayor acercamiento horizontal permitido (x 600%)")
+            MsgBox("Se ha llegado al mayor acercamiento horizontal permitido (x 1000)")
             Exit Sub
         End If
         If d < minScaleX Then
-            MsgBox("Se ha llegado al menor acercamiento horizontal permitido (x 1%)")
+            MsgBox("Se ha llegado al menor acercamiento horizontal permitido (x 1/1000)")
             Exit Sub
         End If
 
@@ -1216,7 +1217,7 @@ Public Class chartControl
     ''' Pointer position is made pane-relative with y upward, as ApplyZoom expects. Zoom out uses
     ''' the reciprocal factor, so one notch in and one out return to the same scale.
     ''' </summary>
-    Private Sub ChartMouseWheel(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub ChartMouseWheel(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
 
         Try
             'Obtener las coordenadas de la pantalla con respecto al borde inferior izquierdo de la pane
@@ -1245,6 +1246,17 @@ Public Class chartControl
             Dim pFunction As String = Me.Name & ES_CHARTPANING
             ET_WriteLogEntry(pError, pFunction, False)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A left click on a label point removes it; elsewhere it shows the station label. The click
+    ''' also takes the focus, which the wheel zoom needs.
+    ''' </summary>
+    Private Sub ChartMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
+        If e.Button <> MouseButtons.Left Then Exit Sub
+        Me.Focus()
+        Dim label As New labelDetails
+        If LabelHitTest(e.Location, label) Then RemoveLabelPoint(label.labelProfile, label.labelIndex) Else ShowStationLabel(e.Location)
     End Sub
 
     ''' <summary>
@@ -1810,6 +1822,35 @@ Public Class chartControl
             Return 0
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' The legend icon of a series: a 16×16 picture of its symbology (a marker for points, a bar
+    ''' for bars, otherwise its fill under its line). A name without symbology gives a blank icon.
+    ''' </summary>
+    Public Function createProfileImage(ByVal name As String) As Bitmap
+        Dim img As New Bitmap(16, 16)
+        If ColSymbology Is Nothing OrElse Not ColSymbology.Contains(name) Then Return img
+        Dim sym As profileSymbology = CType(ColSymbology.Item(name), profileSymbology)
+        Using g As Graphics = Graphics.FromImage(img)
+            g.SmoothingMode = SmoothingMode.AntiAlias
+            Dim pts() As PointF = {New PointF(1, 11), New PointF(5, 5), New PointF(10, 9), New PointF(15, 3)}
+            If sym.Type = "Puntos" AndAlso sym.symbol IsNot Nothing Then
+                sym.symbol.DrawMarker(g, New PointF(8, 8), sym.symbol.Type, 8, sym.symbol.Fill.pColor, sym.symbol.Border.color)
+            ElseIf sym.Type = "Barras" Then
+                sym.fill.Draw(g, New RectangleF(5, 2, 6, 13))
+                sym.line.Draw(g, New RectangleF(5, 2, 6, 13))
+            Else
+                Dim area As New GraphicsPath
+                area.AddLines(pts)
+                area.AddLines(New PointF() {New PointF(15, 15), New PointF(1, 15)})
+                If sym.Type = "Polilínea" Then sym.fill.Draw(g, area)
+                Dim line As New GraphicsPath
+                line.AddLines(pts)
+                sym.line.Draw(g, line)
+            End If
+        End Using
+        Return img
     End Function
 
     ''' <summary>

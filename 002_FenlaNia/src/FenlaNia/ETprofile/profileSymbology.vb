@@ -114,6 +114,61 @@ Namespace FenlaNia.ETprofile
 
         End Sub
         ''' <summary>
+        ''' Draws a sampled profile as the layout does: the fill down to chartBase, the line (a
+        ''' station without data drops it to chartBase), then, while the symbol is visible, for each
+        ''' point whose Type bits all lie in a mask, the vertical down to chartBase, the label and
+        ''' the marker. The masks already tell point profiles apart, so the type is not needed.
+        ''' </summary>
+        Public Sub DrawProfile(ByVal g As Graphics, ByRef pointList As List(Of profPoint), ByRef trMatrix As Drawing2D.Matrix, ByRef chartBase As Single, ByVal pType As String)
+            Try
+                If _visible = False OrElse pointList.Count = 0 Then Exit Sub
+                Dim pts As New List(Of PointF)
+                Dim gap As Boolean = False
+                For i As Integer = 0 To pointList.Count - 1
+                    Dim p As profPoint = pointList(i)
+                    If p.Height = -1000000000 Then
+                        If i > 0 AndAlso Not gap Then pts.Add(New PointF(pointList(i - 1).Station, chartBase))
+                        pts.Add(New PointF(p.Station, chartBase))
+                        gap = True
+                    Else
+                        If gap Then pts.Add(New PointF(p.Station, chartBase))
+                        pts.Add(New PointF(p.Station, p.Height))
+                        gap = False
+                    End If
+                Next
+                If pts.Count > 1 Then
+                    Dim area As New List(Of PointF)(pts)
+                    area.Add(New PointF(pts(pts.Count - 1).X, chartBase))
+                    area.Add(New PointF(pts(0).X, chartBase))
+                    Dim fillPath As New Drawing2D.GraphicsPath
+                    fillPath.AddPolygon(area.ToArray)
+                    fillPath.Transform(trMatrix)
+                    _fill.Draw(g, fillPath)
+                    Dim linePath As New Drawing2D.GraphicsPath
+                    linePath.AddLines(pts.ToArray)
+                    linePath.Transform(trMatrix)
+                    _line.Draw(g, linePath)
+                End If
+                If _symbol Is Nothing OrElse _symbol.visible = False Then Exit Sub
+                ' Verticals first, then labels, then markers, so markers lie on top.
+                For pass As Integer = 0 To 2
+                    For Each p As profPoint In pointList
+                        If p.Type = 0 Then Continue For
+                        Dim pt As PointF = ToScreen(trMatrix, p.Station, If(p.Height = -1000000000, chartBase, p.Height))
+                        If pass = 0 AndAlso (p.Type And _symbol.verticalVisible) = p.Type Then
+                            _symbol.Vertical.DrawLine(g, pt, ToScreen(trMatrix, p.Station, chartBase))
+                        ElseIf pass = 1 AndAlso (p.Type And _symbol.labelVisible) = p.Type Then
+                            _symbol.DrawLabel(g, pt, If(p.Height = -1000000000, "No Data", p.Height.ToString("F" & _symbol.labelPrecision)), _symbol.Size / 2)
+                        ElseIf pass = 2 AndAlso (p.Type And _symbol.pointVisible) = p.Type Then
+                            _symbol.DrawMarker(g, pt)
+                        End If
+                    Next
+                Next
+            Catch ex As Exception
+
+            End Try
+        End Sub
+        ''' <summary>
         ''' Draws one vertical bar per point from stream height to bank height, then the point
         ''' labels. Any error ends the call without a message.
         ''' </summary>
