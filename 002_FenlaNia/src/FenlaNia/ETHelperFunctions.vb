@@ -29,7 +29,7 @@ Module ETHelperFunctions
                                                  " in the Map. Such layers will not be included in the selection."
 
     Public bFloating As Boolean = False
-    Public formCommand As New frmETSCommand
+    Public formCommand As New LayerSelectionForm
 
     ''' <summary>
     ''' Filled by PickFeatureClassOutput and PickBaseFileSaveLocation. baseName is the name without

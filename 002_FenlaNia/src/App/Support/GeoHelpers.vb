@@ -86,7 +86,7 @@ Partial Module GeoHelpers
 
             ' sVersion is filled by ET_GetETSVersion through its ByRef argument.
             sETS = ET_GetETSVersion(sVersion)
-            sArcGIS = GetAppVersion()
+            sArcGIS = ET_App_Version()
 
             If Len(Trim(sArcGIS)) = 0 Then sArcGIS = "Unknown"
 

@@ -38,5 +38,51 @@ Partial Friend Class LayerSelectionForm
         End Set
     End Property
 
+    ''' <summary>
+    ''' The layer combo: the window that ETSCommand (the toolbar's tool control) hands the host.
+    ''' </summary>
+    Public ReadOnly Property frl() As ComboBox
+        Get
+            Return LayerComboBox
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Lists the focus map's surface layers (raster and TIN layers in a projected system, and the
+    ''' PolygonZ layers of an ET TIN), as LayerQueries.ET_GfenlaNiaLayers finds them.
+    ''' </summary>
+    Friend Sub ListSurfaceLayers()
+        LayerComboBox.Items.Clear()
+        Dim pLayers As Collection = LayerQueries.ET_GfenlaNiaLayers("All")
+        If pLayers Is Nothing Then Return
+        For Each sName As String In pLayers
+            LayerComboBox.Items.Add(sName)
+        Next
+    End Sub
+
+    Private Sub LayerComboBox_DropDown(ByVal sender As Object, ByVal e As EventArgs) Handles LayerComboBox.DropDown
+        ListSurfaceLayers()
+    End Sub
+
+    ''' <summary>The layer chosen becomes the active surface layer; any other text clears it.</summary>
+    Private Sub LayerComboBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        If LayerComboBox.Items.Contains(LayerComboBox.Text) Then
+            CoreHolder.g_strActiveLayer = LayerComboBox.Text
+        Else
+            CoreHolder.g_strActiveLayer = String.Empty
+        End If
+    End Sub
+
+    ''' <summary>Only listed layers can be chosen: typing is ignored.</summary>
+    Private Sub LayerComboBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        e.Handled = True
+    End Sub
+
+    Private Sub LayerSelectionForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+        CoreHolder.g_strActiveLayer = String.Empty
+        m_pApp = Nothing
+        m_pMxDoc = Nothing
+    End Sub
+
 End Class
 End Namespace

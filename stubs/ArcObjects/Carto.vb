@@ -1,0 +1,104 @@
+' Stands in for the host's API (ArcObjects): ESRI.ArcGIS.Carto interfaces. The layer interfaces that
+' the extension names by UID carry the host's interface IDs, which IMap.Layers filters by.
+Imports System.Runtime.InteropServices
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+Namespace ESRI.ArcGIS.Carto
+
+    Public Interface ILayer
+        Property Name() As String
+        ReadOnly Property Valid() As Boolean
+        Property Visible() As Boolean
+    End Interface
+
+    <Guid("6CA416B1-E160-11D2-9F4E-00C04F6BC78E")> _
+    Public Interface IDataLayer
+    End Interface
+
+    <Guid("40A9E885-5533-11D0-98BE-00805F7CED21")> _
+    Public Interface IFeatureLayer
+        Inherits ILayer
+        Property FeatureClass() As IFeatureClass
+        ReadOnly Property DataSourceType() As String
+    End Interface
+
+    <Guid("E156D7E5-22AF-11D3-9F99-00C04F6BC78E")> _
+    Public Interface IGeoFeatureLayer
+        Inherits IFeatureLayer
+    End Interface
+
+    Public Interface IRasterLayer
+        Inherits ILayer
+        ReadOnly Property FilePath() As String
+        ReadOnly Property Raster() As IRaster
+        Property Renderer() As IRasterRenderer
+        Sub CreateFromFilePath(ByVal sFilePath As String)
+    End Interface
+
+    Public Interface ITinLayer
+        Inherits ILayer
+        Property Dataset() As ITin
+    End Interface
+
+    Public Interface IEnumLayer
+        Sub Reset()
+        Function [Next]() As ILayer
+    End Interface
+
+    Public Interface IMap
+        Property Name() As String
+        ReadOnly Property LayerCount() As Integer
+        ReadOnly Property Layer(ByVal Index As Integer) As ILayer
+        ''' <summary>The layers that implement the interface whose ID uid names (all layers for Nothing).</summary>
+        ReadOnly Property Layers(Optional ByVal uid As UID = Nothing, Optional ByVal recursive As Boolean = False) As IEnumLayer
+        Sub AddLayer(ByVal Layer As ILayer)
+        Sub DeleteLayer(ByVal Layer As ILayer)
+        Property SpatialReference() As ISpatialReference
+    End Interface
+
+    Public Interface IActiveView
+        Sub Refresh()
+    End Interface
+
+    Public Interface IElement
+        Property Geometry() As IGeometry
+    End Interface
+
+    Public Interface IGraphicsContainer
+        Sub AddElement(ByVal Element As IElement, ByVal zorder As Integer)
+        Sub DeleteElement(ByVal Element As IElement)
+        Sub DeleteAllElements()
+        Sub Reset()
+        Function [Next]() As IElement
+    End Interface
+
+    Public Interface IStandaloneTable
+        ReadOnly Property Name() As String
+    End Interface
+
+    Public Interface IStandaloneTableCollection
+        ReadOnly Property StandaloneTableCount() As Integer
+        ReadOnly Property StandaloneTable(ByVal Index As Integer) As IStandaloneTable
+    End Interface
+
+    Public Interface IPageLayout
+    End Interface
+
+    Public Interface IFeatureSelection
+        ReadOnly Property SelectionSet() As ISelectionSet
+    End Interface
+
+    Public Interface IRasterRenderer
+        Property Raster() As IRaster
+        Sub Update()
+    End Interface
+
+    Public Interface IRasterClassifyColorRampRenderer
+        Property ClassCount() As Integer
+        Property Symbol(ByVal Index As Integer) As Display.ISymbol
+        Property Break(ByVal Index As Integer) As Double
+        Property Label(ByVal Index As Integer) As String
+    End Interface
+End Namespace

@@ -1,0 +1,35 @@
+' Stands in for the host's API (ArcObjects): ESRI.ArcGIS.Display interfaces (colours, symbols).
+Namespace ESRI.ArcGIS.Display
+
+    Public Interface IColor
+        ''' <summary>The colour as a Windows RGB value (red in the low byte).</summary>
+        Property RGB() As Integer
+    End Interface
+
+    Public Interface IRgbColor
+        Inherits IColor
+        Property Red() As Integer
+        Property Green() As Integer
+        Property Blue() As Integer
+    End Interface
+
+    Public Interface IAlgorithmicColorRamp
+        Property Size() As Integer
+        Property FromColor() As IColor
+        Property ToColor() As IColor
+        Sub CreateRamp(ByRef ok As Boolean)
+        ReadOnly Property Color(ByVal Index As Integer) As IColor
+    End Interface
+
+    Public Interface ISymbol
+    End Interface
+
+    Public Interface IFillSymbol
+        Inherits ISymbol
+        Property Color() As IColor
+    End Interface
+
+    Public Interface ISimpleFillSymbol
+        Inherits IFillSymbol
+    End Interface
+End Namespace
