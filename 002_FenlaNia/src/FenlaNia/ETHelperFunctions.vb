@@ -336,8 +336,7 @@ Module ETHelperFunctions
 
                 Select Case TosaveInfo.locationCategory
                     Case Is = "Folder"
-                        Dim pWorkspaceFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesFile.ShapefileWorkspaceFactory")
-                        Dim pObj As Object = Activator.CreateInstance(pWorkspaceFactoryType)
+                        Dim pObj As Object = CreateObject("esriDataSourcesFile.ShapefileWorkspaceFactory")
                         pWorkspaceFactory = DirectCast(pObj, ESRI.ArcGIS.Geodatabase.IWorkspaceFactory)
 
                         pWorkspace = pWorkspaceFactory.OpenFromFile(TosaveInfo.locationPath, 0)
@@ -364,12 +363,10 @@ Module ETHelperFunctions
                     ' folders and file or personal geodatabases can receive output.
                     Case Is = visibleText_FileGDB, visibleText_PerGDB
                         If TosaveInfo.locationCategory = visibleText_FileGDB Then
-                            Dim pGeoDBWorkspaceFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
-                            Dim pObj As Object = Activator.CreateInstance(pGeoDBWorkspaceFactoryType)
+                            Dim pObj As Object = CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory")
                             pWorkspaceFactory = DirectCast(pObj, ESRI.ArcGIS.Geodatabase.IWorkspaceFactory)
                         ElseIf TosaveInfo.locationCategory = visibleText_PerGDB Then
-                            Dim pPersGeoDBWorkspaceFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.AccessWorkspaceFactory")
-                            Dim pObj As Object = Activator.CreateInstance(pPersGeoDBWorkspaceFactoryType)
+                            Dim pObj As Object = CreateObject("esriDataSourcesGDB.AccessWorkspaceFactory")
                             pWorkspaceFactory = DirectCast(pObj, ESRI.ArcGIS.Geodatabase.IWorkspaceFactory)
 
                         End If
@@ -625,8 +622,7 @@ Module ETHelperFunctions
 
 
                 ' Make sure the input TIN dataset path is valid
-                Dim tinWorkspaceType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.TinWorkspaceFactory")
-                Dim pObj As Object = Activator.CreateInstance(tinWorkspaceType)
+                Dim pObj As Object = CreateObject("esriDataSourcesFile.TinWorkspaceFactory")
                 Dim pWSFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory = DirectCast(pObj, ESRI.ArcGIS.Geodatabase.IWorkspaceFactory)
 
                 Dim pTinWS As ESRI.ArcGIS.Geodatabase.ITinWorkspace = CType(pWSFactory.OpenFromFile(sWSpath, 0), ESRI.ArcGIS.Geodatabase.ITinWorkspace)
@@ -1030,8 +1026,7 @@ Module ETHelperFunctions
 
                 Select Case WS.locationCategory
                     Case Is = "Folder"
-                        Dim pWorkspaceFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesFile.ShapefileWorkspaceFactory")
-                        Dim pObj As Object = Activator.CreateInstance(pWorkspaceFactoryType)
+                        Dim pObj As Object = CreateObject("esriDataSourcesFile.ShapefileWorkspaceFactory")
                         pWorkspaceFactory = DirectCast(pObj, ESRI.ArcGIS.Geodatabase.IWorkspaceFactory)
 
                         pWorkspace = pWorkspaceFactory.OpenFromFile(WS.locationPath, 0)

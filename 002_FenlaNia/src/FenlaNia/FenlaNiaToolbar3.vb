@@ -64,7 +64,7 @@ Public NotInheritable Class FenlaNiaToolbar3
         AddItem("FenlaNia.ETSExportCommand") ' STE Export
         AddItem("FenlaNia.ETSReportCommand") 'STE Report
         AddItem("FenlaNia.ETSUndo") 'STE Undo
-        AddItem("FenlaNia.ETSHelpCommand")
+        AddItem("FenlaNia.ETSHelp")
         AddItem("FenlaNia.ETSAbout")
         ' This separator leaves the request command in a group of its own at the end.
         BeginGroup()

@@ -620,7 +620,7 @@ Partial Module LayerQueries
 
             'get all raster layers first
             pUID = New UID()
-            pUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
+            pUID.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}"
             ' enumLayer only tests that the map returned an enumerator. A fresh one is fetched for
             ' the loop.
             Dim enumLayer As IEnumLayer = pMap.Layers(pUID, True)
@@ -768,7 +768,7 @@ Partial Module LayerQueries
 
             Dim pUID As UID
             pUID = New UID
-            pUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
+            pUID.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}"
 
             pEnumLayer = pMap.Layers(pUID, True)
             pEnumLayer.Reset()
@@ -960,7 +960,7 @@ Partial Module LayerQueries
             'First, get a list of all the raster layers
             Dim pUID As UID
             pUID = New UID()
-            pUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
+            pUID.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}"
             pEnumLayer = pMap.Layers(pUID, True)
             pEnumLayer.Reset()
 
@@ -1267,7 +1267,7 @@ Partial Module LayerQueries
             End If
 
             pUID = New UID()
-            pUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
+            pUID.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}"
             Dim enumLayer As IEnumLayer = pMap.Layers(pUID, True)
             If enumLayer Is Nothing Then
                 Return Nothing
@@ -1380,7 +1380,7 @@ SkipLayer:      pLayer = pEnumLayer.Next
             'First, get a list of all the rasterBitMaps
             Dim pUID As UID
             pUID = New UID()
-            pUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
+            pUID.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}"
             pEnumLayer = pMap.Layers(pUID, True)
             pEnumLayer.Reset()
 
@@ -1430,7 +1430,7 @@ SkipLayer:      pLayerDef = pEnumLayer.Next()
         Try
             'First, get a list of all the raster layers
             pUID = New UID()
-            pUID.Value = "{E156D7E5-22AF-11D3-9F99-00C04F6BC78E}"
+            pUID.Value = "{6CA416B1-E160-11D2-9F4E-00C04F6BC78E}"
             pEnumLayer = pMap.Layers(pUID, True)
             pEnumLayer.Reset()
 

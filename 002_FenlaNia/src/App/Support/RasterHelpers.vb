@@ -48,8 +48,7 @@ Module RasterHelpers
             Dim pWSfact As IWorkspaceFactory
 
             ' The factory is created from its ProgID at run time instead of with New.
-            pFact = Type.GetTypeFromProgID("esriDataSourcesRaster.RasterWorkspaceFactory")
-            pObj = Activator.CreateInstance(pFact)
+            pObj = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
             pWSfact = pObj
             ' The second argument is a parent window handle; 0 means no parent window for any
             ' dialog.
@@ -187,8 +186,7 @@ Module RasterHelpers
             ' New raster Ws factory
             Dim pObj As Object
             Dim pFact As Type
-            pFact = Type.GetTypeFromProgID("esriDataSourcesRaster.RasterWorkspaceFactory")
-            pObj = Activator.CreateInstance(pFact)
+            pObj = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
             pWorkspaceFact = pObj
             ' For this format a request for double pixels is changed to float before the dataset
             ' is created, so callers asking for double get single precision here.
