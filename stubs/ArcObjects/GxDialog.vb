@@ -76,7 +76,8 @@ Namespace ESRI.ArcGIS.Catalog
         Implements IGxObjectFilter
         Public ReadOnly Property Name() As String Implements IGxObjectFilter.Name
             Get
-                Return [GetType]().Name.Replace("GxFilter", "").Replace("Class", "")
+                Dim n = [GetType]().Name.Substring("GxFilter".Length)
+                Return n.Substring(0, n.Length - "Class".Length)
             End Get
         End Property
     End Class
