@@ -87,7 +87,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
     Public Class RasterStatistics
         Implements IRasterStatistics
         Private ReadOnly m_ds As RasterDataset, m_band As Integer
-        Private m_min, m_max, m_mean As Double
+        Private m_min, m_max As Double
         Friend Sub New(ByVal ds As RasterDataset, ByVal band As Integer)
             m_ds = ds : m_band = band
             Recalculate()
@@ -102,16 +102,11 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
                 Return m_max
             End Get
         End Property
-        Public ReadOnly Property Mean() As Double Implements IRasterStatistics.Mean
-            Get
-                Return m_mean
-            End Get
-        End Property
-        ''' <summary>Minimum, maximum and mean of the cells that hold data.</summary>
+        ''' <summary>Minimum and maximum of the cells that hold data.</summary>
         Public Sub Recalculate() Implements IRasterStatistics.Recalculate
             Dim vals = m_ds.Cells(m_band).Cast(Of Double)().Where(Function(v) v <> m_ds.NoData(m_band)).ToList()
             If vals.Count = 0 Then Return
-            m_min = vals.Min() : m_max = vals.Max() : m_mean = vals.Average()
+            m_min = vals.Min() : m_max = vals.Max()
         End Sub
     End Class
 

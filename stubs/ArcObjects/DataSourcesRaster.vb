@@ -23,7 +23,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
     Public Interface IRasterStatistics
         ReadOnly Property Minimum() As Double
         ReadOnly Property Maximum() As Double
-        ReadOnly Property Mean() As Double
         Sub Recalculate()
     End Interface
 

@@ -6,13 +6,6 @@ Namespace ESRI.ArcGIS.Display
         Property RGB() As Integer
     End Interface
 
-    Public Interface IRgbColor
-        Inherits IColor
-        Property Red() As Integer
-        Property Green() As Integer
-        Property Blue() As Integer
-    End Interface
-
     Public Interface IAlgorithmicColorRamp
         Property Size() As Integer
         Property FromColor() As IColor

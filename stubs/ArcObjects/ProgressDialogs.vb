@@ -50,10 +50,10 @@ Namespace ESRI.ArcGIS.Framework
                 m_animation = v
             End Set
         End Property
-        Public Sub ShowDialog() Implements IProgressDialog2.ShowDialog, IStepProgressor.Show
+        Public Sub ShowDialog() Implements IProgressDialog2.ShowDialog
             m_visible = True
         End Sub
-        Public Sub HideDialog() Implements IProgressDialog2.HideDialog, IStepProgressor.Hide
+        Public Sub HideDialog() Implements IProgressDialog2.HideDialog
             m_visible = False
         End Sub
         Public Property MinRange() As Integer Implements IStepProgressor.MinRange

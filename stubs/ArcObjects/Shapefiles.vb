@@ -125,8 +125,8 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             m_ws = ws : m_base = base
             m_sr = SpatialReferences.FromPrj(base & ".prj")
             Using r = Shapefile.OpenRead(base & ".shp")
-                Dim t = r.ShapeType
-                AddSystemFields(Kind(t), t.ToString().Contains("Z"), t.ToString().EndsWith("M"))
+                Dim t = r.ShapeType.ToString()
+                AddSystemFields(Kind(r.ShapeType), t.Contains("ZM"), t.EndsWith("M") AndAlso Not t.Contains("ZM"))
                 For Each f As DbfField In r.Fields
                     m_fields.List.Add(New Field With {.m_name = f.Name, .m_type = FieldType(f), .m_length = f.Length, .m_scale = f.NumericScale})
                 Next
@@ -160,6 +160,8 @@ Namespace ESRI.ArcGIS.DataSourcesFile
                     m_fields.List.Add(New Field With {.m_name = Left(f.Name, 10), .m_type = f.Type, .m_length = f.Length, .m_scale = f.Scale})
                 End If
             Next
+            ' A dBASE table needs a column: like the host, a class without attributes gets "Id".
+            If m_fields.FieldCount = 2 Then m_fields.List.Add(New Field With {.m_name = "Id", .m_type = esriFieldType.esriFieldTypeInteger, .m_length = 9})
         End Sub
 
         Private Sub AddSystemFields(ByVal kind As esriGeometryType, ByVal hasZ As Boolean, ByVal hasM As Boolean)

@@ -6,7 +6,7 @@ Imports ESRI.ArcGIS.Geodatabase
 Namespace ESRI.ArcGIS.Display
 
     Public Class RgbColor
-        Implements IRgbColor
+        Implements IColor
         Private m_rgb As Integer
         Public Property RGB() As Integer Implements IColor.RGB
             Get
@@ -14,30 +14,6 @@ Namespace ESRI.ArcGIS.Display
             End Get
             Set(ByVal v As Integer)
                 m_rgb = v
-            End Set
-        End Property
-        Public Property Red() As Integer Implements IRgbColor.Red
-            Get
-                Return m_rgb And &HFF
-            End Get
-            Set(ByVal v As Integer)
-                m_rgb = (m_rgb And Not &HFF) Or (v And &HFF)
-            End Set
-        End Property
-        Public Property Green() As Integer Implements IRgbColor.Green
-            Get
-                Return (m_rgb >> 8) And &HFF
-            End Get
-            Set(ByVal v As Integer)
-                m_rgb = (m_rgb And Not &HFF00) Or ((v And &HFF) << 8)
-            End Set
-        End Property
-        Public Property Blue() As Integer Implements IRgbColor.Blue
-            Get
-                Return (m_rgb >> 16) And &HFF
-            End Get
-            Set(ByVal v As Integer)
-                m_rgb = (m_rgb And Not &HFF0000) Or ((v And &HFF) << 16)
             End Set
         End Property
     End Class

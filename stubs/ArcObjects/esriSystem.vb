@@ -62,7 +62,5 @@ Namespace ESRI.ArcGIS.esriSystem
         Property Position() As Integer
         Property Message() As String
         Sub [Step]()
-        Sub Show()
-        Sub Hide()
     End Interface
 End Namespace
