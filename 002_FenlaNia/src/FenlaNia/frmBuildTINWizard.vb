@@ -31,11 +31,11 @@ Public Class frmBuildTINWizard
         Dim FLnames As New Collection
         Dim HaveSoilLY As Boolean
 
-        ' HaveSoilLY is set by this call. Without a soil layer the user is only told, and the
-        ' dialog still opens.
+        ' HaveSoilLY is set by this call when an unprojected layer was left out. The user is only
+        ' told, and the dialog still opens.
         FLnames = ET_GetProjectedFL(ET_GetMapString(ETMapStrings.lyrPolygon), HaveSoilLY)
 
-        If HaveSoilLY = False Then
+        If HaveSoilLY Then
             Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_NoSoilSelected))
         End If
 

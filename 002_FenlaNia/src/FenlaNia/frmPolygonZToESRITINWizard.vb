@@ -42,7 +42,7 @@ Partial Public Class frmPolygonZToESRITINWizard
         Dim iLayers As Integer
         Dim colLayers As New Collection
 
-        colLayers = LayerQueries.ET_GfenlaNiaLayers("INtoTIN Wizard", False, 0)
+        colLayers = LayerQueries.ET_GfenlaNiaLayers("TINID", False, 0)
         ' A Nothing result and an empty collection both end construction here with the same
         ' message.
         If colLayers Is Nothing Then
