@@ -41,11 +41,9 @@ Module MapStrings
             Case ETMapStrings.info_NoSoilSelected : Return "At least one layer without a projected coordinate system was left out of the list."
             Case ETMapStrings.info_NoPolygonLayers : Return "There is no point, line or polygon layer with a projected coordinate system in the map."
             Case ETMapStrings.HelpString_BuildPolygonsReadme
-                Return "Select the layer whose points, or line and polygon vertices, become the TIN nodes, and the output type: " & _
-                       "a TIN (a TIN folder) or a PolygonZ feature class (an ET TIN, one triangle per feature). " & _
-                       "The node heights come from the shape's Z (None) or from a numeric field. " & _
-                       "For a PolygonZ output, nodes closer together than the pixel resolution (in the same pixel) are taken once, " & _
-                       "and triangles with an edge longer than the edge length are left out."
+                Return "Pick a layer and the output: a TIN folder, or a PolygonZ ET TIN (one triangle per feature). " & _
+                       "Heights: the shape's Z (None) or a numeric field. PolygonZ: one node per pixel of the pixel " & _
+                       "resolution; triangles with a side longer than the edge length are left out."
             Case ETMapStrings.help_HelpDocument : Return "ESRI/index.html#surface_creation_wizard.htm"
             Case ETMapStrings.info_ConfirmCancel : Return "Do you want to close the wizard?"
             Case ETMapStrings.m_AppName : Return m_AppName
