@@ -33,6 +33,11 @@ Namespace ESRI.ArcGIS.Geodatabase
             m_x = X : m_y = Y
         End Sub
     End Class
+
+    ''' <summary>The coclass name of Pnt, as callers create it.</summary>
+    Public Class PntClass
+        Inherits Pnt
+    End Class
 End Namespace
 
 Namespace ESRI.ArcGIS.DataSourcesRaster

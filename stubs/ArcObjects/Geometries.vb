@@ -74,6 +74,11 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    ''' <summary>The coclass name of Point, as callers create it.</summary>
+    Public Class PointClass
+        Inherits Point
+    End Class
+
     Public Class Envelope
         Implements IEnvelope
         Private m_xmin As Double = Double.NaN, m_ymin As Double = Double.NaN

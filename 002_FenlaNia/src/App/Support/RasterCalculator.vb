@@ -198,7 +198,7 @@ Namespace App.Support
                 ' Set NoData property of output raster dataset raster to NoData.
                 iz = 2
                 ' When the pixel types differ, A's NoData as Single becomes the output NoData.
-                If rstPixelTypA <> rstPixelTypB Or rstPixelTypA <> rstPixelTypC Or rstPixelTypA <> rstPixelTypC Or rstPixelTypA <> rstPixelTypD Then
+                If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasData And rstPixelTypA <> rstPixelTypD) Then
                     varSValue = CSng(dNoDataA)
                 Else
                     ' With bInt, -32768, the smallest 16-bit integer, marks every missing cell.
@@ -789,7 +789,7 @@ Namespace App.Support
                 ' -------------------
                 ' Set NoData property of output raster dataset raster to NoData.
                 iz = 2
-                If rstPixelTypA <> rstPixelTypB Or rstPixelTypA <> rstPixelTypC Or rstPixelTypA <> rstPixelTypC Or rstPixelTypA <> rstPixelTypD Then
+                If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasTDData And rstPixelTypA <> rstPixelTypD) Then
                     ' When pixel types differ, -1000000000 marks missing cells in the output.
                     varSValue = -1000000000
                 Else
@@ -1373,25 +1373,25 @@ Namespace App.Support
                                         dValB = RasterHelpers.ETG_GetPBVal(vNoDataB, pPixelBlockB, 0, lcolc, lrowc)
                                         ' Check the value of B against the range of the output type
                                         If rstPixelTypA < rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_SHORT Then
-                                            If dValB < -32768.0# Or dValB > 32767.0# Then
+                                            If dValB >= -32768.0# And dValB <= 32767.0# Then
                                                 varSValue = CShort(dValB)
                                             Else
                                                 varSValue = varNoDataOutput
                                             End If
                                         ElseIf rstPixelTypA = rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_LONG Then
-                                            If dValB < -2147483648.0# Or dValB > 2147483647.0# Then
+                                            If dValB >= -2147483648.0# And dValB <= 2147483647.0# Then
                                                 varSValue = CInt(dValB)
                                             Else
                                                 varSValue = varNoDataOutput
                                             End If
                                         ElseIf rstPixelTypA = rstPixelType.PT_ULONG Or rstPixelTypA = rstPixelType.PT_FLOAT Then
-                                            If dValB < -3.4028235E+38 Or dValB > 3.4028235E+38 Then
-                                                varSValue = CInt(dValB)
+                                            If dValB >= -3.4028235E+38 And dValB <= 3.4028235E+38 Then
+                                                varSValue = CSng(dValB)
                                             Else
                                                 varSValue = varNoDataOutput
                                             End If
                                         Else
-                                            varNoDataOutput = CDbl(dNoData) : varSValue = CDbl(dValue)
+                                            varNoDataOutput = CDbl(dNoData) : varSValue = CDbl(dValB)
                                             rstPixelTypA = rstPixelType.PT_DOUBLE
                                         End If
                                         ' B's own NoData value, not A's, decides whether B has
@@ -1400,7 +1400,7 @@ Namespace App.Support
                                         If RasterHelpers2.isNodata(dValB, vNoDataB) Then ' If no data value in 2nd variable
                                             vaA.SetValue(varNoDataOutput, lcolc, lrowc)
                                         Else
-                                            vaA.SetValue(dValB, lcolc, lrowc)
+                                            vaA.SetValue(varSValue, lcolc, lrowc)
                                         End If
                                     Else
                                         ' Without B, every NoData cell of A takes dValue in the

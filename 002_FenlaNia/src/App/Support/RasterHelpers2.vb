@@ -1308,7 +1308,7 @@ Module RasterHelpers2
         dReal = Math.Abs(dReal)
         dResid = (dReal Mod dCell)
         If dResid > dCell * 0.5 Then
-            ETG_GetOffset = CInt(dReal / dCell) + 1
+            ETG_GetOffset = Fix(dReal / dCell) + 1
 
         Else
             ETG_GetOffset = CInt(dReal / dCell)
