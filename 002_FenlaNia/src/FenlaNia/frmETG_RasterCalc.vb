@@ -65,15 +65,16 @@ Public Class frmETG_RasterCalc
         End Get
     End Property
 
-    ''' <summary>Fills A to D with the map's raster layers; B to D may stay empty.</summary>
+    ''' <summary>Fills A to D with the map's raster layers, keeping each choice; B to D may stay empty.</summary>
     Private Sub ListRasterLayers()
         For i As Integer = 0 To 3
+            Dim sChosen As Object = m_cbo(i).SelectedItem
             m_cbo(i).Items.Clear()
             If i > 0 Then m_cbo(i).Items.Add("")
             For l As Integer = 0 To Map.LayerCount - 1
                 If TypeOf Map.Layer(l) Is IRasterLayer Then m_cbo(i).Items.Add(Map.Layer(l).Name)
             Next
-            If m_cbo(i).Items.Count > 0 Then m_cbo(i).SelectedIndex = 0
+            If m_cbo(i).Items.Count > 0 Then m_cbo(i).SelectedIndex = Math.Max(0, m_cbo(i).Items.IndexOf(If(sChosen, "")))
         Next
     End Sub
 
