@@ -259,7 +259,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
 
         Friend Sub New(ByVal file As String, ByVal cols As Integer, ByVal rows As Integer, ByVal xll As Double, ByVal yll As Double, _
                        ByVal cellSize As Double, ByVal t As rstPixelType, ByVal bands As Integer, ByVal sr As ISpatialReference)
-            FilePath = file : Me.Cols = cols : Me.Rows = rows : XLL = xll : YLL = yll : Me.CellSize = cellSize : PixelType = t
+            FilePath = file : Me.Cols = cols : Me.Rows = rows : Me.XLL = xll : Me.YLL = yll : Me.CellSize = cellSize : PixelType = t
             SpatialReference = If(sr, New UnknownCoordinateSystem)
             Dim nd = DefaultNoData(t)
             For b = 1 To bands

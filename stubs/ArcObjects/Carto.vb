@@ -60,6 +60,7 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IActiveView
         Sub Refresh()
+        ReadOnly Property ScreenDisplay() As Display.IScreenDisplay
     End Interface
 
     Public Interface IElement

@@ -14,6 +14,15 @@ Namespace ESRI.ArcGIS.Display
         ReadOnly Property Color(ByVal Index As Integer) As IColor
     End Interface
 
+    ''' <summary>The window a view draws into; its transformation turns window pixels into map units.</summary>
+    Public Interface IScreenDisplay
+        ReadOnly Property DisplayTransformation() As IDisplayTransformation
+    End Interface
+
+    Public Interface IDisplayTransformation
+        Function ToMapPoint(ByVal X As Integer, ByVal Y As Integer) As Geometry.IPoint
+    End Interface
+
     Public Interface ISymbol
     End Interface
 

@@ -100,6 +100,13 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub Refresh() Implements IActiveView.Refresh
             RaiseEvent Refreshed(Me, EventArgs.Empty)
         End Sub
+        ''' <summary>The host's map window; the host keeps its transformation in step with the window.</summary>
+        Public ReadOnly Property ScreenDisplay() As Display.IScreenDisplay Implements IActiveView.ScreenDisplay
+            Get
+                Return Screen
+            End Get
+        End Property
+        Public ReadOnly Screen As New Display.ScreenDisplay
         Public ReadOnly Property StandaloneTableCount() As Integer Implements IStandaloneTableCollection.StandaloneTableCount
             Get
                 Return 0
@@ -118,5 +125,11 @@ Namespace ESRI.ArcGIS.Carto
         Implements IPageLayout, IActiveView
         Public Sub Refresh() Implements IActiveView.Refresh
         End Sub
+        Public ReadOnly Property ScreenDisplay() As Display.IScreenDisplay Implements IActiveView.ScreenDisplay
+            Get
+                Return Screen
+            End Get
+        End Property
+        Public ReadOnly Screen As New Display.ScreenDisplay
     End Class
 End Namespace
