@@ -128,9 +128,13 @@ Friend Class MainForm
     ''' <summary>The layer list and the map drawn again (the map's active view was refreshed).</summary>
     Private Sub RefreshView()
         m_filling = True
-        m_toc.Items.Clear()
-        For Each l In m_map.LayerList
-            m_toc.Items.Add(l.Name, l.Visible)
+        Dim names = m_map.LayerList.Select(Function(l) l.Name).ToList()
+        If Not names.SequenceEqual(m_toc.Items.Cast(Of Object)().Select(Function(o) CStr(o))) Then
+            m_toc.Items.Clear()
+            names.ForEach(Sub(n) m_toc.Items.Add(n))
+        End If
+        For i = 0 To names.Count - 1
+            If m_toc.GetItemChecked(i) <> m_map.LayerList(i).Visible Then m_toc.SetItemChecked(i, m_map.LayerList(i).Visible)
         Next
         m_filling = False
         m_panel.UpdateTransformation()
