@@ -49,7 +49,8 @@ Partial Friend Class LayerSelectionForm
 
     ''' <summary>
     ''' Lists the focus map's surface layers (raster and TIN layers in a projected system, and the
-    ''' PolygonZ layers of an ET TIN), as LayerQueries.ET_GfenlaNiaLayers finds them.
+    ''' PolygonZ layers of an ET TIN), as LayerQueries.ET_GfenlaNiaLayers finds them. The list is
+    ''' refreshed when the combo gets the focus and when it drops down.
     ''' </summary>
     Friend Sub ListSurfaceLayers()
         LayerComboBox.Items.Clear()
@@ -60,7 +61,7 @@ Partial Friend Class LayerSelectionForm
         Next
     End Sub
 
-    Private Sub LayerComboBox_DropDown(ByVal sender As Object, ByVal e As EventArgs) Handles LayerComboBox.DropDown
+    Private Sub LayerComboBox_DropDown(ByVal sender As Object, ByVal e As EventArgs) Handles LayerComboBox.DropDown, LayerComboBox.Enter
         ListSurfaceLayers()
     End Sub
 
