@@ -1,6 +1,9 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 
+' WinForms under Mono takes one thread at a time: test classes that show forms must not run at once.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs code that may show modal dialogs (message boxes, result boxes) and closes each one as it
 ''' appears, recording "title: text" for the test to check.

@@ -254,4 +254,36 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property IsTin(ByVal Name As String) As Boolean
         Function OpenTin(ByVal Name As String) As ITin
     End Interface
+
+    Public Enum esriGPMessageType
+        esriGPMessageTypeEmpty = 0
+        esriGPMessageTypeInformative = 4
+        esriGPMessageTypeWarning = 50
+        esriGPMessageTypeError = 100
+    End Enum
+
+    ''' <summary>A geoprocessing value (a parameter's content).</summary>
+    Public Interface IGPValue
+        Function IsEmpty() As Boolean
+        Function GetAsText() As String
+    End Interface
+
+    ''' <summary>The data type of a geoprocessing parameter.</summary>
+    Public Interface IGPDataType
+        ReadOnly Property Name() As String
+        ReadOnly Property DisplayName() As String
+    End Interface
+
+    Public Interface IGPMessage
+        ReadOnly Property Type() As esriGPMessageType
+        ReadOnly Property ErrorCode() As Integer
+        ReadOnly Property Description() As String
+        Function IsError() As Boolean
+    End Interface
+
+    Public Interface IGPMessages
+        ReadOnly Property Count() As Integer
+        Function GetMessage(ByVal index As Integer) As IGPMessage
+        Sub AddError(ByVal errorCode As Integer, ByVal description As String)
+    End Interface
 End Namespace

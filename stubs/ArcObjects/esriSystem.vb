@@ -63,4 +63,11 @@ Namespace ESRI.ArcGIS.esriSystem
         Property Message() As String
         Sub [Step]()
     End Interface
+
+    ''' <summary>A list of objects (geoprocessing parameters and values).</summary>
+    Public Interface IArray
+        ReadOnly Property Count() As Integer
+        ReadOnly Property Element(ByVal index As Integer) As Object
+        Sub Add(ByVal unk As Object)
+    End Interface
 End Namespace

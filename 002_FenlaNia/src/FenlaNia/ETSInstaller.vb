@@ -77,10 +77,10 @@ Namespace FenlaNia
             End If
 
             sBase = Me.GetType().Assembly.Location
-            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + " &trg=" + sBase + "&lic="
+            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + "&trg=" + sBase + "&lic="
 
-            ' sXML is what gets started, and sTarget is passed as its argument string.
-            Process.Start(sXML, sTarget)
+            ' The check-version request (the address with its query) opens in the default browser.
+            Process.Start(sTarget)
 
         End Sub
 
@@ -111,9 +111,9 @@ Namespace FenlaNia
 
             sBase = Me.GetType().Assembly.Location
             ' Same request as in Install, with src in place of trg.
-            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + " &src=" + sBase + "&lic="
+            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + "&src=" + sBase + "&lic="
 
-            Dim proc As Process = Process.Start(sXML, sTarget)
+            Dim proc As Process = Process.Start(sTarget)
 
 
         End Sub

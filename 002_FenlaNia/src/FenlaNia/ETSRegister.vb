@@ -111,7 +111,7 @@ Public NotInheritable Class ETSRegister
                     CoreHolder.gv = New STE_GenFR
                 End If
                 bL = CoreHolder.gv.ETFReleaseLicense()
-                If bL Then
+                If Not bL Then
                     MsgBox("ETS could not confirm you've released your Geohydrologic license. Please contact support@vendor.example for further assistance.")
                 End If
             Else

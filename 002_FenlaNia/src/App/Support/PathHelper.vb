@@ -45,11 +45,30 @@ Module PathHelper
         End Try
     End Function
 
-    ''' <summary>The folder for temporary rasters (created when missing).</summary>
+    ''' <summary>
+    ''' The folder for temporary rasters (created when missing): the working folder chosen in the
+    ''' settings dialog, else FenlaNia in the system's temporary folder.
+    ''' </summary>
     Public Function ETG_GetDir() As String
-        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "FenlaNia")
+        Dim sDir As String = ConfigValues.bGetRegValue(-2147483647, RegistryPath, "TempFolder", "")
+        If sDir = "" Then sDir = IO.Path.Combine(IO.Path.GetTempPath(), "FenlaNia")
         IO.Directory.CreateDirectory(sDir)
         Return sDir
+    End Function
+
+    ''' <summary>
+    ''' Stores a value under the program's key in the user's registry (the working folder, the
+    ''' surface data path). Returns False when it cannot be written.
+    ''' </summary>
+    Public Function bSetUserValue(ByVal sValueName As String, ByVal sValue As String) As Boolean
+        Try
+            Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(RegistryPath)
+                key.SetValue(sValueName, sValue)
+            End Using
+            Return True
+        Catch
+            Return False
+        End Try
     End Function
 End Module
 End Namespace
