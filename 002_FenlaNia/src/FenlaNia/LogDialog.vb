@@ -12,6 +12,12 @@ Partial Friend Class LogDialog
         If IO.File.Exists(LogWriter.LogFilePath) Then txtLog.Text = IO.File.ReadAllText(LogWriter.LogFilePath)
     End Sub
 
+    Private Sub LogDialog_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        ' The newest entries are at the end.
+        txtLog.Select(txtLog.TextLength, 0)
+        txtLog.ScrollToCaret()
+    End Sub
+
     Private Sub btnClear_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClear.Click
         Try
             If IO.File.Exists(LogWriter.LogFilePath) Then IO.File.WriteAllText(LogWriter.LogFilePath, "")
