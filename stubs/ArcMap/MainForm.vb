@@ -122,6 +122,7 @@ Friend Class MainForm
             Console.Error.WriteLine("[ArcMap] menu " & def.Name & ": " & items.Count & " items, skipped (no class): " & String.Join(", ", skipped))
             m_menu.Items.Add(mi)
         Next
+        m_menu.Items.Add(GeoprocessingMenu.Build(ext.Assembly, m_map, AddressOf Report))
         Report("Extension loaded: " & ext.Commands.Count & " commands and tools, " & ext.Bars.Count & " command bars registered")
     End Sub
 
