@@ -56,19 +56,42 @@ Namespace ESRI.ArcGIS.Carto
         Sub AddLayer(ByVal Layer As ILayer)
         Sub DeleteLayer(ByVal Layer As ILayer)
         Property SpatialReference() As ISpatialReference
+        ''' <summary>The layer holding the map's own graphics.</summary>
+        ReadOnly Property BasicGraphicsLayer() As IGraphicsLayer
     End Interface
 
     Public Interface IActiveView
         Sub Refresh()
+        ReadOnly Property ScreenDisplay() As Display.IScreenDisplay
     End Interface
 
     Public Interface IElement
         Property Geometry() As IGeometry
     End Interface
 
+    Public Interface IElementProperties
+        Property Name() As String
+        Property CustomProperty() As Object
+    End Interface
+
+    Public Interface IElementProperties2
+        Inherits IElementProperties
+    End Interface
+
+    Public Interface IGraphicsLayer
+    End Interface
+
+    ''' <summary>The graphics container's events (a graphics layer raises them).</summary>
+    Public Interface IGraphicsContainerEvents_Event
+        Event ElementDeleted(ByVal Element As IElement)
+        Event ElementUpdated(ByVal Element As IElement)
+    End Interface
+
     Public Interface IGraphicsContainer
         Sub AddElement(ByVal Element As IElement, ByVal zorder As Integer)
         Sub DeleteElement(ByVal Element As IElement)
+        ''' <summary>Tells the container that the element changed (it raises ElementUpdated).</summary>
+        Sub UpdateElement(ByVal Element As IElement)
         Sub DeleteAllElements()
         Sub Reset()
         Function [Next]() As IElement

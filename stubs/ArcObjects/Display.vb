@@ -25,4 +25,31 @@ Namespace ESRI.ArcGIS.Display
     Public Interface ISimpleFillSymbol
         Inherits IFillSymbol
     End Interface
+
+    ''' <summary>The pixel rectangle of a window (left, top, right, bottom).</summary>
+    Public Structure tagRECT
+        Public left As Integer, top As Integer, right As Integer, bottom As Integer
+    End Structure
+
+    Public Interface IDisplayTransformation
+        ''' <summary>The map extent shown in the device frame.</summary>
+        Property VisibleBounds() As Geometry.IEnvelope
+        ''' <summary>The window's pixel rectangle.</summary>
+        Property DeviceFrame() As tagRECT
+        Function ToMapPoint(ByVal X As Integer, ByVal Y As Integer) As Geometry.IPoint
+    End Interface
+
+    Public Interface IScreenDisplay
+        ReadOnly Property DisplayTransformation() As IDisplayTransformation
+    End Interface
+
+    Public Interface INewLineFeedback
+        WriteOnly Property Display() As IScreenDisplay
+        Sub Start(ByVal Point As Geometry.IPoint)
+        Sub MoveTo(ByVal Point As Geometry.IPoint)
+        Function [Stop]() As Geometry.IPolyline
+    End Interface
+
+    Public Interface IRubberBand
+    End Interface
 End Namespace

@@ -285,6 +285,23 @@ Namespace ESRI.ArcGIS.Geometry
                 Return d
             End Get
         End Property
+        ''' <summary>The point at that distance along the parts, held to the ends (no extension).</summary>
+        Public Sub QueryPoint(ByVal extension As esriSegmentExtension, ByVal DistanceAlongCurve As Double, ByVal asRatio As Boolean, ByVal outPoint As IPoint) Implements ICurve.QueryPoint
+            Dim d = Math.Max(0.0, Math.Min(If(asRatio, DistanceAlongCurve * Length, DistanceAlongCurve), Length))
+            outPoint.SpatialReference = m_sr
+            For Each l In Parts
+                For k = 1 To l.Count - 1
+                    Dim seg = Math.Sqrt((l(k).X - l(k - 1).X) ^ 2 + (l(k).Y - l(k - 1).Y) ^ 2)
+                    If d <= seg OrElse (k = l.Count - 1 AndAlso l Is Parts(Parts.Count - 1)) Then
+                        Dim t = If(seg > 0, Math.Min(d / seg, 1.0), 0.0)
+                        outPoint.PutCoords(l(k - 1).X + t * (l(k).X - l(k - 1).X), l(k - 1).Y + t * (l(k).Y - l(k - 1).Y))
+                        Return
+                    End If
+                    d -= seg
+                Next
+            Next
+            If PointCount > 0 Then outPoint.PutCoords(FromPoint.X, FromPoint.Y)
+        End Sub
         Public ReadOnly Property GeometryType() As esriGeometryType Implements IGeometry.GeometryType
             Get
                 Return Kind

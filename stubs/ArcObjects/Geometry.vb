@@ -60,11 +60,17 @@ Namespace ESRI.ArcGIS.Geometry
         Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
     End Interface
 
+    Public Enum esriSegmentExtension
+        esriNoExtension = 0
+    End Enum
+
     Public Interface ICurve
         Inherits IGeometry
         Property FromPoint() As IPoint
         Property ToPoint() As IPoint
         ReadOnly Property Length() As Double
+        ''' <summary>Puts into outPoint the point at that distance along the curve (or that ratio of its length).</summary>
+        Sub QueryPoint(ByVal extension As esriSegmentExtension, ByVal DistanceAlongCurve As Double, ByVal asRatio As Boolean, ByVal outPoint As IPoint)
     End Interface
 
     Public Interface IPath

@@ -23,7 +23,7 @@ Namespace ESRI.ArcGIS.Carto
     End Class
 
     ''' <summary>Graphic elements kept in drawing order, walked with Reset and Next.</summary>
-    Public Class GraphicsList
+    Partial Public Class GraphicsList
         Implements IGraphicsContainer
         Public ReadOnly Elements As New List(Of IElement)
         Private m_pos As Integer
@@ -31,7 +31,7 @@ Namespace ESRI.ArcGIS.Carto
             Elements.Add(Element)
         End Sub
         Public Sub DeleteElement(ByVal Element As IElement) Implements IGraphicsContainer.DeleteElement
-            Elements.Remove(Element)
+            If Elements.Remove(Element) Then RaiseEvent ElementDeleted(Element)
         End Sub
         Public Sub DeleteAllElements() Implements IGraphicsContainer.DeleteAllElements
             Elements.Clear()
@@ -46,7 +46,7 @@ Namespace ESRI.ArcGIS.Carto
         End Function
     End Class
 
-    Public Class Map
+    Partial Public Class Map
         Inherits GraphicsList
         Implements IMap, IActiveView, IStandaloneTableCollection
         ''' <summary>The layers, top of the table of contents first.</summary>
@@ -113,7 +113,7 @@ Namespace ESRI.ArcGIS.Carto
     End Class
 
     ''' <summary>The page layout: a place for graphics; the stand-in host shows the data view.</summary>
-    Public Class PageLayout
+    Partial Public Class PageLayout
         Inherits GraphicsList
         Implements IPageLayout, IActiveView
         Public Sub Refresh() Implements IActiveView.Refresh
