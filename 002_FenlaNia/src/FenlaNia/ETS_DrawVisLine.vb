@@ -266,6 +266,7 @@ Namespace FenlaNia
                 Dim m_polyline As IPolyline
                 m_pLineFeedback.MoveTo(m_pDisplayTransformation.ToMapPoint(X, Y))
                 m_polyline = m_pLineFeedback.Stop()
+                m_pLineFeedback = Nothing
 
                 ' A result of -1000000000.0 marks a failed resolution lookup at the start point.
                 ' The tool exits before any marker is deleted, so the previous markers and profile

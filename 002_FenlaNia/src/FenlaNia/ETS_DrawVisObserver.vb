@@ -207,7 +207,7 @@ Namespace FenlaNia
                 pPointObserver = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
                 ' A result of -1000000000.0 marks a failed lookup at the clicked point. The tool
                 ' exits before the old observer marker is deleted.
-                Dim observerHeight As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_fprofile.COMBOBOXObserverHeight.Text, pPointObserver)
+                Dim observerHeight As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_strActiveLayer, pPointObserver)
                 If observerHeight = -1000000000.0 Then
                     Dim UserResponse As MsgBoxResult = MsgBox(GlobalStrings.ET_InvalidResolutionString, MsgBoxStyle.Critical)
                     Exit Sub

@@ -129,8 +129,8 @@ Public Class frmETS_Stats
                     ' A height of -1000000000.0 marks a point without height, as the leg checks
                     ' below also treat it.
                     If prevPoint.Height = -1000000000.0 Then
-                        minHeight = -999999
-                        maxHeight = 999999
+                        minHeight = 999999
+                        maxHeight = -999999
                     Else
                         minHeight = prevPoint.Height
                         maxHeight = prevPoint.Height
@@ -180,10 +180,10 @@ Public Class frmETS_Stats
                             horizLen += dist
                         End If
 
-                        If currPoint.Height > minHeight Then
+                        If currPoint.Height < minHeight Then
                             minHeight = currPoint.Height
                         End If
-                        If currPoint.Height < maxHeight Then
+                        If currPoint.Height > maxHeight Then
                             maxHeight = currPoint.Height
                         End If
 

@@ -444,7 +444,7 @@ Namespace FenlaNia.ETprofile
                 If def Is Nothing Then
                     DrawMarker(g, pt)
                 ElseIf def.pSize > 0 Then
-                    DrawMarker(g, pt, Type, def.pSize, def.pColor, def.pColor2)
+                    DrawMarker(g, pt, App.Support.StyleParsingModule.getSymbolType(def.pSymbol), def.pSize, def.pColor, def.pColor2)
                 End If
             Next
             DrawLabels(g, pointList, symCategories, trMatrix, chartBase)
