@@ -85,8 +85,9 @@ Public Class frmETS_Stats
 
     '****************************************************************************************
     'When drop-down list selection changes, run routine to generate values in the data grid.
+    '(Mono raises no TextChanged for a drop-down list's selection, hence SelectedIndexChanged too.)
     '****************************************************************************************
-    Private Sub cmbSurface_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SurfaceCombo.TextChanged
+    Private Sub cmbSurface_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SurfaceCombo.TextChanged, SurfaceCombo.SelectedIndexChanged
         Try
             Dim labSurface As String = SurfaceCombo.Text
             ' Rows are cleared first so each selection replaces the table instead of appending to
