@@ -11,13 +11,6 @@ Partial Module CoreHolder
     ''' <summary>The profile window, made by ProfileGeometry.ET_DrawProfile; Nothing until the first profile.</summary>
     Public g_frmParent As FenlaNia.frmETS_Profile
 
-    ''' <summary>The same profile window, as the observer tool names it.</summary>
-    Public ReadOnly Property g_fprofile() As FenlaNia.frmETS_Profile
-        Get
-            Return g_frmParent
-        End Get
-    End Property
-
     ''' <summary>The sight line's observer and target, set by the sight-line tools; Nothing when its marker is deleted.</summary>
     Public RasterStartPoint As IPoint
     Public RasterEndPoint As IPoint
