@@ -1,7 +1,8 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 
-' WinForms under Mono takes one thread at a time: test classes that show forms must not run at once.
+' WinForms under Mono takes one thread at a time, and the tests share the host's application
+' (ETHelperFunctions.m_App) and the settings: test classes must not run at once.
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>

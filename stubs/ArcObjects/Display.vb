@@ -34,4 +34,14 @@ Namespace ESRI.ArcGIS.Display
     Public Interface ISimpleFillSymbol
         Inherits IFillSymbol
     End Interface
+
+    Public Interface INewLineFeedback
+        WriteOnly Property Display() As IScreenDisplay
+        Sub Start(ByVal Point As Geometry.IPoint)
+        Sub MoveTo(ByVal Point As Geometry.IPoint)
+        Function [Stop]() As Geometry.IPolyline
+    End Interface
+
+    Public Interface IRubberBand
+    End Interface
 End Namespace
