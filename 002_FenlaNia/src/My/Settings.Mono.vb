@@ -25,6 +25,8 @@ Friend Class MySettingsProvider
     Public Overrides Sub SetPropertyValues(ByVal context As SettingsContext, ByVal values As SettingsPropertyValueCollection)
         For Each v As SettingsPropertyValue In values
             NotRoaming(v.Property)
+            ' Mono writes a value that was never read as empty: reading it first keeps its default.
+            If s_mono Then v.PropertyValue = v.PropertyValue
         Next
         MyBase.SetPropertyValues(context, values)
     End Sub
