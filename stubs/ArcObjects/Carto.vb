@@ -27,6 +27,21 @@ Namespace ESRI.ArcGIS.Carto
     <Guid("E156D7E5-22AF-11D3-9F99-00C04F6BC78E")> _
     Public Interface IGeoFeatureLayer
         Inherits IFeatureLayer
+        Property Renderer() As IFeatureRenderer
+        Property DisplayField() As String
+    End Interface
+
+    Public Interface IFeatureRenderer
+    End Interface
+
+    Public Interface IUniqueValueRenderer
+        Property FieldCount() As Integer
+        Property Field(ByVal Index As Integer) As String
+        Property FieldType(ByVal Index As Integer) As Boolean
+        Property DefaultSymbol() As Display.ISymbol
+        Property UseDefaultSymbol() As Boolean
+        Sub AddValue(ByVal Value As String, ByVal Heading As String, ByVal Symbol As Display.ISymbol)
+        Property Label(ByVal sValue As String) As String
     End Interface
 
     Public Interface IRasterLayer

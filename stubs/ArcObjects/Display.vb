@@ -22,7 +22,19 @@ Namespace ESRI.ArcGIS.Display
         Property Color() As IColor
     End Interface
 
+    Public Enum esriSimpleFillStyle
+        esriSFSSolid = 0
+        esriSFSNull = 1
+    End Enum
+
+    Public Interface ILineSymbol
+        Inherits ISymbol
+        Property Width() As Double
+    End Interface
+
     Public Interface ISimpleFillSymbol
         Inherits IFillSymbol
+        Property Style() As esriSimpleFillStyle
+        Property Outline() As ILineSymbol
     End Interface
 End Namespace

@@ -191,6 +191,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IFeatureCursor
         Function NextFeature() As IFeature
         Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object
+        Sub UpdateFeature(ByVal [Object] As IFeature)
         Sub Flush()
     End Interface
 
@@ -204,7 +205,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property FeatureCount(ByVal QueryFilter As IQueryFilter) As Integer
         Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
         Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor
+        Function Update(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
         Function CreateFeatureBuffer() As IFeatureBuffer
+        Sub AddField(ByVal Field As IField)
     End Interface
 
     Public Interface ISelectionSet

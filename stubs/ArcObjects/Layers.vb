@@ -48,11 +48,27 @@ Namespace ESRI.ArcGIS.Carto
     Public Class FeatureLayer
         Inherits LayerBase
         Implements IGeoFeatureLayer, IDataset
-        Private m_fc As IFeatureClass
+        Private m_fc As IFeatureClass, m_renderer As IFeatureRenderer, m_displayField As String = ""
         Protected Overrides ReadOnly Property Data() As IGeoDataset
             Get
                 Return TryCast(m_fc, IGeoDataset)
             End Get
+        End Property
+        Public Property Renderer() As IFeatureRenderer Implements IGeoFeatureLayer.Renderer
+            Get
+                Return m_renderer
+            End Get
+            Set(ByVal v As IFeatureRenderer)
+                m_renderer = v
+            End Set
+        End Property
+        Public Property DisplayField() As String Implements IGeoFeatureLayer.DisplayField
+            Get
+                Return m_displayField
+            End Get
+            Set(ByVal v As String)
+                m_displayField = v
+            End Set
         End Property
         Public Property FeatureClass() As IFeatureClass Implements IFeatureLayer.FeatureClass
             Get

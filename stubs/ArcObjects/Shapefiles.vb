@@ -108,6 +108,10 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             m_fc.Save()
             Return row.m_oid
         End Function
+        ''' <summary>Writes the shapefile with the record's new values (records are read live).</summary>
+        Public Sub UpdateFeature(ByVal feature As IFeature) Implements IFeatureCursor.UpdateFeature
+            m_fc.Save()
+        End Sub
         Public Sub Flush() Implements IFeatureCursor.Flush
             m_fc.Save()
         End Sub
@@ -278,6 +282,18 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         Public Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor Implements IFeatureClass.Insert
             Return New ShapefileCursor(Me, New ShapefileFeature() {})
         End Function
+        Public Function Update(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Update
+            Return Search(filter, Recycling)
+        End Function
+        ''' <summary>Adds an attribute column (name cut to dBASE's 10 characters), empty in every record.</summary>
+        Public Sub AddField(ByVal f As IField) Implements IFeatureClass.AddField
+            If FindField(Left(f.Name, 10)) >= 0 Then Throw New COMException("Field already exists: " & f.Name)
+            m_fields.List.Add(New Field With {.m_name = Left(f.Name, 10), .m_type = f.Type, .m_length = f.Length, .m_scale = f.Scale})
+            For Each row In Rows
+                ReDim Preserve row.Values(m_fields.FieldCount - 1)
+            Next
+            Save()
+        End Sub
         Public Function CreateFeatureBuffer() As IFeatureBuffer Implements IFeatureClass.CreateFeatureBuffer
             Return New ShapefileFeature With {.Values = New Object(m_fields.FieldCount - 1) {}}
         End Function

@@ -1,5 +1,6 @@
-' Stands in for the host's API (ArcObjects): colours, symbols, colour ramps and raster renderers as
-' plain holders of their properties (the stand-in host draws plainly), and the cancel tracker.
+' Stands in for the host's API (ArcObjects): colours, symbols, colour ramps, raster and unique-value
+' renderers as plain holders of their properties (the stand-in host draws plainly), and the cancel
+' tracker.
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
 
@@ -61,12 +62,42 @@ Namespace ESRI.ArcGIS.Display
     Public Class SimpleFillSymbol
         Implements ISimpleFillSymbol
         Private m_color As IColor = New RgbColor
+        Private m_style As esriSimpleFillStyle, m_outline As ILineSymbol = New SimpleLineSymbol
         Public Property Color() As IColor Implements IFillSymbol.Color
             Get
                 Return m_color
             End Get
             Set(ByVal v As IColor)
                 m_color = v
+            End Set
+        End Property
+        Public Property Style() As esriSimpleFillStyle Implements ISimpleFillSymbol.Style
+            Get
+                Return m_style
+            End Get
+            Set(ByVal v As esriSimpleFillStyle)
+                m_style = v
+            End Set
+        End Property
+        Public Property Outline() As ILineSymbol Implements ISimpleFillSymbol.Outline
+            Get
+                Return m_outline
+            End Get
+            Set(ByVal v As ILineSymbol)
+                m_outline = v
+            End Set
+        End Property
+    End Class
+
+    Public Class SimpleLineSymbol
+        Implements ILineSymbol
+        Private m_width As Double = 1
+        Public Property Width() As Double Implements ILineSymbol.Width
+            Get
+                Return m_width
+            End Get
+            Set(ByVal v As Double)
+                m_width = v
             End Set
         End Property
     End Class
@@ -93,6 +124,68 @@ Namespace ESRI.ArcGIS.Display
 End Namespace
 
 Namespace ESRI.ArcGIS.Carto
+
+    ''' <summary>The symbol, heading and label of each value of one text field, and the default symbol.</summary>
+    Public Class UniqueValueRenderer
+        Implements IFeatureRenderer, IUniqueValueRenderer
+        Private m_fieldCount As Integer, m_default As Display.ISymbol, m_useDefault As Boolean
+        Private ReadOnly m_fields As New Dictionary(Of Integer, String), m_fieldTypes As New Dictionary(Of Integer, Boolean)
+        ''' <summary>The values in the order added, with their symbols.</summary>
+        Public ReadOnly Symbols As New Dictionary(Of String, Display.ISymbol)
+        Private ReadOnly m_headings As New Dictionary(Of String, String), m_labels As New Dictionary(Of String, String)
+        Public Property FieldCount() As Integer Implements IUniqueValueRenderer.FieldCount
+            Get
+                Return m_fieldCount
+            End Get
+            Set(ByVal v As Integer)
+                m_fieldCount = v
+            End Set
+        End Property
+        Public Property Field(ByVal Index As Integer) As String Implements IUniqueValueRenderer.Field
+            Get
+                Return If(m_fields.ContainsKey(Index), m_fields(Index), "")
+            End Get
+            Set(ByVal v As String)
+                m_fields(Index) = v
+            End Set
+        End Property
+        Public Property FieldType(ByVal Index As Integer) As Boolean Implements IUniqueValueRenderer.FieldType
+            Get
+                Return m_fieldTypes.ContainsKey(Index) AndAlso m_fieldTypes(Index)
+            End Get
+            Set(ByVal v As Boolean)
+                m_fieldTypes(Index) = v
+            End Set
+        End Property
+        Public Property DefaultSymbol() As Display.ISymbol Implements IUniqueValueRenderer.DefaultSymbol
+            Get
+                Return m_default
+            End Get
+            Set(ByVal v As Display.ISymbol)
+                m_default = v
+            End Set
+        End Property
+        Public Property UseDefaultSymbol() As Boolean Implements IUniqueValueRenderer.UseDefaultSymbol
+            Get
+                Return m_useDefault
+            End Get
+            Set(ByVal v As Boolean)
+                m_useDefault = v
+            End Set
+        End Property
+        Public Sub AddValue(ByVal Value As String, ByVal Heading As String, ByVal Symbol As Display.ISymbol) Implements IUniqueValueRenderer.AddValue
+            Symbols(Value) = Symbol
+            m_headings(Value) = Heading
+        End Sub
+        Public Property Label(ByVal sValue As String) As String Implements IUniqueValueRenderer.Label
+            Get
+                Return If(m_labels.ContainsKey(sValue), m_labels(sValue), sValue)
+            End Get
+            Set(ByVal v As String)
+                m_labels(sValue) = v
+            End Set
+        End Property
+    End Class
 
     Public Class RasterClassifyColorRampRenderer
         Implements IRasterRenderer, IRasterClassifyColorRampRenderer

@@ -66,7 +66,7 @@ Partial Class frmTINSlopeAspect
         Me.WizardPage.Controls.Add(Me.cmbLay)
         Me.WizardPage.Controls.Add(Me.labS1)
         Me.WizardPage.Controls.Add(Me.labS0)
-        Me.WizardPage.FinishEnabled = True
+        Me.WizardPage.FinishEnabled = False
         Me.WizardPage.HelpText = resources.GetString("WizardPage1.HelpText")
         Me.WizardPage.Location = New System.Drawing.Point(0, 50)
         Me.WizardPage.Name = "WizardPage1"

@@ -176,9 +176,9 @@ DoAction:
                 bResult = ET_TinAspectRun(sOL, sOF, m_outFilePath)
             End If
 
-            ' When bResult is True, the dialog shows g_error3D and the log gets g_csExec3Derr.
-            ' Otherwise it shows the QA text. Both branches end the log entry with a dash line.
-            If bResult Then
+            ' When the run failed (bResult False), the dialog shows g_error3D and the log gets
+            ' g_csExec3Derr. Otherwise it shows the QA text. Both end the log entry with a dash line.
+            If Not bResult Then
                 myForm.txtMessage.Text = ET_Globals.g_error3D
                 LogWriter.ET_WriteLogEntry(ET_Globals.g_csExec3Derr, sFuncName, True)
                 LogWriter.ET_WriteLogEntry(ET_Globals.g_sDash, String.Empty, False)

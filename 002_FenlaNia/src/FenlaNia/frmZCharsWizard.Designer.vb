@@ -85,7 +85,7 @@ Partial Class frmZCharsWizard
         Me.PageOne.Controls.Add(Me.cmbLay)
         Me.PageOne.Controls.Add(Me.labS3)
         Me.PageOne.Controls.Add(Me.labS0)
-        Me.PageOne.FinishEnabled = True
+        Me.PageOne.FinishEnabled = False
         Me.PageOne.HelpText = "The Z-characteristics determine attributes of the output shape based on aspects o" & _
             "f the surface represented by Z-values. "
         Me.PageOne.Location = New System.Drawing.Point(0, 50)
