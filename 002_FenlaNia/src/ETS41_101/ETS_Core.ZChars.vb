@@ -20,9 +20,9 @@ Partial Public Class ETS_Core
     ''' smooth the profile: the Z of each vertex is taken as the mean of the vertices up to
     ''' linearInterval places before and after it (for all Z fields and SLOPE), and the slope
     ''' between two neighbouring vertices is measured from angularInterval vertices before the first
-    ''' to angularInterval vertices after the second (for SLOPE_MAX). Vertices without Z (NaN) are
-    ''' left out of the profile; a value that cannot be had for lack of Z is noData. Returns the
-    ''' class written, or Nothing with msg set.
+    ''' to angularInterval vertices after the second (for SLOPE_MAX). Vertices without Z (NaN, or
+    ''' below -1E+38, the no-data range of shapefiles) are left out of the profile; a value that
+    ''' cannot be had for lack of Z is noData. Returns the class written, or Nothing with msg set.
     ''' </summary>
     Public Function PolylineZCharacteristics(ByVal inFc As IFeatureClass, ByVal newClass As Boolean, ByVal outFc As String, _
                                              ByVal linearInterval As Long, ByVal angularInterval As Long, ByVal noData As Double, _
@@ -87,7 +87,7 @@ Partial Public Class ETS_Core
             For i As Integer = 0 To pPts.PointCount - 1
                 Dim p As IPoint = pPts.Point(i)
                 If i > 0 Then length += Math.Sqrt((p.X - pPts.Point(i - 1).X) ^ 2 + (p.Y - pPts.Point(i - 1).Y) ^ 2)
-                lastHasZ = Not Double.IsNaN(p.Z)
+                lastHasZ = Not (Double.IsNaN(p.Z) OrElse p.Z < -1.0E+38)
                 If bFirst Then firstHasZ = lastHasZ
                 bFirst = False
                 If lastHasZ Then
