@@ -38,6 +38,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             Return Directory.GetFiles(PathName, "*.shp").Select(Function(f) IO.Path.GetFileNameWithoutExtension(f))
         End Function
         Protected Overrides Sub DeleteDataset(ByVal name As String)
+            ShapefileFeatureClass.WritePending(ShpBase(name), False)
             For Each ext In Parts
                 If File.Exists(ShpBase(name) & ext) Then File.Delete(ShpBase(name) & ext)
             Next
@@ -47,6 +48,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         End Function
 
         Public Function OpenFeatureClass(ByVal Name As String) As IFeatureClass Implements IFeatureWorkspace.OpenFeatureClass
+            ShapefileFeatureClass.WritePending(ShpBase(Name), True)
             If Not File.Exists(ShpBase(Name) & ".shp") Then Throw New COMException("Feature class not found: " & Name)
             Return New ShapefileFeatureClass(Me, ShpBase(Name))
         End Function
@@ -90,22 +92,25 @@ Namespace ESRI.ArcGIS.DataSourcesFile
 
     Friend Class ShapefileCursor
         Implements IFeatureCursor
-        Private ReadOnly m_fc As ShapefileFeatureClass, m_rows As List(Of ShapefileFeature)
+        Private ReadOnly m_fc As ShapefileFeatureClass, m_rows As List(Of ShapefileFeature), m_buffered As Boolean
         Private m_pos As Integer
-        Public Sub New(ByVal fc As ShapefileFeatureClass, ByVal rows As IEnumerable(Of ShapefileFeature))
-            m_fc = fc : m_rows = rows.ToList()
+        Public Sub New(ByVal fc As ShapefileFeatureClass, ByVal rows As IEnumerable(Of ShapefileFeature), Optional ByVal buffered As Boolean = False)
+            m_fc = fc : m_rows = rows.ToList() : m_buffered = buffered
         End Sub
         Public Function NextFeature() As IFeature Implements IFeatureCursor.NextFeature
             If m_pos >= m_rows.Count Then Return Nothing
             m_pos += 1
             Return m_rows(m_pos - 1)
         End Function
-        ''' <summary>Adds a copy of the buffer as a new record and writes the shapefile.</summary>
+        ''' <summary>
+        ''' Adds a copy of the buffer as a new record and writes the shapefile; a buffering cursor
+        ''' writes it on Flush (or when the class is opened or deleted again, or at exit).
+        ''' </summary>
         Public Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object Implements IFeatureCursor.InsertFeature
             Dim b = DirectCast(buffer, ShapefileFeature)
             Dim row As New ShapefileFeature With {.m_oid = m_fc.Rows.Count, .m_shape = b.m_shape, .Values = CType(b.Values.Clone(), Object())}
             m_fc.Rows.Add(row)
-            m_fc.Save()
+            If m_buffered Then m_fc.MarkPending() Else m_fc.Save()
             Return row.m_oid
         End Function
         ''' <summary>Writes the shapefile with the record's new values (records are read live).</summary>
@@ -208,8 +213,34 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             End Select
         End Function
 
+        ''' <summary>Classes with buffered records not written yet; they are written at exit at the latest.</summary>
+        Private Shared ReadOnly Pending As New List(Of ShapefileFeatureClass)
+
+        Shared Sub New()
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() WritePending(Nothing, True)
+        End Sub
+
+        Friend Sub MarkPending()
+            SyncLock Pending
+                If Not Pending.Contains(Me) Then Pending.Add(Me)
+            End SyncLock
+        End Sub
+
+        ''' <summary>Writes (or, before a delete, drops) the pending records of the class at base (all for Nothing).</summary>
+        Friend Shared Sub WritePending(ByVal base As String, ByVal write As Boolean)
+            Dim due As List(Of ShapefileFeatureClass)
+            SyncLock Pending
+                due = Pending.Where(Function(fc) base Is Nothing OrElse String.Equals(fc.m_base, base, StringComparison.OrdinalIgnoreCase)).ToList()
+                Pending.RemoveAll(Function(fc) due.Contains(fc))
+            End SyncLock
+            If write Then due.ForEach(Sub(fc) fc.Save())
+        End Sub
+
         ''' <summary>Writes the records to the .shp, .shx and .dbf and the reference to the .prj.</summary>
         Friend Sub Save()
+            SyncLock Pending
+                Pending.Remove(Me)
+            End SyncLock
             Dim gd = m_fields.Field(1).GeometryDef
             Dim dbf = Enumerable.Range(2, m_fields.FieldCount - 2).Select(Function(i) DbfFieldOf(m_fields.Field(i))).ToArray()
             Dim opts As New Shapefiles.Writers.ShapefileWriterOptions(NtsGeometry.ShapeTypeOf(gd), dbf)
@@ -280,7 +311,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             Return New ShapefileCursor(Me, Rows.Where(Function(r) Matches(r, filter)))
         End Function
         Public Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor Implements IFeatureClass.Insert
-            Return New ShapefileCursor(Me, New ShapefileFeature() {})
+            Return New ShapefileCursor(Me, New ShapefileFeature() {}, useBuffering)
         End Function
         Public Function Update(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Update
             Return Search(filter, Recycling)
