@@ -109,7 +109,7 @@ Friend Class MainForm
                 menus.Add(CType(bar, IMenuDef))
             End If
         Next
-        Dim others As New ToolStrip With {.Text = "Other commands"}
+        Dim others As New ToolStrip With {.Text = "Other commands", .LayoutStyle = ToolStripLayoutStyle.Flow}
         others.Items.Add(New ToolStripLabel("Other commands:") With {.Font = New Font(others.Font, FontStyle.Bold)})
         Dim rest = ext.Commands.Select(AddressOf Extension.ProgIdOf).Where(Function(p) Not onToolbars.Contains(p)) _
                    .Select(Function(p) New ItemDef With {.ID = p}).ToList()
