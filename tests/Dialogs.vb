@@ -1,6 +1,10 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 
+' WinForms under Mono takes one thread at a time, and the tests share the host's application
+' (ETHelperFunctions.m_App) and the settings: test classes must not run at once.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs code that may show modal dialogs (message boxes, result boxes) and closes each one as it
 ''' appears, recording "title: text" for the test to check.

@@ -14,6 +14,15 @@ Namespace ESRI.ArcGIS.Display
         ReadOnly Property Color(ByVal Index As Integer) As IColor
     End Interface
 
+    ''' <summary>The window a view draws into; its transformation turns window pixels into map units.</summary>
+    Public Interface IScreenDisplay
+        ReadOnly Property DisplayTransformation() As IDisplayTransformation
+    End Interface
+
+    Public Interface IDisplayTransformation
+        Function ToMapPoint(ByVal X As Integer, ByVal Y As Integer) As Geometry.IPoint
+    End Interface
+
     Public Interface ISymbol
     End Interface
 
@@ -22,7 +31,29 @@ Namespace ESRI.ArcGIS.Display
         Property Color() As IColor
     End Interface
 
+    Public Enum esriSimpleFillStyle
+        esriSFSSolid = 0
+        esriSFSNull = 1
+    End Enum
+
+    Public Interface ILineSymbol
+        Inherits ISymbol
+        Property Width() As Double
+    End Interface
+
     Public Interface ISimpleFillSymbol
         Inherits IFillSymbol
+        Property Style() As esriSimpleFillStyle
+        Property Outline() As ILineSymbol
+    End Interface
+
+    Public Interface INewLineFeedback
+        WriteOnly Property Display() As IScreenDisplay
+        Sub Start(ByVal Point As Geometry.IPoint)
+        Sub MoveTo(ByVal Point As Geometry.IPoint)
+        Function [Stop]() As Geometry.IPolyline
+    End Interface
+
+    Public Interface IRubberBand
     End Interface
 End Namespace

@@ -191,6 +191,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IFeatureCursor
         Function NextFeature() As IFeature
         Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object
+        Sub UpdateFeature(ByVal [Object] As IFeature)
         Sub Flush()
     End Interface
 
@@ -204,7 +205,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property FeatureCount(ByVal QueryFilter As IQueryFilter) As Integer
         Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
         Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor
+        Function Update(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
         Function CreateFeatureBuffer() As IFeatureBuffer
+        Sub AddField(ByVal Field As IField)
     End Interface
 
     Public Interface ISelectionSet
@@ -253,5 +256,37 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface ITinWorkspace
         ReadOnly Property IsTin(ByVal Name As String) As Boolean
         Function OpenTin(ByVal Name As String) As ITin
+    End Interface
+
+    Public Enum esriGPMessageType
+        esriGPMessageTypeEmpty = 0
+        esriGPMessageTypeInformative = 4
+        esriGPMessageTypeWarning = 50
+        esriGPMessageTypeError = 100
+    End Enum
+
+    ''' <summary>A geoprocessing value (a parameter's content).</summary>
+    Public Interface IGPValue
+        Function IsEmpty() As Boolean
+        Function GetAsText() As String
+    End Interface
+
+    ''' <summary>The data type of a geoprocessing parameter.</summary>
+    Public Interface IGPDataType
+        ReadOnly Property Name() As String
+        ReadOnly Property DisplayName() As String
+    End Interface
+
+    Public Interface IGPMessage
+        ReadOnly Property Type() As esriGPMessageType
+        ReadOnly Property ErrorCode() As Integer
+        ReadOnly Property Description() As String
+        Function IsError() As Boolean
+    End Interface
+
+    Public Interface IGPMessages
+        ReadOnly Property Count() As Integer
+        Function GetMessage(ByVal index As Integer) As IGPMessage
+        Sub AddError(ByVal errorCode As Integer, ByVal description As String)
     End Interface
 End Namespace

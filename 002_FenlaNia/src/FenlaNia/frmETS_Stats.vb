@@ -85,8 +85,9 @@ Public Class frmETS_Stats
 
     '****************************************************************************************
     'When drop-down list selection changes, run routine to generate values in the data grid.
+    '(Mono raises no TextChanged for a drop-down list's selection, hence SelectedIndexChanged too.)
     '****************************************************************************************
-    Private Sub cmbSurface_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SurfaceCombo.TextChanged
+    Private Sub cmbSurface_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SurfaceCombo.TextChanged, SurfaceCombo.SelectedIndexChanged
         Try
             Dim labSurface As String = SurfaceCombo.Text
             ' Rows are cleared first so each selection replaces the table instead of appending to
@@ -129,8 +130,8 @@ Public Class frmETS_Stats
                     ' A height of -1000000000.0 marks a point without height, as the leg checks
                     ' below also treat it.
                     If prevPoint.Height = -1000000000.0 Then
-                        minHeight = -999999
-                        maxHeight = 999999
+                        minHeight = 999999
+                        maxHeight = -999999
                     Else
                         minHeight = prevPoint.Height
                         maxHeight = prevPoint.Height
@@ -180,10 +181,10 @@ Public Class frmETS_Stats
                             horizLen += dist
                         End If
 
-                        If currPoint.Height > minHeight Then
+                        If currPoint.Height < minHeight Then
                             minHeight = currPoint.Height
                         End If
-                        If currPoint.Height < maxHeight Then
+                        If currPoint.Height > maxHeight Then
                             maxHeight = currPoint.Height
                         End If
 
