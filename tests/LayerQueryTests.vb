@@ -14,7 +14,6 @@ Imports Helpers = FenlaNia.ETHelperFunctions
 ''' The layer queries, the output rules and adding output to the map, on a map of small data made
 ''' here: shapefiles with a projected or geographic .prj, an ASCII grid and a TIN folder.
 ''' </summary>
-<Collection("Map")>
 Public Class LayerQueryTests
     Friend Const Utm As String = "PROJCS[""WGS_1984_UTM_Zone_31N"",GEOGCS[""GCS_WGS_1984"",DATUM[""D_WGS_1984"",SPHEROID[""WGS_1984"",6378137.0,298.257223563]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""False_Easting"",500000.0],PARAMETER[""Central_Meridian"",3.0],PARAMETER[""Scale_Factor"",0.9996],UNIT[""Meter"",1.0]]"
     Friend Const Wgs As String = "GEOGCS[""GCS_WGS_1984"",DATUM[""D_WGS_1984"",SPHEROID[""WGS_1984"",6378137.0,298.257223563]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433]]"

@@ -16,7 +16,6 @@ Imports Helpers = FenlaNia.ETHelperFunctions
 ''' The TIN builders behind the licence gate, on spot heights and lines made here, and the two
 ''' wizards stopping at the gate.
 ''' </summary>
-<Collection("Map")>
 Public Class TinBuilderTests
     Private ReadOnly m_dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "tb" & Guid.NewGuid().ToString("N"))).FullName
     Private ReadOnly m_app As New MxApplication
