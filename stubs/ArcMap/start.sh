@@ -22,7 +22,7 @@ mkdir -p "$key"
 printf '<values>\n<value name="" type="string">&quot;%s&quot; &quot;%%1&quot;</value>\n</values>\n' "$browser" > "$key/values.xml"
 export MONO_IOMAP=all
 data="$root/stubs/ArcMap/data"
-files=("$data/dem.asc" "$data/dem2.asc" "$data/paths.shp" "$data/spot_heights.shp")
+files=("$data/dem.asc" "$data/dem2.asc" "$data/spot_tin" "$data/spot_ettin.shp" "$data/paths.shp" "$data/spot_heights.shp")
 [ $# -gt 0 ] && files=("$@")
 if [ -n "${DISPLAY:-}" ]; then
   exec mono "$exe" "${files[@]}"
