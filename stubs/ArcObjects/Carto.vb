@@ -75,9 +75,23 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property BasicGraphicsLayer() As IGraphicsLayer
     End Interface
 
+    Public Enum esriViewDrawPhase
+        esriViewNone = 0
+        esriViewBackground = 1
+        esriViewGeography = 2
+        esriViewGeoSelection = 4
+        esriViewGraphics = 8
+        esriViewGraphicSelection = 16
+        esriViewForeground = 32
+    End Enum
+
     Public Interface IActiveView
         Sub Refresh()
         ReadOnly Property ScreenDisplay() As Display.IScreenDisplay
+        ''' <summary>The visible extent (map units; page units for the page layout).</summary>
+        ReadOnly Property Extent() As IEnvelope
+        ''' <summary>Redraws a phase of the view (the stand-in redraws it all).</summary>
+        Sub PartialRefresh(ByVal phase As esriViewDrawPhase, ByVal data As Object, ByVal envelope As IEnvelope)
     End Interface
 
     Public Interface IElement
@@ -96,6 +110,41 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IGraphicsLayer
     End Interface
 
+    ''' <summary>An element holding other elements, drawn and moved as one.</summary>
+    Public Interface IGroupElement
+        Sub AddElement(ByVal Element As IElement)
+        ReadOnly Property ElementCount() As Integer
+        ReadOnly Property Element(ByVal Index As Integer) As IElement
+    End Interface
+
+    Public Interface ILineElement
+        Property Symbol() As Display.ILineSymbol
+    End Interface
+
+    Public Interface IFillShapeElement
+        Property Symbol() As Display.IFillSymbol
+    End Interface
+
+    Public Interface IMarkerElement
+        Property Symbol() As Display.IMarkerSymbol
+    End Interface
+
+    Public Interface ITextElement
+        Property Text() As String
+        Property Symbol() As Display.ITextSymbol
+    End Interface
+
+    Public Interface IFrameElement
+    End Interface
+
+    ''' <summary>The frame of a map on the page layout.</summary>
+    Public Interface IMapFrame
+        Inherits IFrameElement
+        ReadOnly Property Map() As IMap
+        ''' <summary>The scale the map is drawn at in its frame (1 : MapScale).</summary>
+        Property MapScale() As Double
+    End Interface
+
     ''' <summary>The graphics container's events (a graphics layer raises them).</summary>
     Public Interface IGraphicsContainerEvents_Event
         Event ElementDeleted(ByVal Element As IElement)
@@ -110,6 +159,8 @@ Namespace ESRI.ArcGIS.Carto
         Sub DeleteAllElements()
         Sub Reset()
         Function [Next]() As IElement
+        ''' <summary>The frame element showing the map (Nothing where the container has none).</summary>
+        Function FindFrame(ByVal frameObject As Object) As IFrameElement
     End Interface
 
     Public Interface IStandaloneTable
@@ -122,6 +173,13 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Interface IPageLayout
+        ReadOnly Property Page() As IPage
+    End Interface
+
+    ''' <summary>The printed page: its size in its units.</summary>
+    Public Interface IPage
+        Property Units() As esriUnits
+        Sub QuerySize(ByRef Width As Double, ByRef Height As Double)
     End Interface
 
     Public Interface IFeatureSelection

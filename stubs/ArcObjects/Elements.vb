@@ -1,6 +1,7 @@
 ' Stands in for the host's API (ArcObjects): graphic elements as plain holders of their geometry,
-' name and custom property; the map's graphics container raises ElementDeleted and ElementUpdated
-' as the host does, and the map and page layout have a screen display.
+' name, custom property and symbol (a copy, as the host keeps: changing the symbol afterwards does not
+' change the element); groups of elements; the map's graphics container raises ElementDeleted and
+' ElementUpdated as the host does, and the map and page layout have a screen display.
 Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Geometry
 
@@ -39,7 +40,98 @@ Namespace ESRI.ArcGIS.Carto
     ''' <summary>A point marker on the map or page.</summary>
     Public Class MarkerElement
         Inherits ElementBase
+        Implements IMarkerElement
+        Private m_symbol As IMarkerSymbol = New SimpleMarkerSymbol
+        Public Property Symbol() As IMarkerSymbol Implements IMarkerElement.Symbol
+            Get
+                Return m_symbol
+            End Get
+            Set(ByVal v As IMarkerSymbol)
+                m_symbol = SymbolCopy(v)
+            End Set
+        End Property
     End Class
+
+    ''' <summary>A polyline on the map or page.</summary>
+    Public Class LineElement
+        Inherits ElementBase
+        Implements ILineElement
+        Private m_symbol As ILineSymbol = New SimpleLineSymbol
+        Public Property Symbol() As ILineSymbol Implements ILineElement.Symbol
+            Get
+                Return m_symbol
+            End Get
+            Set(ByVal v As ILineSymbol)
+                m_symbol = SymbolCopy(v)
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>A filled polygon (or rectangle) on the map or page.</summary>
+    Public Class PolygonElement
+        Inherits ElementBase
+        Implements IFillShapeElement
+        Private m_symbol As IFillSymbol = New SimpleFillSymbol
+        Public Property Symbol() As IFillSymbol Implements IFillShapeElement.Symbol
+            Get
+                Return m_symbol
+            End Get
+            Set(ByVal v As IFillSymbol)
+                m_symbol = SymbolCopy(v)
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>A text at a point, placed by its symbol's alignment.</summary>
+    Public Class TextElement
+        Inherits ElementBase
+        Implements ITextElement
+        Private m_symbol As ITextSymbol = New TextSymbol, m_text As String = ""
+        Public Property Text() As String Implements ITextElement.Text
+            Get
+                Return m_text
+            End Get
+            Set(ByVal v As String)
+                m_text = v
+            End Set
+        End Property
+        Public Property Symbol() As ITextSymbol Implements ITextElement.Symbol
+            Get
+                Return m_symbol
+            End Get
+            Set(ByVal v As ITextSymbol)
+                m_symbol = SymbolCopy(v)
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>Elements kept together, in the order added (drawn first to last).</summary>
+    Public Class GroupElement
+        Inherits ElementBase
+        Implements IGroupElement
+        Public ReadOnly Elements As New List(Of IElement)
+        Public Sub AddElement(ByVal Element As IElement) Implements IGroupElement.AddElement
+            Elements.Add(Element)
+        End Sub
+        Public ReadOnly Property ElementCount() As Integer Implements IGroupElement.ElementCount
+            Get
+                Return Elements.Count
+            End Get
+        End Property
+        Public ReadOnly Property Element(ByVal Index As Integer) As IElement Implements IGroupElement.Element
+            Get
+                Return Elements(Index)
+            End Get
+        End Property
+    End Class
+
+    Friend Module ElementSymbols
+        ''' <summary>A copy of the symbol (symbols that cannot copy themselves are kept as given).</summary>
+        Friend Function SymbolCopy(Of T)(ByVal v As T) As T
+            Dim c = TryCast(v, esriSystem.IClone)
+            Return If(c Is Nothing, v, CType(c.Clone(), T))
+        End Function
+    End Module
 
     Partial Public Class GraphicsList
         Implements IGraphicsLayer, IGraphicsContainerEvents_Event

@@ -117,15 +117,21 @@ Namespace ESRI.ArcGIS.Geometry
                 m_ymax = v
             End Set
         End Property
-        Public ReadOnly Property Width() As Double Implements IEnvelope.Width
+        Public Property Width() As Double Implements IEnvelope.Width
             Get
                 Return If(IsEmpty, 0.0, m_xmax - m_xmin)
             End Get
+            Set(ByVal v As Double)
+                m_xmax = m_xmin + v
+            End Set
         End Property
-        Public ReadOnly Property Height() As Double Implements IEnvelope.Height
+        Public Property Height() As Double Implements IEnvelope.Height
             Get
                 Return If(IsEmpty, 0.0, m_ymax - m_ymin)
             End Get
+            Set(ByVal v As Double)
+                m_ymax = m_ymin + v
+            End Set
         End Property
         Public ReadOnly Property LowerLeft() As IPoint Implements IEnvelope.LowerLeft
             Get
@@ -371,6 +377,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Sub
     End Class
 
+    Public Class PolylineClass
+        Inherits Polyline
+    End Class
+
     Public Class Polyline
         Inherits PartsGeometry
         Implements IPolyline
@@ -386,7 +396,17 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Polygon
         Inherits PartsGeometry
-        Implements IPolygon
+        Implements IPolygon, ISegmentCollection
+        ''' <summary>One ring: lower left, upper left, upper right, lower right, lower left (clockwise).</summary>
+        Public Sub SetRectangle(ByVal inEnvelope As IEnvelope) Implements ISegmentCollection.SetRectangle
+            Parts.Clear()
+            Dim e = inEnvelope
+            For Each xy In {({e.XMin, e.YMin}), ({e.XMin, e.YMax}), ({e.XMax, e.YMax}), ({e.XMax, e.YMin}), ({e.XMin, e.YMin})}
+                Dim p As New Point
+                p.PutCoords(xy(0), xy(1))
+                AddPoint(p)
+            Next
+        End Sub
         Protected Overrides ReadOnly Property Kind() As esriGeometryType
             Get
                 Return esriGeometryType.esriGeometryPolygon

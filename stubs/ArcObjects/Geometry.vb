@@ -39,8 +39,9 @@ Namespace ESRI.ArcGIS.Geometry
         Property YMin() As Double
         Property XMax() As Double
         Property YMax() As Double
-        ReadOnly Property Width() As Double
-        ReadOnly Property Height() As Double
+        ''' <summary>Setting it moves XMax (Height: YMax).</summary>
+        Property Width() As Double
+        Property Height() As Double
         ReadOnly Property LowerLeft() As IPoint
         Sub PutCoords(ByVal XMin As Double, ByVal YMin As Double, ByVal XMax As Double, ByVal YMax As Double)
         Sub Intersect(ByVal inEnvelope As IEnvelope)
@@ -58,6 +59,15 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property GeometryCount() As Integer
         ReadOnly Property Geometry(ByVal i As Integer) As IGeometry
         Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
+    End Interface
+
+    Public Interface ISegmentCollection
+        ''' <summary>Makes the geometry the envelope's outline (a polygon: one closed ring).</summary>
+        Sub SetRectangle(ByVal inEnvelope As IEnvelope)
+    End Interface
+
+    ''' <summary>A transformation between coordinate spaces (a display's is one).</summary>
+    Public Interface ITransformation
     End Interface
 
     Public Enum esriSegmentExtension

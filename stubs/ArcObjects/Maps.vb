@@ -44,6 +44,9 @@ Namespace ESRI.ArcGIS.Carto
             m_pos += 1
             Return Elements(m_pos - 1)
         End Function
+        Public Overridable Function FindFrame(ByVal frameObject As Object) As IFrameElement Implements IGraphicsContainer.FindFrame
+            Return Nothing
+        End Function
     End Class
 
     Partial Public Class Map
@@ -100,6 +103,14 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub Refresh() Implements IActiveView.Refresh
             RaiseEvent Refreshed(Me, EventArgs.Empty)
         End Sub
+        Public Sub PartialRefresh(ByVal phase As esriViewDrawPhase, ByVal data As Object, ByVal envelope As IEnvelope) Implements IActiveView.PartialRefresh
+            Refresh()
+        End Sub
+        Public ReadOnly Property Extent() As IEnvelope Implements IActiveView.Extent
+            Get
+                Return Screen.Transformation.VisibleBounds()
+            End Get
+        End Property
         ''' <summary>The host's map window; the host keeps its transformation in step with the window.</summary>
         Public ReadOnly Property ScreenDisplay() As Display.IScreenDisplay Implements IActiveView.ScreenDisplay
             Get
@@ -119,11 +130,14 @@ Namespace ESRI.ArcGIS.Carto
         End Property
     End Class
 
-    ''' <summary>The page layout: a place for graphics; the stand-in host shows the data view.</summary>
+    ''' <summary>The page layout: its page, the map frames and graphics in page units (PageLayouts.vb).</summary>
     Partial Public Class PageLayout
         Inherits GraphicsList
         Implements IPageLayout, IActiveView
+        ''' <summary>Raised by Refresh, for the host to redraw the layout view.</summary>
+        Public Event Refreshed As EventHandler
         Public Sub Refresh() Implements IActiveView.Refresh
+            RaiseEvent Refreshed(Me, EventArgs.Empty)
         End Sub
         Public ReadOnly Property ScreenDisplay() As Display.IScreenDisplay Implements IActiveView.ScreenDisplay
             Get

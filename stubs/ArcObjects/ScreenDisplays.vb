@@ -13,6 +13,21 @@ Namespace ESRI.ArcGIS.Display
                 Return Transformation
             End Get
         End Property
+        ''' <summary>No device context: text symbols measure with GDI+ themselves.</summary>
+        Public ReadOnly Property hDC() As Integer Implements IScreenDisplay.hDC
+            Get
+                Return 0
+            End Get
+        End Property
+        Public ReadOnly Property ActiveCache() As Short Implements IScreenDisplay.ActiveCache
+            Get
+                Return 0
+            End Get
+        End Property
+        Public Sub StartDrawing(ByVal hDC As Integer, ByVal cacheID As Short) Implements IScreenDisplay.StartDrawing
+        End Sub
+        Public Sub FinishDrawing() Implements IScreenDisplay.FinishDrawing
+        End Sub
     End Class
 
     Public Class DisplayTransformation
@@ -35,6 +50,12 @@ Namespace ESRI.ArcGIS.Display
             Dim p As New Point
             p.PutCoords(m_cx + (X - m_w / 2) * m_scale, m_cy - (Y - m_h / 2) * m_scale)
             Return p
+        End Function
+        ''' <summary>The map extent the window shows.</summary>
+        Public Function VisibleBounds() As IEnvelope
+            Dim e As New Envelope
+            e.PutCoords(m_cx - m_w / 2 * m_scale, m_cy - m_h / 2 * m_scale, m_cx + m_w / 2 * m_scale, m_cy + m_h / 2 * m_scale)
+            Return e
         End Function
         ''' <summary>The window position (pixels, fractional) of a map position.</summary>
         Public Function FromMap(ByVal x As Double, ByVal y As Double) As System.Drawing.PointF

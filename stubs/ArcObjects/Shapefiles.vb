@@ -307,7 +307,9 @@ Namespace ESRI.ArcGIS.DataSourcesFile
                 Return Rows.Where(Function(r) Matches(r, QueryFilter)).Count()
             End Get
         End Property
+        ''' <summary>Buffered inserts not yet written are written first (a search reads the file's records).</summary>
         Public Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search
+            WritePending(m_base, True)
             Return New ShapefileCursor(Me, Rows.Where(Function(r) Matches(r, filter)))
         End Function
         Public Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor Implements IFeatureClass.Insert

@@ -7,8 +7,8 @@ Imports ESRI.ArcGIS.Geodatabase
 Namespace ESRI.ArcGIS.Display
 
     Public Class RgbColor
-        Implements IColor
-        Private m_rgb As Integer
+        Implements IColor, IRgbColor
+        Private m_rgb As Integer, m_transparency As Byte = 255
         Public Property RGB() As Integer Implements IColor.RGB
             Get
                 Return m_rgb
@@ -17,12 +17,59 @@ Namespace ESRI.ArcGIS.Display
                 m_rgb = v
             End Set
         End Property
+        Public Property Red() As Integer Implements IRgbColor.Red
+            Get
+                Return m_rgb And &HFF
+            End Get
+            Set(ByVal v As Integer)
+                m_rgb = (m_rgb And &HFFFF00) Or (v And &HFF)
+            End Set
+        End Property
+        Public Property Green() As Integer Implements IRgbColor.Green
+            Get
+                Return (m_rgb >> 8) And &HFF
+            End Get
+            Set(ByVal v As Integer)
+                m_rgb = (m_rgb And &HFF00FF) Or ((v And &HFF) << 8)
+            End Set
+        End Property
+        Public Property Blue() As Integer Implements IRgbColor.Blue
+            Get
+                Return (m_rgb >> 16) And &HFF
+            End Get
+            Set(ByVal v As Integer)
+                m_rgb = (m_rgb And &HFFFF) Or ((v And &HFF) << 16)
+            End Set
+        End Property
+        Public Property Transparency() As Byte Implements IRgbColor.Transparency
+            Get
+                Return m_transparency
+            End Get
+            Set(ByVal v As Byte)
+                m_transparency = v
+            End Set
+        End Property
+        ''' <summary>The colour for drawing (Transparency as alpha).</summary>
+        Public Shared Function ToColor(ByVal c As IColor) As System.Drawing.Color
+            If c Is Nothing Then Return System.Drawing.Color.Black
+            Dim a = If(TypeOf c Is IRgbColor, CInt(CType(c, IRgbColor).Transparency), 255)
+            Return System.Drawing.Color.FromArgb(a, c.RGB And &HFF, (c.RGB >> 8) And &HFF, (c.RGB >> 16) And &HFF)
+        End Function
     End Class
 
     ''' <summary>Colours from FromColor to ToColor in Size steps (straight RGB blend).</summary>
     Public Class AlgorithmicColorRamp
         Implements IAlgorithmicColorRamp
         Private m_size As Integer, m_from As IColor = New RgbColor, m_to As IColor = New RgbColor
+        Private m_algorithm As esriColorRampAlgorithm
+        Public Property Algorithm() As esriColorRampAlgorithm Implements IAlgorithmicColorRamp.Algorithm
+            Get
+                Return m_algorithm
+            End Get
+            Set(ByVal v As esriColorRampAlgorithm)
+                m_algorithm = v
+            End Set
+        End Property
         Public Property Size() As Integer Implements IAlgorithmicColorRamp.Size
             Get
                 Return m_size
@@ -60,7 +107,7 @@ Namespace ESRI.ArcGIS.Display
     End Class
 
     Public Class SimpleFillSymbol
-        Implements ISimpleFillSymbol
+        Implements ISimpleFillSymbol, IClone
         Private m_color As IColor = New RgbColor
         Private m_style As esriSimpleFillStyle, m_outline As ILineSymbol = New SimpleLineSymbol
         Public Property Color() As IColor Implements IFillSymbol.Color
@@ -79,7 +126,7 @@ Namespace ESRI.ArcGIS.Display
                 m_style = v
             End Set
         End Property
-        Public Property Outline() As ILineSymbol Implements ISimpleFillSymbol.Outline
+        Public Property Outline() As ILineSymbol Implements IFillSymbol.Outline
             Get
                 Return m_outline
             End Get
@@ -87,11 +134,14 @@ Namespace ESRI.ArcGIS.Display
                 m_outline = v
             End Set
         End Property
+        Public Function Clone() As IClone Implements IClone.Clone
+            Return CType(MemberwiseClone(), IClone)
+        End Function
     End Class
 
     Public Class SimpleLineSymbol
-        Implements ILineSymbol
-        Private m_width As Double = 1
+        Implements ISimpleLineSymbol, IClone
+        Private m_width As Double = 1, m_color As IColor = New RgbColor, m_style As esriSimpleLineStyle
         Public Property Width() As Double Implements ILineSymbol.Width
             Get
                 Return m_width
@@ -100,6 +150,25 @@ Namespace ESRI.ArcGIS.Display
                 m_width = v
             End Set
         End Property
+        Public Property Color() As IColor Implements ILineSymbol.Color
+            Get
+                Return m_color
+            End Get
+            Set(ByVal v As IColor)
+                m_color = v
+            End Set
+        End Property
+        Public Property Style() As esriSimpleLineStyle Implements ISimpleLineSymbol.Style
+            Get
+                Return m_style
+            End Get
+            Set(ByVal v As esriSimpleLineStyle)
+                m_style = v
+            End Set
+        End Property
+        Public Function Clone() As IClone Implements IClone.Clone
+            Return CType(MemberwiseClone(), IClone)
+        End Function
     End Class
 
     ''' <summary>Continue is True until Cancel is called.</summary>

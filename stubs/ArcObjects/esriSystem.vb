@@ -24,6 +24,26 @@ Namespace ESRI.ArcGIS.esriSystem
         End Sub
     End Class
 
+    Public Enum esriUnits
+        esriUnknownUnits = 0
+        esriInches = 1
+        esriPoints = 2
+        esriFeet = 3
+        esriYards = 4
+        esriMiles = 5
+        esriNauticalMiles = 6
+        esriMillimeters = 7
+        esriCentimeters = 8
+        esriMeters = 9
+        esriKilometers = 10
+        esriDecimalDegrees = 11
+        esriDecimeters = 12
+    End Enum
+
+    Public Interface IUnitConverter
+        Function ConvertUnits(ByVal dValue As Double, ByVal inUnits As esriUnits, ByVal outUnits As esriUnits) As Double
+    End Interface
+
     Public Interface IName
     End Interface
 

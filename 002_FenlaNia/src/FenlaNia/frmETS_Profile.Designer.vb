@@ -25,6 +25,8 @@ Partial Class frmETS_Profile
         Me.COMBOBOXObserverHeight = New System.Windows.Forms.ComboBox
         Me.ZoomAllButton = New System.Windows.Forms.Button
         Me.StatsButton = New System.Windows.Forms.Button
+        Me.MapButton = New System.Windows.Forms.Button
+        Me.LayoutButton = New System.Windows.Forms.Button
         Me.cControl = New FenlaNia.ETprofile.chartControl
         Me.ToolPanel.SuspendLayout()
         Me.SuspendLayout()
@@ -36,6 +38,8 @@ Partial Class frmETS_Profile
         Me.ToolPanel.Controls.Add(Me.COMBOBOXObserverHeight)
         Me.ToolPanel.Controls.Add(Me.ZoomAllButton)
         Me.ToolPanel.Controls.Add(Me.StatsButton)
+        Me.ToolPanel.Controls.Add(Me.MapButton)
+        Me.ToolPanel.Controls.Add(Me.LayoutButton)
         Me.ToolPanel.Dock = System.Windows.Forms.DockStyle.Top
         Me.ToolPanel.Height = 32
         Me.ToolPanel.Name = "ToolPanel"
@@ -64,6 +68,18 @@ Partial Class frmETS_Profile
         Me.StatsButton.Name = "StatsButton"
         Me.StatsButton.Text = "Statistics..."
         '
+        'MapButton
+        '
+        Me.MapButton.AutoSize = True
+        Me.MapButton.Name = "MapButton"
+        Me.MapButton.Text = "Profile on Map..."
+        '
+        'LayoutButton
+        '
+        Me.LayoutButton.AutoSize = True
+        Me.LayoutButton.Name = "LayoutButton"
+        Me.LayoutButton.Text = "Profile on Layout..."
+        '
         'cControl
         '
         Me.cControl.Dock = System.Windows.Forms.DockStyle.Fill
@@ -89,6 +105,8 @@ Partial Class frmETS_Profile
     Friend WithEvents COMBOBOXObserverHeight As System.Windows.Forms.ComboBox
     Friend WithEvents ZoomAllButton As System.Windows.Forms.Button
     Friend WithEvents StatsButton As System.Windows.Forms.Button
+    Friend WithEvents MapButton As System.Windows.Forms.Button
+    Friend WithEvents LayoutButton As System.Windows.Forms.Button
     Friend WithEvents cControl As FenlaNia.ETprofile.chartControl
 End Class
 End Namespace

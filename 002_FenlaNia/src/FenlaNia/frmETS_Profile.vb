@@ -6,8 +6,8 @@ Namespace FenlaNia
 ''' <summary>
 ''' The profile window: the chart (cControl) of a surface profile sampled by
 ''' ProfileGeometry.ET_DrawProfile and, in the 3D display type, the sight-line zones seen from the
-''' profile's first point at the observer height chosen here. It opens the statistics dialog; the
-''' map and layout dialogs (frmETS_ProfileOnView, frmETS_ProfileOnLayout) are opened from here too.
+''' profile's first point at the observer height chosen here. It opens the statistics dialog and
+''' the map and layout dialogs (frmETS_ProfileOnView, frmETS_ProfileOnLayout).
 ''' </summary>
 Public Class frmETS_Profile
 
@@ -78,6 +78,23 @@ Public Class frmETS_Profile
             If TypeOf obj Is Profile Then frm.SurfaceCombo.Items.Add(CType(obj, Profile).Name)
         Next
         If frm.SurfaceCombo.Items.Count > 0 Then frm.SurfaceCombo.SelectedIndex = 0
+        frm.ShowDialog(Me)
+    End Sub
+
+    ''' <summary>The map dialog: a chosen profile drawn along the window's line on the map.</summary>
+    Private Sub MapButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MapButton.Click
+        Dim frm As New frmETS_ProfileOnView(Me)
+        frm.pPolyline = ProfileLine
+        For Each obj As Object In cControl.ColProfiles
+            If TypeOf obj Is Profile Then frm.cmbSurface.Items.Add(CType(obj, Profile).Name)
+        Next
+        If frm.cmbSurface.Items.Count > 0 Then frm.cmbSurface.SelectedIndex = 0
+        frm.ShowDialog(Me)
+    End Sub
+
+    ''' <summary>The layout dialog: the chart drawn on the page layout.</summary>
+    Private Sub LayoutButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles LayoutButton.Click
+        Dim frm As New frmETS_ProfileOnLayout(Me)
         frm.ShowDialog(Me)
     End Sub
 End Class

@@ -40,7 +40,7 @@ Public Class frmETS_ProfileOnLayout
     Dim tCoef As Double
     Dim pUnitOfMeasure As Integer
     ''' <summary>
-    ''' sCoef is set by getDataframeScale: meters per map unit times meters per page unit.
+    ''' sCoef is set by getDataframeScale: map units per meter times meters per page unit.
     ''' </summary>
     Dim sCoef As Double
     ''' <summary>
@@ -154,7 +154,7 @@ Public Class frmETS_ProfileOnLayout
             KeyAscii = eventArgs.KeyChar
             ' The result of ValidateNumericKey becomes Handled, so True drops the keystroke. Text
             ' pasted into the box never passes through this handler.
-            eventArgs.Handled = GeoHelpers.ValidateNumericKey(txtBox, KeyAscii, False)
+            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, KeyAscii, False)
         Catch ex As Exception
 
         End Try
@@ -177,7 +177,7 @@ Public Class frmETS_ProfileOnLayout
 
             txtBox = CType(eventSender, System.Windows.Forms.TextBox)
             KeyAscii = eventArgs.KeyChar
-            eventArgs.Handled = GeoHelpers.ValidateNumericKey(txtBox, KeyAscii, False)
+            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, KeyAscii, False)
         Catch ex As Exception
 
         End Try
@@ -1569,7 +1569,7 @@ Public Class frmETS_ProfileOnLayout
         Dim pPPline As IPointCollection
 
         Try
-            If pProf.Type = "Point" Then
+            If pProf.Type = "Puntos" Then
                 Dim labelBack As Boolean
                 Dim labelWidth As Double
                 Dim labelPos As Integer
@@ -1655,7 +1655,7 @@ Public Class frmETS_ProfileOnLayout
                     Call GraphicsHelper.ETS_DrawPoint1(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                 Next
 
-            ElseIf pProf.Type = "Polyline" Then
+            ElseIf pProf.Type = "Línea" Then
                 Dim hPosition As Integer
                 Dim vPosition As Integer
                 Dim labelBack As Boolean
@@ -1812,7 +1812,7 @@ Public Class frmETS_ProfileOnLayout
         Dim pY As Double
 
         Try
-            If pProf.Type = "Point" Then
+            If pProf.Type = "Puntos" Then
                 Dim pMarker As IMarkerSymbol
                 Dim pText As ITextSymbol
                 Dim pLCBack As IFillSymbol
@@ -1831,6 +1831,9 @@ Public Class frmETS_ProfileOnLayout
                 labelBack = pD.symbol.labelBackDisplay
                 labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 For Each pPnt As ETprofile.sPoint In pProf.pointList
+                    ' Each feature starts from the layer's symbol and size; a matching definition replaces them.
+                    pMarker = createLineSymbol(pD.symbol)
+                    pointSize = pD.symbol.Size
                     cX = pPnt.Station / tCoef
 
                     If pPnt.pHeight = -1000000000.0# Then
@@ -1845,7 +1848,7 @@ Public Class frmETS_ProfileOnLayout
                     If pPnt.pCategory <> "" Then
                         sCategory = pPnt.pCategory
                         ' The "Dscr3" category only changes the label to a resource string and
-                        ' keeps the current symbol and size.
+                        ' keeps the layer's symbol and size.
                         If sCategory = "Dscr3" Then
                             sLabel = ResourceStrings.GetString(81320)
                         Else
@@ -1909,7 +1912,7 @@ Public Class frmETS_ProfileOnLayout
                     End If
                 Next
 
-            ElseIf pProf.Type = ResourceStrings.GetString(49695) Then
+            ElseIf pProf.Type = ResourceStrings.GetString(49695) OrElse pProf.Type = "Línea" Then
                 'each feature is drawn as a vertical line between its top and bottom heights
                 Dim pLine As ILineSymbol
                 Dim pText As ITextSymbol
@@ -1928,6 +1931,9 @@ Public Class frmETS_ProfileOnLayout
                 ' Features are handled from last to first.
                 For i = pProf.pointList.Count - 1 To 0 Step -1
                     Dim pPnt As ETprofile.sPoint = pProf.pointList(i)
+                    pLine = createChartLine(pD.line)
+                    labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                    lineSize = pD.line.width
                     ' Features of the category given by resource 59356 are skipped.
                     If pPnt.pCategory <> ResourceStrings.GetString(59356) Then
                         Dim cX As Double = pPnt.Station / tCoef
@@ -1969,8 +1975,8 @@ Public Class frmETS_ProfileOnLayout
                                             sLabel = " " & pDef.pLabel & " "
                                         End If
                                         pLine = createWindowLine(pDef)
-                                        ' labelWidth takes the size of the definition and keeps it
-                                        ' for later features.
+                                        ' labelWidth takes the size of the definition for this
+                                        ' feature.
                                         labelWidth = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
                                         lineSize = pDef.pSize
                                         Exit For
@@ -2024,7 +2030,7 @@ Public Class frmETS_ProfileOnLayout
                     End If
                 Next
 
-            ElseIf pProf.Type = ResourceStrings.GetString(49704) Then
+            ElseIf pProf.Type = ResourceStrings.GetString(49704) OrElse pProf.Type = "Barras" Then
                 'each feature is drawn as a bar between its top and bottom heights
                 Dim psFill As IFillSymbol
                 Dim pText As ITextSymbol
@@ -2042,6 +2048,8 @@ Public Class frmETS_ProfileOnLayout
                 labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 For i = pProf.pointList.Count - 1 To 0 Step -1
                     Dim pPnt As ETprofile.sPoint = pProf.pointList(i)
+                    psFill = createChartFill(pD.fill)
+                    fillSize = pD.symbol.Size
                     If pPnt.pCategory <> ResourceStrings.GetString(59356) Then
                         Dim cX As Double = pPnt.Station / tCoef
                         Dim cTop As Double
@@ -2339,14 +2347,14 @@ Public Class frmETS_ProfileOnLayout
             ' is logged, the function returns 0 and dCoef keeps the value it had.
             pPCoordSys = pSpatialReference
             pLinear = pPCoordSys.CoordinateUnit
-            dUnitsPerMeter = pLinear.MetersPerUnit
+            dUnitsPerMeter = 1 / pLinear.MetersPerUnit
 
             ' This converts one page unit into meters, so dPageUnitsPerData holds meters per page
             ' unit, for example 0.0254 for inches or 0.01 for centimeters.
             dPageUnitsPerData = uCon.ConvertUnits(1, pUnitOfMeasure, esriUnits.esriMeters)
 
             dMapScale = pMapFrame.MapScale
-            ' dCoef is the meters per map unit times the meters per page unit. With a map in
+            ' dCoef is the map units per meter times the meters per page unit. With a map in
             ' meters and a page in inches that is 1 × 0.0254. At an output scale of 10000,
             ' getLayoutProperties then gets tCoef = 254, and a station of 1000 m lands 1000 / 254
             ' ≈ 3.94 inches from the left edge of the frame.

@@ -64,7 +64,7 @@ Public Class frmETS_ProfileOnView
         End Try
     End Sub
 
-    Private Sub cmbSurface_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbSurface.TextChanged
+    Private Sub cmbSurface_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbSurface.TextChanged, cmbSurface.SelectedIndexChanged
         Try
             Me.checkInputs()
         Catch ex As Exception
@@ -80,7 +80,7 @@ Public Class frmETS_ProfileOnView
             Dim keyChar As Char
             Dim txt As TextBox = CType(sender, TextBox)
             keyChar = e.KeyChar
-            e.Handled = GeoHelpers.ET_CheckNumericKey(txt, keyChar, False)
+            e.Handled = GeoHelpers.ET_CheckDouble(txt, keyChar, False)
         Catch ex As Exception
 
         End Try
@@ -99,7 +99,7 @@ Public Class frmETS_ProfileOnView
             Dim keyChar As Char
             Dim txt As TextBox = CType(sender, TextBox)
             keyChar = e.KeyChar
-            e.Handled = GeoHelpers.ET_CheckNumericKey(txt, keyChar, False)
+            e.Handled = GeoHelpers.ET_CheckDouble(txt, keyChar, False)
         Catch ex As Exception
 
         End Try

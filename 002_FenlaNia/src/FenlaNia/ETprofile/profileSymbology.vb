@@ -182,6 +182,7 @@ Namespace FenlaNia.ETprofile
                 For i = pointList.Count - 1 To 0 Step -1
                     Dim record As New sPoint
                     record = pointList.Item(i)
+                    rectSize = 10
                     ' The shared fill and line are overridden per category below; these copies
                     ' restore them at the end of each pass.
                     Dim bckColor As Color = _fill.pColor
