@@ -1,7 +1,7 @@
 ' A plain stand-in for the host program (ArcMap): the main window. It creates the application (with
 ' its document and focus map), loads the extension, builds its registered toolbars and menus, puts
 ' every other registered command and tool on the toolbar "Other commands", and shows a layer list,
-' the map and a status line. Exceptions from the extension are reported in the status line and on
+' the map (or, while the page layout is the active view, the layout; menu View) and a status line. Exceptions from the extension are reported in the status line and on
 ' standard error instead of ending the program.
 Imports System.IO
 Imports ESRI.ArcGIS.ArcMapUI
@@ -39,12 +39,29 @@ Friend Class MainForm
         Controls.Add(status)
         MainMenuStrip = m_menu
         AddHandler m_map.Refreshed, Sub() RefreshView()
+        AddHandler CType(Doc.PageLayout, PageLayout).Refreshed, Sub() RefreshView()
         AddHandler m_toc.ItemCheck, AddressOf TocItemCheck
         AddHandler m_panel.MouseDown, Sub(s, e) m_host.Mouse("down", e)
         AddHandler m_panel.MouseMove, AddressOf PanelMouseMove
         AddHandler m_panel.MouseUp, Sub(s, e) m_host.Mouse("up", e)
         AddHandler m_timer.Tick, Sub() m_host.UpdateStates()
+        AddHandler m_timer.Tick, Sub() If (m_panel.Layout Is Nothing) = (TypeOf Doc.ActiveView Is PageLayout) Then RefreshView()
     End Sub
+
+    Private ReadOnly Property Doc() As IMxDocument
+        Get
+            Return CType(App.Document, IMxDocument)
+        End Get
+    End Property
+
+    ''' <summary>Menu View: the data view (the focus map) or the layout view (the page layout).</summary>
+    Private Function ViewMenu() As ToolStripMenuItem
+        Dim mi As New ToolStripMenuItem("View")
+        mi.DropDownItems.Add("Data View", Nothing, Sub() Doc.ActiveView = CType(m_map, IActiveView))
+        mi.DropDownItems.Add("Layout View", Nothing, Sub() Doc.ActiveView = CType(Doc.PageLayout, IActiveView))
+        AddHandler mi.DropDownItemClicked, Sub() BeginInvoke(New Action(AddressOf RefreshView))
+        Return mi
+    End Function
 
     ''' <summary>A line in the status line and on standard error.</summary>
     Public Sub Report(ByVal text As String)
@@ -123,6 +140,7 @@ Friend Class MainForm
             m_menu.Items.Add(mi)
         Next
         m_menu.Items.Add(GeoprocessingMenu.Build(ext.Assembly, m_map, AddressOf Report))
+        m_menu.Items.Add(ViewMenu())
         Report("Extension loaded: " & ext.Commands.Count & " commands and tools, " & ext.Bars.Count & " command bars registered")
     End Sub
 
@@ -138,6 +156,7 @@ Friend Class MainForm
             If m_toc.GetItemChecked(i) <> m_map.LayerList(i).Visible Then m_toc.SetItemChecked(i, m_map.LayerList(i).Visible)
         Next
         m_filling = False
+        m_panel.Layout = TryCast(Doc.ActiveView, PageLayout)
         m_panel.UpdateTransformation()
         m_panel.Invalidate()
     End Sub

@@ -25,7 +25,7 @@ Partial Friend Class MapPanel
 
     Public ReadOnly Property Transformation() As DisplayTransformation
         Get
-            Return m_map.Screen.Transformation
+            Return If(Layout IsNot Nothing, Layout.Screen.Transformation, m_map.Screen.Transformation)
         End Get
     End Property
 
@@ -56,7 +56,7 @@ Partial Friend Class MapPanel
 
     ''' <summary>Fits the display transformation to the layers and the window.</summary>
     Public Sub UpdateTransformation()
-        Transformation.Fit(FullExtent(), ClientSize.Width, ClientSize.Height)
+        Transformation.Fit(If(Layout IsNot Nothing, LayoutExtent(), FullExtent()), ClientSize.Width, ClientSize.Height)
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
@@ -69,7 +69,8 @@ Partial Friend Class MapPanel
         UpdateTransformation()
         Dim g = e.Graphics
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-        For i = m_map.LayerList.Count - 1 To 0 Step -1
+        If Layout IsNot Nothing Then PaintPage(g)
+        For i = If(Layout IsNot Nothing, -1, m_map.LayerList.Count - 1) To 0 Step -1
             Dim l = m_map.LayerList(i)
             If Not l.Visible Then Continue For
             Try

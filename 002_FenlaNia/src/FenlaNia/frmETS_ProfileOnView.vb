@@ -212,10 +212,11 @@ Public Class frmETS_ProfileOnView
             Me.cmbVertStyle.Items.AddRange(styleStrings)
             Me.cmbDataStyle.Items.AddRange(styleStrings)
 
-            Me.cmbLineStyle.Text = Configuration2.Settings.GrLineStyle
-            Me.cmbCrossStyle.Text = Configuration2.Settings.GrCrossStyle
-            Me.cmbVertStyle.Text = Configuration2.Settings.GrVertStyle
-            Me.cmbDataStyle.Text = Configuration2.Settings.GrDataStyle
+            ' SelectedItem, not Text: under Mono a drop-down list's Text selects no item.
+            Me.cmbLineStyle.SelectedItem = Configuration2.Settings.GrLineStyle
+            Me.cmbCrossStyle.SelectedItem = Configuration2.Settings.GrCrossStyle
+            Me.cmbVertStyle.SelectedItem = Configuration2.Settings.GrVertStyle
+            Me.cmbDataStyle.SelectedItem = Configuration2.Settings.GrDataStyle
 
             Me.cmbLineWidth.Items.Clear()
             Me.cmbCrossWidth.Items.Clear()
@@ -231,10 +232,10 @@ Public Class frmETS_ProfileOnView
                 Me.cmbDataWidth.Items.Add(w.ToString())
             Next
 
-            Me.cmbLineWidth.Text = Configuration2.Settings.GrLineWidth
-            Me.cmbCrossWidth.Text = Configuration2.Settings.GrCrossWidth
-            Me.cmbVertWidth.Text = Configuration2.Settings.GrVertWidth
-            Me.cmbDataWidth.Text = Configuration2.Settings.GrDataWidth
+            Me.cmbLineWidth.SelectedItem = Configuration2.Settings.GrLineWidth
+            Me.cmbCrossWidth.SelectedItem = Configuration2.Settings.GrCrossWidth
+            Me.cmbVertWidth.SelectedItem = Configuration2.Settings.GrVertWidth
+            Me.cmbDataWidth.SelectedItem = Configuration2.Settings.GrDataWidth
 
             Me.cmdLineColor.BackColor = Configuration2.Settings.GrLineColor
             Me.cmdCrossColor.BackColor = Configuration2.Settings.GrCrossColor
