@@ -2,7 +2,8 @@
 ' layers plainly (points, lines and polygons of feature classes, an ASCII grid in grey shades, a TIN's
 ' triangles), then the map's graphic elements (MapPanel.Elements.vb), and keeps the map's display
 ' transformation fitted to the layers' extent and the window's size, so that tools turn window
-' pixels into map coordinates. It is no renderer: no symbols, no classes, no zoom.
+' pixels into map coordinates; while the page layout is the active view it shows the layout instead
+' (MapPanel.Layout.vb). It is no renderer: layers get no symbols, no classes; no zoom.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.DataSourcesRaster
 Imports ESRI.ArcGIS.Display
