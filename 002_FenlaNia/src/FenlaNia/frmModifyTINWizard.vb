@@ -4,7 +4,7 @@ Namespace FenlaNia
 ''' <summary>
 ''' Two-page wizard. Page one picks the surface to align, the target feature layer and the output
 ''' location. Page two picks the triangulation method or hillside angles and the Z field. Which
-''' controls apply depends on whether the source is a "TIN" or a "TIN Selection".
+''' controls apply depends on whether the source is a "TIN" or an ET TIN ("TIN ").
 ''' </summary>
 Public Class frmModifyTINWizard
 
@@ -217,7 +217,7 @@ Public Class frmModifyTINWizard
                 LogWriter.ET_WriteLogEntry(GeoHelpers.ET_GetETSVersion("") & My.Resources.cdl_21623 & retStr, frmTitle, True)
                 LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
             End If
-        ElseIf sourceSurfaceLyrType = "TIN Selection" Then
+        ElseIf sourceSurfaceLyrType = "TIN " Then
             Dim baseFL As ESRI.ArcGIS.Carto.IFeatureLayer
             Dim baseFC As ESRI.ArcGIS.Geodatabase.IFeatureClass
             Dim newExtent As ESRI.ArcGIS.Geometry.IEnvelope
@@ -290,8 +290,8 @@ Public Class frmModifyTINWizard
     End Sub
 
     ''' <summary>
-    ''' Choosing a source reveals the target and output controls and rearranges page two. For a "TIN
-    ''' Selection" the Z field moves up into the slot of the hidden triangulation combo, and the
+    ''' Choosing a source reveals the target and output controls and rearranges page two. For an ET
+    ''' TIN ("TIN ") the Z field moves up into the slot of the hidden triangulation combo, and the
     ''' hillside group appears below it.
     ''' </summary>
     Private Sub LayerComboBox_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LayerComboBox.SelectedIndexChanged
@@ -313,7 +313,7 @@ Public Class frmModifyTINWizard
             Me.ZFieldLabel.Visible = True
             Me.ZFieldComboBox.Visible = True
             Me.HillGroup.Visible = False
-        ElseIf sourceSurfaceLyrType = "TIN Selection" Then
+        ElseIf sourceSurfaceLyrType = "TIN " Then
             Me.TriangulateLabel.Visible = False
             Me.cmbTriangulate.Visible = False
             Me.ZFieldLabel.Top = 25
@@ -339,7 +339,7 @@ Public Class frmModifyTINWizard
 
     ''' <summary>
     ''' The save picker depends on the source type: a TIN workspace for "TIN", a feature class for
-    ''' "TIN Selection". Cancelling clears the path, which disables Next.
+    ''' an ET TIN ("TIN "). Cancelling clears the path, which disables Next.
     ''' </summary>
     Private Sub cmdResultShape_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdResultShape.Click
         Dim sourceSurfaceLyr As String
@@ -351,7 +351,7 @@ Public Class frmModifyTINWizard
             Else
                 Me.txtResult.Text = String.Empty
             End If
-        ElseIf sourceSurfaceLyrType = "TIN Selection" Then
+        ElseIf sourceSurfaceLyrType = "TIN " Then
             If ETHelperFunctions.PickFeatureClassOutput(My.Resources.cdl_62157, m_FCdetails, Me) Then
                 Me.txtResult.Text = m_FCdetails.fullName
             Else
@@ -396,7 +396,7 @@ Public Class frmModifyTINWizard
     End Sub
     ''' <summary>
     ''' For "TIN", Finish needs a method, plus a Z field unless the method is cdl_70493. Any
-    ''' unrecognised method text keeps Finish off. For "TIN Selection", Finish needs a Z field and
+    ''' unrecognised method text keeps Finish off. For an ET TIN ("TIN "), Finish needs a Z field and
     ''' non-empty azimuth and altitude text.
     ''' </summary>
     Private Sub SetFinishVisibleForm()
@@ -426,7 +426,7 @@ Public Class frmModifyTINWizard
                 Exit Sub
             End If
 
-        ElseIf sourceSurfaceLyrType = "TIN Selection" Then
+        ElseIf sourceSurfaceLyrType = "TIN " Then
             If Me.ZFieldComboBox.SelectedIndex < 0 Then
                 SurfaceWizard.CurrentPage.FinishEnabled = False
                 Exit Sub

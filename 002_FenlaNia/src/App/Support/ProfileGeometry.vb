@@ -13,10 +13,10 @@ Namespace App.Support
 ''' STIN_ID and A or E fields). Heights are -1000000000 where the surface has no data.
 ''' </summary>
 Module ProfileGeometry
-    Private Const NO_DATA As Double = -1000000000.0
+    Friend Const NO_DATA As Double = -1000000000.0
 
     ''' <summary>A surface opened for sampling: a raster's cells, or triangles (x, y, z of three corners).</summary>
-    Private Class Surface
+    Friend Class Surface
         Public Kind As String
         Public Extent As IEnvelope
         Public Resolution As Double

@@ -57,48 +57,57 @@ Partial Module TinBuilder
                 Return Nothing
             End If
 
-            Dim pSR As ISpatialReference = CType(pFC, IGeoDataset).SpatialReference
-            Dim pGeomDef As IGeometryDefEdit = New GeometryDef
-            pGeomDef.GeometryType_2 = esriGeometryType.esriGeometryPolygon
-            pGeomDef.HasZ_2 = True
-            pGeomDef.SpatialReference_2 = pSR
-            Dim pFields As IFieldsEdit = New Fields
-            pFields.AddField(NewField("Shape", esriFieldType.esriFieldTypeGeometry, pGeomDef))
-            pFields.AddField(NewField("STIN_ID", esriFieldType.esriFieldTypeInteger, Nothing))
-            pFields.AddField(NewField("E", esriFieldType.esriFieldTypeDouble, Nothing))
-
-            Dim sPath As String = LocalPath(fcPath)
-            Dim pFactory As IWorkspaceFactory = CreateObject("esriDataSourcesFile.ShapefileWorkspaceFactory")
-            Dim pFWS As IFeatureWorkspace = pFactory.OpenFromFile(IO.Path.GetDirectoryName(sPath), 0)
-            Dim pNewFC As IFeatureClass = pFWS.CreateFeatureClass(IO.Path.GetFileNameWithoutExtension(sPath), pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
-            Dim iID As Integer = pNewFC.FindField("STIN_ID")
-            Dim iE As Integer = pNewFC.FindField("E")
-            Dim pCursor As IFeatureCursor = pNewFC.Insert(True)
-            Dim pBuffer As IFeatureBuffer = pNewFC.CreateFeatureBuffer
-            For i As Integer = 0 To tris.Count - 1
-                Dim v() As TaldeLia.clsVertex = tris(i)
-                ' Outer rings of shapefile polygons run clockwise.
-                If (v(1).x - v(0).x) * (v(2).y - v(0).y) - (v(1).y - v(0).y) * (v(2).x - v(0).x) > 0 Then v = {v(0), v(2), v(1)}
-                Dim pRing As IPointCollection = New Polygon
-                For Each k As Integer In {0, 1, 2, 0}
-                    Dim pPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
-                    pPoint.PutCoords(v(k).x, v(k).y)
-                    pPoint.Z = v(k).z
-                    pRing.AddPoint(pPoint)
-                Next
-                CType(pRing, IZAware).ZAware = True
-                CType(pRing, IGeometry).SpatialReference = pSR
-                pBuffer.Shape = pRing
-                pBuffer.Value(iID) = i + 1
-                pBuffer.Value(iE) = (CDbl(v(0).z) + v(1).z + v(2).z) / 3
-                pCursor.InsertFeature(pBuffer)
-            Next
-            pCursor.Flush()
-            Return pNewFC
+            Return WriteEtTin(tris, CType(pFC, IGeoDataset).SpatialReference, fcPath, Nothing)
         Catch ex As Exception
             err = ex.Message
             Return Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Writes the triangles as an ET TIN at fcPath (folder\name.shp): a PolygonZ per triangle with
+    ''' STIN_ID and E and, when shade is given, A (shade's value for the triangle).
+    ''' </summary>
+    Private Function WriteEtTin(ByVal tris As List(Of TaldeLia.clsVertex()), ByVal pSR As ISpatialReference, ByVal fcPath As String, ByVal shade As Func(Of TaldeLia.clsVertex(), Integer)) As IFeatureClass
+        Dim pGeomDef As IGeometryDefEdit = New GeometryDef
+        pGeomDef.GeometryType_2 = esriGeometryType.esriGeometryPolygon
+        pGeomDef.HasZ_2 = True
+        pGeomDef.SpatialReference_2 = pSR
+        Dim pFields As IFieldsEdit = New Fields
+        pFields.AddField(NewField("Shape", esriFieldType.esriFieldTypeGeometry, pGeomDef))
+        pFields.AddField(NewField("STIN_ID", esriFieldType.esriFieldTypeInteger, Nothing))
+        pFields.AddField(NewField("E", esriFieldType.esriFieldTypeDouble, Nothing))
+        If shade IsNot Nothing Then pFields.AddField(NewField("A", esriFieldType.esriFieldTypeInteger, Nothing))
+
+        Dim sPath As String = LocalPath(fcPath)
+        Dim pFactory As IWorkspaceFactory = CreateObject("esriDataSourcesFile.ShapefileWorkspaceFactory")
+        Dim pFWS As IFeatureWorkspace = pFactory.OpenFromFile(IO.Path.GetDirectoryName(sPath), 0)
+        Dim pNewFC As IFeatureClass = pFWS.CreateFeatureClass(IO.Path.GetFileNameWithoutExtension(sPath), pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
+        Dim iID As Integer = pNewFC.FindField("STIN_ID")
+        Dim iE As Integer = pNewFC.FindField("E")
+        Dim pCursor As IFeatureCursor = pNewFC.Insert(True)
+        Dim pBuffer As IFeatureBuffer = pNewFC.CreateFeatureBuffer
+        For i As Integer = 0 To tris.Count - 1
+            Dim v() As TaldeLia.clsVertex = tris(i)
+            ' Outer rings of shapefile polygons run clockwise.
+            If (v(1).x - v(0).x) * (v(2).y - v(0).y) - (v(1).y - v(0).y) * (v(2).x - v(0).x) > 0 Then v = {v(0), v(2), v(1)}
+            Dim pRing As IPointCollection = New Polygon
+            For Each k As Integer In {0, 1, 2, 0}
+                Dim pPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
+                pPoint.PutCoords(v(k).x, v(k).y)
+                pPoint.Z = v(k).z
+                pRing.AddPoint(pPoint)
+            Next
+            CType(pRing, IZAware).ZAware = True
+            CType(pRing, IGeometry).SpatialReference = pSR
+            pBuffer.Shape = pRing
+            pBuffer.Value(iID) = i + 1
+            pBuffer.Value(iE) = (CDbl(v(0).z) + v(1).z + v(2).z) / 3
+            If shade IsNot Nothing Then pBuffer.Value(pNewFC.FindField("A")) = shade(v)
+            pCursor.InsertFeature(pBuffer)
+        Next
+        pCursor.Flush()
+        Return pNewFC
     End Function
 
     ''' <summary>
@@ -123,9 +132,9 @@ Partial Module TinBuilder
     ''' The nodes (x, y, z) of the features: points, or the vertices of every part (of the first
     ''' part only with bFirstPart). Nodes without a height are skipped, and a node at the place
     ''' (pixelRes 0) or in the pixel of an earlier one is dropped. Nothing, with err set, when
-    ''' fewer than three remain.
+    ''' fewer than three remain. With bAll, nodes without a height are kept (z NaN), however few.
     ''' </summary>
-    Private Function ReadNodes(ByVal pFC As IFeatureClass, ByVal zField As String, ByVal bFirstPart As Boolean, ByVal pixelRes As Double, ByRef err As String) As List(Of Double())
+    Private Function ReadNodes(ByVal pFC As IFeatureClass, ByVal zField As String, ByVal bFirstPart As Boolean, ByVal pixelRes As Double, ByRef err As String, Optional ByVal bAll As Boolean = False) As List(Of Double())
         Dim iZ As Integer = -1
         If zField <> "" And zField <> ET_GetMapString(ETMapStrings.info_None) Then
             iZ = pFC.FindField(zField)
@@ -154,7 +163,7 @@ Partial Module TinBuilder
                 End If
                 For Each p As IPoint In pts
                     Dim z As Double = If(iZ < 0, p.Z, CDbl(zValue))
-                    If Not Double.IsNaN(z) Then all.Add(New Double() {p.X, p.Y, z})
+                    If bAll OrElse Not Double.IsNaN(z) Then all.Add(New Double() {p.X, p.Y, z})
                 Next
             End If
             pFeature = pCursor.NextFeature
@@ -169,7 +178,7 @@ Partial Module TinBuilder
             If pixelRes > 0 Then sKey = Math.Floor((n(0) - xMin) / pixelRes) & " " & Math.Floor((n(1) - yMin) / pixelRes)
             If seen.Add(sKey) Then nodes.Add(n)
         Next
-        If nodes.Count < 3 Then
+        If nodes.Count < 3 And Not bAll Then
             err = "A TIN needs at least three nodes with a height; the layer gives " & nodes.Count & "."
             Return Nothing
         End If
