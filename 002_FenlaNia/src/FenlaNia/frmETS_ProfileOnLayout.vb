@@ -1912,7 +1912,7 @@ Public Class frmETS_ProfileOnLayout
                     End If
                 Next
 
-            ElseIf pProf.Type = ResourceStrings.GetString(49695) OrElse pProf.Type = "Línea" Then
+            ElseIf pProf.Type = ResourceStrings.GetString(49695) Then
                 'each feature is drawn as a vertical line between its top and bottom heights
                 Dim pLine As ILineSymbol
                 Dim pText As ITextSymbol
@@ -2030,7 +2030,7 @@ Public Class frmETS_ProfileOnLayout
                     End If
                 Next
 
-            ElseIf pProf.Type = ResourceStrings.GetString(49704) OrElse pProf.Type = "Barras" Then
+            ElseIf pProf.Type = ResourceStrings.GetString(49704) Then
                 'each feature is drawn as a bar between its top and bottom heights
                 Dim psFill As IFillSymbol
                 Dim pText As ITextSymbol
