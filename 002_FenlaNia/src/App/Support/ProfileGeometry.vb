@@ -67,12 +67,7 @@ Module ProfileGeometry
             Case "TIN"
                 Dim pDS As IDataset = CType(LayerQueries.ET_GetTinLayer(sLayer).Dataset, IDataset)
                 Dim pTin As New TaldeLia.clsTin(IO.Path.Combine(pDS.Workspace.PathName, pDS.Name))
-                For Each tri As TaldeLia.clsTriangle In pTin.tList
-                    Dim v() As Integer = {tri.he.v2, tri.he.nextHE.v2, tri.he.nextHE.nextHE.v2}
-                    ' The first four vertices bound the TIN and hold no height.
-                    If Not tri.inDA OrElse v.Min <= 4 Then Continue For
-                    s.Triangles.Add(v.SelectMany(Function(k) New Double() {pTin.vList(k - 1).x, pTin.vList(k - 1).y, pTin.vList(k - 1).z}).ToArray)
-                Next
+                s.Triangles.AddRange(TinBuilder.DataTriangles(pTin).Select(Function(t) t.SelectMany(Function(v) New Double() {v.x, v.y, v.z}).ToArray()))
                 s.Extent = CType(pDS, IGeoDataset).Extent
             Case "TIN "
                 Dim pFC As IFeatureClass = LayerQueries.ET_getLayer(sLayer).FeatureClass

@@ -92,7 +92,7 @@ Partial Module TinBuilder
     End Function
 
     ''' <summary>The triangles of the data area, as their three corners (the bounding vertices left out).</summary>
-    Private Function DataTriangles(ByVal pTin As TaldeLia.clsTin) As IEnumerable(Of TaldeLia.clsVertex())
+    Friend Function DataTriangles(ByVal pTin As TaldeLia.clsTin) As IEnumerable(Of TaldeLia.clsVertex())
         Return pTin.tList.Where(Function(t) t.inDA).Select(Function(t) {t.he.v2, t.he.nextHE.v2, t.he.nextHE.nextHE.v2}) _
             .Where(Function(k) k.Min > 4) _
             .Select(Function(k) k.Select(Function(i) pTin.vList(i - 1)).ToArray())

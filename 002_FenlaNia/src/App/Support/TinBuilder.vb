@@ -47,11 +47,7 @@ Partial Module TinBuilder
             Dim pTin As TaldeLia.clsTin = BuildTin(nodes, err)
             If pTin Is Nothing Then Return Nothing
 
-            Dim tris As New List(Of TaldeLia.clsVertex())
-            For Each t As TaldeLia.clsTriangle In pTin.tList
-                Dim v() As TaldeLia.clsVertex = {pTin.vList(t.he.v2 - 1), pTin.vList(t.he.nextHE.v2 - 1), pTin.vList(t.he.nextHE.nextHE.v2 - 1)}
-                If t.inDA And Side(v(0), v(1)) <= edgeLength And Side(v(1), v(2)) <= edgeLength And Side(v(2), v(0)) <= edgeLength Then tris.Add(v)
-            Next
+            Dim tris As List(Of TaldeLia.clsVertex()) = DataTriangles(pTin).Where(Function(v) Side(v(0), v(1)) <= edgeLength And Side(v(1), v(2)) <= edgeLength And Side(v(2), v(0)) <= edgeLength).ToList()
             If tris.Count = 0 Then
                 err = "Every triangle has a side longer than the edge length (" & edgeLength & ")."
                 Return Nothing
