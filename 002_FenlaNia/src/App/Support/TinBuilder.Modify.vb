@@ -35,10 +35,7 @@ Partial Module TinBuilder
                 err = "No vertex of the layer has a height" & If(bSurfaceZ, " on the source surface.", ".")
                 Return Nothing
             End If
-            Dim nodes As List(Of Double()) = MergeNodes(added, pSource.vList.Skip(4).Select(Function(v) New Double() {v.x, v.y, v.z}))
-            Dim pTin As TaldeLia.clsTin = BuildTin(nodes, err)
-            If pTin Is Nothing Then Return Nothing
-            Return WriteTinFolder(pTin, targetFc, outFolder, err)
+            Return WriteTinFolder(MergeNodes(added, pSource.vList.Skip(4).Select(Function(v) New Double() {v.x, v.y, v.z})), targetFc, outFolder, err)
         Catch ex As Exception
             err = ex.Message
             Return Nothing

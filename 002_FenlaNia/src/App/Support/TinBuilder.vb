@@ -18,11 +18,7 @@ Partial Module TinBuilder
     ''' </summary>
     Public Function ET_CreateTIN(ByVal pFC As IFeatureClass, ByVal tinPath As String, ByVal zField As String, ByVal interp As String, ByRef err As String) As ITin
         Try
-            Dim nodes As List(Of Double()) = ReadNodes(pFC, zField, False, 0, err)
-            If nodes Is Nothing Then Return Nothing
-            Dim pTin As TaldeLia.clsTin = BuildTin(nodes, err)
-            If pTin Is Nothing Then Return Nothing
-            Return WriteTinFolder(pTin, pFC, tinPath, err)
+            Return WriteTinFolder(ReadNodes(pFC, zField, False, 0, err), pFC, tinPath, err)
         Catch ex As Exception
             err = ex.Message
             Return Nothing
@@ -113,11 +109,7 @@ Partial Module TinBuilder
     ''' </summary>
     Public Function hr(ByVal pFC As IFeatureClass, ByVal tinPath As String, ByRef err As String) As ITin
         Try
-            Dim nodes As List(Of Double()) = ReadNodes(pFC, "", True, 0, err)
-            If nodes Is Nothing Then Return Nothing
-            Dim pTin As TaldeLia.clsTin = BuildTin(nodes, err)
-            If pTin Is Nothing Then Return Nothing
-            Return WriteTinFolder(pTin, pFC, tinPath, err)
+            Return WriteTinFolder(ReadNodes(pFC, "", True, 0, err), pFC, tinPath, err)
         Catch ex As Exception
             err = ex.Message
             Return Nothing
@@ -206,10 +198,13 @@ Partial Module TinBuilder
     End Function
 
     ''' <summary>
-    ''' Writes the TIN folder, with the source's coordinate system (its .prj) as prj.adf, and opens
-    ''' it through the TIN workspace factory.
+    ''' Writes the TIN of the nodes (Nothing when ReadNodes failed) as a TIN folder, with the source's
+    ''' coordinate system (its .prj) as prj.adf, and opens it through the TIN workspace factory.
     ''' </summary>
-    Private Function WriteTinFolder(ByVal pTin As TaldeLia.clsTin, ByVal pFC As IFeatureClass, ByVal tinPath As String, ByRef err As String) As ITin
+    Private Function WriteTinFolder(ByVal nodes As List(Of Double()), ByVal pFC As IFeatureClass, ByVal tinPath As String, ByRef err As String) As ITin
+        If nodes Is Nothing Then Return Nothing
+        Dim pTin As TaldeLia.clsTin = BuildTin(nodes, err)
+        If pTin Is Nothing Then Return Nothing
         Dim sDir As String = LocalPath(tinPath)
         IO.Directory.CreateDirectory(sDir)
         If Not pTin.writeTin(sDir) Then
