@@ -12,8 +12,7 @@ Partial Module GeoHelpers
 
     ''' <summary>The Z characteristics wizard's licence check failed: tells the user and returns False.</summary>
     Public Function ET_ShowScriptHelp(ByVal sTitle As String) As Boolean
-        MsgBox(NotLicensedText, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, sTitle)
-        Return False
+        Return ET_CheckSettings(sTitle)
     End Function
 
     ''' <summary>The key filter of a real-number box: ET_CheckReal (True rejects the key); bFlag is not used.</summary>
