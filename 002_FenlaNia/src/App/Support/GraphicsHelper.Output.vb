@@ -71,20 +71,12 @@ Partial Module GraphicsHelper
     ''' the focus map (bInMap) or the page layout. Nothing happens when none is found.
     ''' </summary>
     Public Sub ETS_GroupGraphicsByName(ByVal sGroupName As String, ByVal sNames As List(Of String), ByVal bInMap As Boolean)
-        Dim pDoc As IMxDocument = ActiveDocument()
-        Dim pGC As IGraphicsContainer = If(bInMap, CType(pDoc.FocusMap, IGraphicsContainer), CType(pDoc.PageLayout, IGraphicsContainer))
-        Dim members As New List(Of IElement)
-        pGC.Reset()
-        Dim pElement As IElement = pGC.Next
-        Do Until pElement Is Nothing
-            Dim props As IElementProperties = TryCast(pElement, IElementProperties)
-            If props IsNot Nothing AndAlso sNames.Contains(props.Name) Then members.Add(pElement)
-            pElement = pGC.Next
-        Loop
+        Dim pGC As IGraphicsContainer = Nothing
+        Dim members As List(Of IElement) = TopElements(bInMap, Function(p) sNames.Contains(p.Name), pGC)
         If members.Count = 0 Then Exit Sub
         Dim pGroup As IGroupElement = New GroupElement
         CType(pGroup, IElementProperties).Name = sGroupName
-        For Each pElement In members
+        For Each pElement As IElement In members
             pGC.DeleteElement(pElement)
             pGroup.AddElement(pElement)
         Next

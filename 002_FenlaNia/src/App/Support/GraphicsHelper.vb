@@ -28,21 +28,27 @@ Partial Module GraphicsHelper
     ''' (bInMap) or from the page layout. The callers all pass False as the last argument.
     ''' </summary>
     Public Sub ETS_DeleteGraphicElements(ByVal sTag As String, ByVal bInMap As Boolean, ByVal bLast As Boolean)
+        Dim pGC As IGraphicsContainer = Nothing
+        For Each pElement As IElement In TopElements(bInMap, Function(p) p.Name = sTag OrElse (p.CustomProperty IsNot Nothing AndAlso p.CustomProperty.ToString = sTag), pGC)
+            pGC.DeleteElement(pElement)
+        Next
+        CType(pGC, IActiveView).Refresh()
+    End Sub
+
+    ''' <summary>The top-level elements of the focus map (bInMap) or the page layout that match; pGC is that container.</summary>
+    Private Function TopElements(ByVal bInMap As Boolean, ByVal match As Func(Of IElementProperties, Boolean), ByRef pGC As IGraphicsContainer) As List(Of IElement)
         Dim pDoc As IMxDocument = ActiveDocument()
-        Dim pGC As IGraphicsContainer = If(bInMap, CType(pDoc.FocusMap, IGraphicsContainer), CType(pDoc.PageLayout, IGraphicsContainer))
+        pGC = If(bInMap, CType(pDoc.FocusMap, IGraphicsContainer), CType(pDoc.PageLayout, IGraphicsContainer))
         Dim found As New List(Of IElement)
         pGC.Reset()
         Dim pElement As IElement = pGC.Next
         Do Until pElement Is Nothing
             Dim props As IElementProperties = TryCast(pElement, IElementProperties)
-            If props IsNot Nothing AndAlso (props.Name = sTag OrElse (props.CustomProperty IsNot Nothing AndAlso props.CustomProperty.ToString = sTag)) Then found.Add(pElement)
+            If props IsNot Nothing AndAlso match(props) Then found.Add(pElement)
             pElement = pGC.Next
         Loop
-        For Each pElement In found
-            pGC.DeleteElement(pElement)
-        Next
-        CType(pGC, IActiveView).Refresh()
-    End Sub
+        Return found
+    End Function
 
     ''' <summary>
     ''' Shows a chart station on the map: a marker tagged sTag where the station lies along the
