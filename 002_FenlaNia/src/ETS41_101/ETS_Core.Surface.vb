@@ -35,9 +35,10 @@ Partial Public Class ETS_Core
         Return WriteFacets(ClassFacets(etTinFc), CType(etTinFc, IGeoDataset).SpatialReference, outFc, AddressOf AspectClass)
     End Function
 
-    ''' <summary>The triangles inside the TIN's data area, as rings of three points.</summary>
+    ''' <summary>The triangles inside the TIN's data area, as rings of three points; the TIN's folder is read through clsTin.</summary>
     Private Shared Function TinFacets(ByVal pTin As ITin) As IEnumerable(Of List(Of IPoint))
-        Dim tin As TaldeLia.clsTin = CType(pTin, Tin).TinData
+        Dim pDS As IDataset = CType(pTin, IDataset)
+        Dim tin As New TaldeLia.clsTin(IO.Path.Combine(pDS.Workspace.PathName, pDS.Name))
         Dim facets As New List(Of List(Of IPoint))
         For Each tri As TaldeLia.clsTriangle In tin.tList
             If tri.inDA Then
