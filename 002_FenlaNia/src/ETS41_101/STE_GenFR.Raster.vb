@@ -6,8 +6,8 @@ Partial Public Class STE_GenFR
 
     ''' <summary>
     ''' The finishing step of a raster output once its cells are written: statistics of every band.
-    ''' Pyramids only serve the host's display and are not built here. False when the dataset has
-    ''' no bands to finish or a band fails.
+    ''' Pyramids only serve the host's display and are not built here. False when no dataset is
+    ''' given or a band fails.
     ''' </summary>
     Public Function ETS_Finalize2(ByVal pRDS As IRasterDataset2) As Boolean
         Try
