@@ -139,6 +139,22 @@ Public Class SurfaceCoreTests
     End Sub
 
     <Fact>
+    Public Sub ZCharacteristicsTakeLegsWithinEachPart()
+        ' Two parts: (0 0 100) to (30 40 110), then (100 0 90) to (100 30 90); no leg between them.
+        Dim line = New MultiLineString({New LineString({New CoordinateZ(0, 0, 100), New CoordinateZ(30, 40, 110)}),
+                                        New LineString({New CoordinateZ(100, 0, 90), New CoordinateZ(100, 30, 90)})})
+        Write("parts", {CType(New Feature(line, New AttributesTable From {{"ID", 1}}), NetTopologySuite.Features.IFeature)})
+        Dim msg = ""
+        Assert.NotNull(New ETS41_101.ETS_CoreClass().PolylineZCharacteristics(Open("parts"), True, Out("zp"), 0, 0, -9999, msg, False))
+        Assert.Equal(Math.Sqrt(2600) + 30, CDbl(Values("zp", "LENGTH3D")(0)), 4)
+        Assert.Equal(10.0, CDbl(Values("zp", "ASCENT")(0)), 4)
+        Assert.Equal(0.0, CDbl(Values("zp", "DESCENT")(0)), 4)
+        ' The steepest leg, taken one vertex further each way, stays within its part too.
+        Assert.NotNull(New ETS41_101.ETS_CoreClass().PolylineZCharacteristics(Open("parts"), True, Out("zp1"), 0, 1, -9999, msg, False))
+        Assert.Equal(Math.Atan(0.2) * 180 / Math.PI, CDbl(Values("zp1", "SLOPE_MAX")(0)), 4)
+    End Sub
+
+    <Fact>
     Public Sub WizardsStopAtTheirGateOnFinish()
         ' TIN slope: Finish is off until a surface and an output are given, then stops at the gate.
         Dim frm As New FenlaNia.frmTINSlopeAspect("Slope")

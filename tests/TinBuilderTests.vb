@@ -114,6 +114,14 @@ Public Class TinBuilderTests
         Assert.Equal({1.0F, 2.0F, 3.0F, 4.0F, 5.0F}, Heights(t))
     End Sub
 
+    <Fact>
+    Public Sub PointsOnOneLineMakeNoTin()
+        Dim err As String = ""
+        Dim pts = Shp("oneline", Enumerable.Range(0, 4).Select(Function(i) New Feature(New Nts.Point(New Nts.CoordinateZ(X0 + 10 * i, Y0 + 10 * i, i)), New AttributesTable From {{"HEIGHT", i}})))
+        Assert.Null(TinBuilder.ET_CreateTIN(pts, m_dir & "\oneline", "None", "None", err))
+        Assert.Equal("No triangle can be built from the nodes: they lie on one line.", err)
+    End Sub
+
     Private Shared Sub Finish(frm As Object, handler As String, field As String, outPath As String)
         Dim t = frm.GetType()
         t.GetField(field, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, New Helpers.FWdetails With {.wsName = outPath, .wsValid = True})

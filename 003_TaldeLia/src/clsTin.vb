@@ -1086,6 +1086,8 @@ Public Class clsTin
             _mskEndIndex = firstHull + 1
             _mskLength = 66 + (arrayLen * 2)
 
+            ' Points on one line give no data triangle, and so no hull to walk.
+            If _dtriangles = 0 Then Return False
             '------------------------------------------------------------------------
             ' Build Convex Hull DOUBLY-CONNECTED EDGE LIST (DCEL)
             '  Start By Moving Counterclockwise Around Interior Of TIN To Next Edge That Is INSIDE

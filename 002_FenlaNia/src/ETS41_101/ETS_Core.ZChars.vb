@@ -79,7 +79,7 @@ Partial Public Class ETS_Core
         Dim v() As Double = Enumerable.Repeat(noData, ZCharFields.Length).ToArray()
         If pShape Is Nothing OrElse pShape.IsEmpty Then Return v
         ' The profile: plan distance along the line and Z of each vertex that has a Z.
-        Dim s As New List(Of Double), z As New List(Of Double)
+        Dim s As New List(Of Double), z As New List(Of Double), prt As New List(Of Integer)
         Dim length As Double = 0, firstHasZ As Boolean, lastHasZ As Boolean, bFirst As Boolean = True
         Dim pParts As IGeometryCollection = pShape
         For iPart As Integer = 0 To pParts.GeometryCount - 1
@@ -93,6 +93,7 @@ Partial Public Class ETS_Core
                 If lastHasZ Then
                     s.Add(length)
                     z.Add(p.Z)
+                    prt.Add(iPart)
                 End If
             Next
         Next
@@ -105,8 +106,9 @@ Partial Public Class ETS_Core
         v(3) = zs.Max()
         v(4) = length - (s(n - 1) - s(0))
         v(5) = 0 : v(6) = 0
+        ' Legs are taken within each part: between parts only plan length counts, no height step.
         For k As Integer = 1 To n - 1
-            Dim dz As Double = zs(k) - zs(k - 1)
+            Dim dz As Double = If(prt(k) = prt(k - 1), zs(k) - zs(k - 1), 0)
             v(4) += Math.Sqrt((s(k) - s(k - 1)) ^ 2 + dz ^ 2)
             If dz > 0 Then v(5) += dz Else v(6) -= dz
         Next
@@ -114,6 +116,9 @@ Partial Public Class ETS_Core
         Dim steepest As Double = -1
         For k As Integer = 0 To n - 2
             Dim a As Integer = Math.Max(0, k - ang), b As Integer = Math.Min(n - 1, k + 1 + ang)
+            While prt(a) <> prt(k) : a += 1 : End While
+            While prt(b) <> prt(k) : b -= 1 : End While
+            If b = k Then Continue For
             If s(b) > s(a) Then steepest = Math.Max(steepest, Math.Abs(z(b) - z(a)) / (s(b) - s(a)))
         Next
         If steepest >= 0 Then v(8) = SlopeUnits(steepest, bPercent)
