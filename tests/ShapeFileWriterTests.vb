@@ -32,6 +32,8 @@ Public Class ShapeFileWriterTests
         sw.WritePoint(New ZALBETRO.ShapeFile.Point(1.5, 2.5))
         sw.WritePoint(New ZALBETRO.ShapeFile.Point(-3, 4))
         sw.Close()
+        ' Disposing after Close, as a Using block around it does, leaves the closed file as it is.
+        DirectCast(sw, IDisposable).Dispose()
         WriteEmptyDbf(shp, 2)
         Dim feats = Shapefile.ReadAllFeatures(shp)
         Assert.Equal(2, feats.Length)

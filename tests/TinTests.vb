@@ -94,4 +94,23 @@ Public Class TinTests
         Next
         Assert.Equal(t.dtriangles, r.dtriangles)
     End Sub
+
+    <Fact>
+    Public Sub AddPointsRebuildsTheHull()
+        ' A point added inside the square leaves the hull as the bounding entries and the four
+        ' corners, whether the TIN was just built or read back from its folder.
+        Dim t As New clsTin()
+        Assert.True(t.createTin(WritePointFile({{0, 0, 1}, {10, 0, 2}, {10, 10, 3}, {0, 10, 4}, {4, 6, 5}})))
+        Assert.True(t.addPoints(WritePointFile({{6, 3, 7}})))
+        Assert.Equal(9, t.hList.Count)
+        Assert.Equal(9, t.chull)
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "tin" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Assert.True(t.writeTin(dir))
+        Dim r As New clsTin(dir)
+        Assert.True(r.addPoints(WritePointFile({{3, 3, 8}})))
+        Assert.Equal(New Integer() {3, 4, 1, 2, -1}, r.hList.Take(5).ToArray())
+        Assert.Equal(9, r.hList.Count)
+        Assert.Equal(New HashSet(Of Integer)({5, 6, 7, 8}), HullVertices(r))
+    End Sub
 End Class

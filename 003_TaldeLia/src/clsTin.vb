@@ -64,7 +64,7 @@ Public Class clsTin
         _hList = New List(Of Integer)
         _tinmarker = 9994
         _version = 70001
-        Dim b(0 To 4) As Byte
+        Dim b(0 To 3) As Byte
         b(0) = 255
         b(1) = 127
         b(2) = 255
@@ -445,6 +445,7 @@ Public Class clsTin
                 _hList.Add(3) : _hList.Add(4) : _hList.Add(1) : _hList.Add(2) : _hList.Add(-1)
 
                 bRet = processPoints(binReader, lNumPnt - 2)
+                binReader.Close()
                 Return bRet
             Else
                 Return False
@@ -481,6 +482,7 @@ Public Class clsTin
                 xmxDbl = binReader.ReadDouble() : ymxDbl = binReader.ReadDouble() : elev = binReader.ReadSingle()
                 _xmax = Math.Max(_xmax, xmxDbl) : _ymax = Math.Max(_ymax, ymxDbl)
                 bRet = processPoints(binReader, lNumPnt - 2)
+                binReader.Close()
                 Return bRet
             Else
                 Return False
@@ -1100,6 +1102,8 @@ Public Class clsTin
             End While
             hStartEdge = hStartHE.nextHE.v2
             thn = hStartEdge
+            ' The data hull is walked anew, so entries after the bounding entries' -1 go first.
+            _hList.RemoveRange(_hList.IndexOf(-1) + 1, _hList.Count - _hList.IndexOf(-1) - 1)
             _hList.Add(thn)
             Dim hdone As Boolean = False
             Dim thisHeadEdge As clsHEdge = vList.Item(thn - 1).he.twinHE
@@ -1121,7 +1125,7 @@ Public Class clsTin
                 End If
             End While
             ' Counts every entry of _hList, including the bounding vertices and the -1 added by
-            ' createTin, and any entries left by earlier calls.
+            ' createTin.
             _chull = _hList.Count                              'this is the highest # of the hull points in the hull list
             Return True
         Catch ex As Exception
