@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
 Imports App.Support
@@ -190,6 +191,44 @@ Public Class ProfileTests
         Assert.Contains(4000.0F, zones()(0).pList.Select(Function(p) p.X))
         Assert.Contains(5000.0F, zones()(1).pList.Select(Function(p) p.X))
         Assert.DoesNotContain(5000.0F, zones()(0).pList.Select(Function(p) p.X))
+    End Sub
+
+    <Fact>
+    Public Sub AFlatProfileGetsAHeightScale()
+        ' All heights equal: the vertical range still spans them, with a finite scale.
+        Using main As New frmETS_Profile
+            main.ShowProfile(Prof(0, 250, 100, 250, 200, 250), Nothing)
+            Dim pane = main.cControl.chartPane
+            Assert.True(pane.yMin < 250 AndAlso pane.yMax > 250 AndAlso pane.scaleY > 0, pane.yMin & ".." & pane.yMax & " " & pane.scaleY)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CategoryStylesStayWithTheirPoints()
+        ' Bars and vertical lines of features, drawn from the last point to the first: a category
+        ' (bar width 2 x size, line width = size) styles only its own point, and one of size 0
+        ' hides its bar without leaving its colours to the next.
+        Dim sym As New profileSymbology("f", New BaseLine(Color.Black), New Fill(Color.Blue)) With {.symbol = New Symbol(symbolType.Circle, Color.Black)}
+        Dim cats As New List(Of graphDefinition) From {
+            New graphDefinition With {.pField = "thin", .pSize = 2, .pColor = Color.Red, .pColor2 = Color.Red},
+            New graphDefinition With {.pField = "none", .pSize = 0, .pColor = Color.Lime, .pColor2 = Color.Lime}}
+        Dim pixel = Function(bars As Boolean, category As String, x As Integer)
+                        Dim pts As New List(Of sPoint) From {New sPoint With {.Station = 20, .pHeight = 10, .bHeight = 50, .pCategory = String.Empty},
+                                                             New sPoint With {.Station = 60, .pHeight = 10, .bHeight = 50, .pCategory = category}}
+                        Using bmp As New Bitmap(100, 60), g As Graphics = Graphics.FromImage(bmp)
+                            g.Clear(Color.White)
+                            If bars Then sym.DrawBars(g, pts, cats, New Drawing2D.Matrix, 0) Else sym.DrawLines(g, pts, cats, New Drawing2D.Matrix, 0)
+                            Return bmp.GetPixel(x, 30).ToArgb
+                        End Using
+                    End Function
+        ' The plain bar at 20 is 10 wide (15..25) and blue.
+        Assert.Equal(Color.Blue.ToArgb, pixel(True, "thin", 23))
+        Assert.Equal(Color.Blue.ToArgb, pixel(True, "none", 20))
+        ' The plain line at 20 is black and 1 wide.
+        Dim thick As New graphDefinition With {.pField = "thick", .pSize = 6, .pColor = Color.Red}
+        cats.Add(thick)
+        Assert.Equal(Color.Black.ToArgb, pixel(False, "thick", 20))
+        Assert.Equal(Color.White.ToArgb, pixel(False, "thick", 22))
     End Sub
 
     <Fact>

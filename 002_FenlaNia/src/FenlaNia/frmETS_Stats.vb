@@ -181,15 +181,17 @@ Public Class frmETS_Stats
                             horizLen += dist
                         End If
 
+                    Else
+                        XYLen += dist
+                    End If
+                    ' Every point with a height counts, also one next to a point without.
+                    If currPoint.Height <> -1000000000.0 Then
                         If currPoint.Height < minHeight Then
                             minHeight = currPoint.Height
                         End If
                         If currPoint.Height > maxHeight Then
                             maxHeight = currPoint.Height
                         End If
-
-                    Else
-                        XYLen += dist
                     End If
                     ' prevPoint moves on after every leg, including no-data legs, so the next leg
                     ' starts from this point.

@@ -392,6 +392,7 @@ Public Class chartControl
                             End If
 
                             pISymbology.DrawPathInter(e.Graphics, lPath, ActiveXDM)
+                            lPath.Dispose()
                         Next
                         pISymbology.line.color = sInterColor
                         pISymbology.DrawLabelInter(e.Graphics, pInterSelect.pointList, ActiveXDM, chartPane.chartBase)
@@ -590,6 +591,7 @@ Public Class chartControl
             'Abscisa máxima
             valueMax = m_chartPane.xMax.ToString("#,0")
             msMax = g.MeasureString(valueMax, m_xAxis.axizFont)
+            g.Dispose()
 
             'vMajorMinorLenght
             MaxMajorMinorLenght = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
@@ -799,8 +801,8 @@ Public Class chartControl
             'Controlar el caso de valores constantes
             If m_minHeight = 1000000000 Then m_minHeight = 0
             ' Together with the line above, this keeps the range non-empty: a min of 1000000000
-            ' becomes 0 and a max of −1000000000 becomes min + 1.
-            If m_maxHeight = -1000000000 Then m_maxHeight = m_minHeight + 1
+            ' becomes 0 and a max not above the min (no heights, or all equal) becomes min + 1.
+            If m_maxHeight <= m_minHeight Then m_maxHeight = m_minHeight + 1
 
             For Each obj As Object In m_colProfiles
                 If TypeOf obj Is pPoint Then
@@ -1385,6 +1387,7 @@ Public Class chartControl
 
                     defSymbology.symbol.DrawLabelPoints(sGraphics, sPointList, ActiveXDM, chartPane.chartBase, descriptionLabel)
                     sGraphics.ResetClip()
+                    sGraphics.Dispose()
 
                     'Retornar a la aplicación una geometría que represente la abscisa 
                     'para la sección del perfil activo prendida
@@ -1550,6 +1553,7 @@ Public Class chartControl
                     End If
                 End If
             Next
+            graphics.Dispose()
 
             Return flag
 

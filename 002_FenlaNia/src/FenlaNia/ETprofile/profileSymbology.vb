@@ -206,8 +206,9 @@ Namespace FenlaNia.ETprofile
                             End If
                         Next
                     End If
-                    ' A category size of zero or less hides the bar.
-                    If rectSize <= 0 Then Continue For
+                    ' A category size of zero or less hides the bar; the shared fill and line are
+                    ' still restored.
+                    If rectSize <= 0 Then GoTo Restore
                     'Draw a line for a bar represent the stream height
                     Dim ln As New Drawing2D.GraphicsPath
                     'Draw the bar representing the height of  the stream bed
@@ -245,11 +246,13 @@ Namespace FenlaNia.ETprofile
                             ' transformed stream height over hieghtDif.
                             rectF = New RectangleF(ln.PathPoints(0).X - rectSize / 2, ln.PathPoints(0).Y, rectSize, hieghtDif)
                     End Select
+                    ln.Dispose()
 
                     If goodRect = True Then
                         _fill.Draw(g, rectF)
                         Me._line.Draw(g, rectF)
                     End If
+Restore:
                     _fill.pColor = bckColor
                     _fill.pType = bckFilltype
                     _line.color = bckLineColor
@@ -272,10 +275,14 @@ Namespace FenlaNia.ETprofile
                 If visible = False Then Exit Sub
                 'Draw a line for each break in the path
                 Dim defColor As Color = _line.color
-                ' The defaults are captured once before the loop and restored only after it.
+                ' The defaults are captured once before the loop and restored for each point and
+                ' after the loop.
                 Dim defLineWidth As Single = _line.width
                 Dim defLineStyle As Drawing2D.DashStyle = _line.style
                 For i = pointList.Count - 1 To 0 Step -1
+                    _line.color = defColor
+                    _line.width = defLineWidth
+                    _line.style = defLineStyle
 
                     Dim record As New sPoint
                     record = pointList.Item(i)
@@ -327,6 +334,8 @@ Namespace FenlaNia.ETprofile
                         End Select
 
                         If goodLine = True Then line.Draw(g, lFPath)
+                        lFPath.Dispose()
+                        linePath.Dispose()
                     End If
                 Next
 
