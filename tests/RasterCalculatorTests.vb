@@ -80,4 +80,15 @@ Public Class RasterCalculatorTests
         ' B's variable is unknown when no B is given.
         Assert.Null(RasterCalculator.ETG_CalcRastersA(m_dir, "out2", "GRID", pA, Nothing, Nothing, Nothing, A & " + " & B, True, False, True))
     End Sub
+
+    <Fact>
+    Public Sub GetPixelTypeTellsSignedFromUnsignedIntegers()
+        Dim iType As Short
+        ' Integer grids hold signed 32-bit cells.
+        Assert.Equal("32sbit", RasterHelpers.ETG_GetPixelType(Grid("a", 500000, 4500000, 10, "1 -2"), iType))
+        Dim pOrigin As IPoint = New PointClass
+        pOrigin.PutCoords(500000, 4500000)
+        Dim pU16 = RasterHelpers.ETG_CreateRasterDataset(m_dir, "u16", "GRID", pOrigin, 2, 1, 10, rstPixelType.PT_USHORT, Nothing, True, 1)
+        Assert.Equal("16bit", RasterHelpers.ETG_GetPixelType(pU16.CreateFullRaster(), iType))
+    End Sub
 End Class

@@ -37,14 +37,14 @@ Namespace FenlaNia
         End Sub
 
         Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-            ' For this class the key is CLSID\{22fd84f5-afa1-45e5-8865-f324542b0515}; the doubled
-            ' braces are literal.
-            Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+            ' For this class the key is HKEY_CLASSES_ROOT\CLSID\{22fd84f5-afa1-45e5-8865-f324542b0515};
+            ' the doubled braces are literal.
+            Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
             MxCommands.Register(sKey)
         End Sub
 
         Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-            Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+            Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
             MxCommands.Unregister(sKey)
         End Sub
 
@@ -87,6 +87,7 @@ Namespace FenlaNia
             Dim frm_Rastercalc As New frmETG_RasterCalc
             ' Modal: ArcMap waits until the calculator closes.
             frm_Rastercalc.ShowDialog()
+            frm_Rastercalc.Dispose()
 
         End Sub
     End Class

@@ -454,7 +454,7 @@ Namespace App.Support
                 If bSilent = False Then
                     pProgDialog2.HideDialog()
                     ' A cancel leaves bOK False, and the run then stops here after the dialog is
-                    ' hidden, before ReturnCache, finalizing and statistics.
+                    ' hidden, before finalizing and statistics; Finally returns the cache.
                     If bOK = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(4696), ResourceStrings.uj(86775), False)
                         Return False
@@ -465,7 +465,7 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk)
+                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
@@ -497,6 +497,7 @@ Namespace App.Support
                 LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87058) & CStr(iz), False)
 
             Finally
+                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
                 vaA = Nothing : pSRA = Nothing : pPixelBlockA3 = Nothing : pPixelBlockA = Nothing
                 pPixelBlockB = Nothing : ESRIjunk = Nothing
                 pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
@@ -1062,7 +1063,7 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk)
+                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
                 iz = 91
 
                 ' Declare UFR object if it was not declared before
@@ -1093,6 +1094,7 @@ Namespace App.Support
                 Return Nothing
 
             Finally
+                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
                 vaA = Nothing : pSR = Nothing : pPixelBlockA3 = Nothing
                 pPixelBlockA = Nothing : pPixelBlockB = Nothing
                 ESRIjunk = Nothing : pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
@@ -1467,7 +1469,7 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk)
+                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
@@ -1497,6 +1499,7 @@ Namespace App.Support
                 Return Nothing
 
             Finally
+                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
                 vaA = Nothing : pSRA = Nothing : pPixelBlockA3 = Nothing : pPixelBlockA = Nothing
                 pPixelBlockB = Nothing : ESRIjunk = Nothing
                 pRawPixelsOut = Nothing : pRasterBandCollection = Nothing : pRasterBand = Nothing

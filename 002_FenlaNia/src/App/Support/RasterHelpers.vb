@@ -142,13 +142,13 @@ Module RasterHelpers
                 Case rstPixelType.PT_CHAR
                     iType = 5 : ETG_GetPixelType = "8sbit"
                 Case rstPixelType.PT_SHORT
-                    iType = 6 : ETG_GetPixelType = "16bit"
+                    iType = 6 : ETG_GetPixelType = "16sbit"
                 Case rstPixelType.PT_USHORT
-                    iType = 7 : ETG_GetPixelType = "16sbit"
+                    iType = 7 : ETG_GetPixelType = "16bit"
                 Case rstPixelType.PT_LONG
-                    iType = 8 : ETG_GetPixelType = "32bit"
+                    iType = 8 : ETG_GetPixelType = "32sbit"
                 Case rstPixelType.PT_ULONG
-                    iType = 9 : ETG_GetPixelType = "32sbit"
+                    iType = 9 : ETG_GetPixelType = "32bit"
                 Case rstPixelType.PT_FLOAT
                     iType = 10 : ETG_GetPixelType = "float"
                 Case rstPixelType.PT_DOUBLE

@@ -252,7 +252,7 @@ Module RasterHelpers2
         Try
 
             'Check the supported dimensions
-            bRet = ETG_GetGridParamsFromRaster(pRaster, pSpRef, pPixelType, dNodata, dCellSize, dLLX, dLLY, lCol, lRow, pEnv)
+            bRet = ETG_GetGridParamsFromRaster(pRaster, pSpRef, pPixelType, dNodata, dCellSize, dLLX, dLLY, lCol, lRow, pEnv, iBand)
             If Not (bRet) Then
                 ETG_CanChangeType = False
                 Exit Function
@@ -706,14 +706,15 @@ Module RasterHelpers2
                 'Display a progress indicator
                 System.Windows.Forms.Application.DoEvents()
                 ' Each band gets its own cancel tracker and progress dialog, with a range of 0 to
-                ' the block count of one band. In silent mode there is no tracker and the copy
-                ' cannot be cancelled.
+                ' the block count of one band; the previous band's dialog is hidden first. In
+                ' silent mode there is no tracker and the copy cannot be cancelled.
                 If Not bSilent Then
                     pTrackCan = New ESRI.ArcGIS.Display.CancelTracker
                     pTrackCan.CheckTime = 10
 
                     'Create a step progressor
                     pProgFact = New ESRI.ArcGIS.Framework.ProgressDialogFactory
+                    If pProgDiag IsNot Nothing Then pProgDiag.HideDialog()
                     pProgDiag = pProgFact.Create(pTrackCan, 0)
                     With pProgDiag
                         .CancelEnabled = True
@@ -913,7 +914,7 @@ Module RasterHelpers2
                                             End If
 
                                         Case "F64"
-                                            If dInValue < -3.4028235E+38 Or dInValue > 3.4028235E+38 Then
+                                            If dInValue < -1.7976931348623157E+308 Or dInValue > 1.7976931348623157E+308 Then
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
@@ -997,7 +998,7 @@ Module RasterHelpers2
 
                 ' The cache taken with AcquireCache is handed back once every block of the band
                 ' has been written.
-                pPBRawPixels.ReturnCache(pPBOutCache)
+                pPBRawPixels.ReturnCache(pPBOutCache) : pPBOutCache = Nothing
 
                 'read a raster band at a time
                 iCase = 8
@@ -1050,6 +1051,7 @@ Module RasterHelpers2
             pPBOutPnt = Nothing
             pNewPoint = Nothing
             pPBNewPnt = Nothing
+            If pPBOutCache IsNot Nothing Then pPBRawPixels.ReturnCache(pPBOutCache)
             pPBOutCache = Nothing
             pOutRasterBandColl = Nothing
             pRasterOutBand = Nothing
@@ -1343,7 +1345,7 @@ Module RasterHelpers2
                 End If
 
             Else
-                dTemp = Math.Abs(dVal / dNodata)
+                dTemp = dVal / dNodata
 
                 If Math.Abs(1.0 - dTemp) < dClose Then
                     'The output cell is nodata
