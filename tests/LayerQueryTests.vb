@@ -82,6 +82,13 @@ Public Class LayerQueryTests
         Assert.False(bInvalid)
         ' Z layers of any kind: the two PointZ layers, not the 2-D lines.
         Assert.Equal({"gps", "heights"}, LayerQueries.ET_GetZFeatureLayers("esriGeometryLine").Cast(Of String)().OrderBy(Function(s) s))
+        ' Rasters of any pixel type by default; the one without a .prj is counted as invalid.
+        Dim lInvalid As Integer
+        Assert.Equal({"dem.asc"}, LayerQueries.ETG_GetRasterLayers(False, lInvalid).Cast(Of String)())
+        Assert.Equal(1, lInvalid)
+        ' A feature layer is an event layer only under its own name.
+        Assert.Equal("Event", LayerQueries.ET_GetLayerType("heights"))
+        Assert.Equal("None", LayerQueries.ET_GetLayerType("nowhere"))
 
         ' The toolbar's layer combo lists the surfaces; the one chosen becomes the active layer.
         Helpers.formCommand.Application = m_app
@@ -98,6 +105,21 @@ Public Class LayerQueryTests
         Assert.NotNull(pLayer)
         Assert.Equal(2, pLayer.FeatureClass.FindField("ID"))
         Assert.Equal(1, pLayer.FeatureClass.FeatureCount(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub DbfFieldNamesTakeNoColonWhenMadeUnique()
+        Dim Names = Function(sNames As String(), sOut As String)
+                        Dim pFields As New Fields
+                        For Each n In sNames
+                            pFields.AddField(New Field With {.Name = n})
+                        Next
+                        Dim out = FieldConversion.ET_ConvertToDbfFields(pFields, New Dictionary(Of String, String), sOut)
+                        Return Enumerable.Range(0, out.FieldCount).Select(Function(i) out.Field(i).Name).ToArray()
+                    End Function
+        ' Two long names cut to the same ten characters; two short ones alike but for the colon.
+        Assert.Equal({"AB_CDEFGHI", "AB_CDEFG1"}, Names({"AB:CDEFGHIJ_1", "AB:CDEFGHIJ_2"}, "out"))
+        Assert.Equal({"A_B", "A_B1"}, Names({"A_B", "A:B"}, "out.dbf"))
     End Sub
 
     <Fact>

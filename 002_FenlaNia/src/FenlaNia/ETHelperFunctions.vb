@@ -190,7 +190,7 @@ Module ETHelperFunctions
             Dim pSTable As ESRI.ArcGIS.Carto.IStandaloneTable
             Dim iCount As Integer
 
-            If pMap.LayerCount = 0 Then
+            If pMap.LayerCount = 0 And CType(pMap, ESRI.ArcGIS.Carto.IStandaloneTableCollection).StandaloneTableCount = 0 Then
                 Return False
             End If
 
@@ -1040,7 +1040,7 @@ Module ETHelperFunctions
                             WS.baseName = WS.className
                         End If
 
-                        If My.Computer.FileSystem.FileExists(WS.locationPath & "\" & WS.className & ".shp") Then
+                        If My.Computer.FileSystem.FileExists(WS.locationPath & "\" & WS.baseName & ".shp") Then
                             Dim pressedButton As MsgBoxResult = MsgBox("A shapefile of the same name exists in the selected folder. " & _
                                             "Please specify a different name.", MsgBoxStyle.OkOnly, "Attention")
                             Return False

@@ -844,7 +844,7 @@ Partial Module GeoHelpers
         If Subject <> "" Then _
             sEmail = sEmail & "?subject=" & Subject
         If Body <> "" Then _
-            sEmail = sEmail & "&body=" & Body
+            sEmail = sEmail & If(Subject <> "", "&", "?") & "body=" & Body
 
         Try
             ' The URI is handed to the shell's default mail handler. Any failure to start it

@@ -590,7 +590,7 @@ Partial Module LayerQueries
 
 #Region "Surface Layer"
 
-    Function ET_GfenlaNiaLayers(ByVal pTyp As String, Optional ByVal bVis As Boolean = False, Optional ByVal lInvalidCount As Integer = 0) As Collection
+    Function ET_GfenlaNiaLayers(ByVal pTyp As String, Optional ByVal bVis As Boolean = False, Optional ByRef lInvalidCount As Integer = 0) As Collection
         'Returns the layers that are in a geographic spatial reference 
         'PLUS all ET created TIN layers
         Dim bVisibility As Boolean
@@ -1059,7 +1059,7 @@ Partial Module LayerQueries
                                     End If
                                 End If
                             Case "esriGeometryAny"
-                                If pLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Or pLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline And pLayer.FeatureClass.FeatureType <> esriFeatureType.esriFTAnnotation Then
+                                If (pLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon Or pLayer.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline) And pLayer.FeatureClass.FeatureType <> esriFeatureType.esriFTAnnotation Then
                                     If ETG_IsValidRasterCS(pLayer) Then
                                         pGLResultsCol.Add(pLayer.Name)
                                     Else
@@ -1122,7 +1122,7 @@ Partial Module LayerQueries
     ''' filtered by visibility when bVis is True and by ETG_IsValidRasterCS.
     ''' </summary>
     Function ETS_GetETTINLayers(Optional ByVal bVis As Boolean = False, _
-        Optional ByVal lInvalidCount As Integer = 0) As Collection
+        Optional ByRef lInvalidCount As Integer = 0) As Collection
         'returns a list of ET TINID surface layers
         Dim bVisibility As Boolean
         Dim bValid As Boolean
@@ -1304,7 +1304,7 @@ Partial Module LayerQueries
                                         Case 1
                                             'only accept specific Pixel Type
                                             Select Case sType
-                                                Case "esriGeometryLine"
+                                                Case "All"
                                                     pLayerCol.Add(pLayer.Name)
                                                 Case "Fink"
                                                     If iPixelType <= 9 Then
@@ -1320,14 +1320,14 @@ Partial Module LayerQueries
                                 Else
                                     'don't check if multi-band raster layer
                                     Select Case sType
-                                        Case "esriGeometryLine"
+                                        Case "All"
                                             pLayerCol.Add(pLayer.Name)
                                         Case "Fink"
-                                            If iPixelType < 9 Then
+                                            If iPixelType <= 9 Then
                                                 pLayerCol.Add(pLayer.Name)
                                             End If
                                         Case "Float"
-                                            If iPixelType >= 9 And iPixelType <= 11 Then
+                                            If iPixelType > 9 And iPixelType <= 11 Then
                                                 pLayerCol.Add(pLayer.Name)
                                             End If
                                     End Select
@@ -1462,7 +1462,7 @@ SkipLayer:      pLayerDef = pEnumLayer.Next()
             Do Until pLayer Is Nothing
                 If pLayer.Valid Then
                     pFLayer = pLayer
-                    If pFLayer Is Nothing Then GoTo SkipLayer
+                    If pFLayer Is Nothing OrElse pFLayer.Name <> sName Then GoTo SkipLayer
                     ET_GetLayerType = "Event"
                     Exit Function
                 End If
