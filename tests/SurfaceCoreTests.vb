@@ -106,7 +106,9 @@ Public Class SurfaceCoreTests
         Assert.True(frm.ET_TinAspectRun("ettin", Out("a2"), ""))
         Assert.Equal(Enumerable.Repeat(CObj("SE"), n), Values("a1", "Value"))
         Assert.Equal(Enumerable.Repeat(CObj("SE"), n), Values("a2", "Value"))
-        Assert.Contains("SE", CType(CType(Map.Layer(0), IGeoFeatureLayer).Renderer, UniqueValueRenderer).Symbols.Keys)
+        ' The aspect renderer has a class for each of the sixteen directions.
+        Assert.Equal({"N", "N-NE", "NE", "E-NE", "E", "E-SE", "SE", "S-SE", "S", "S-SW", "SW", "W-SW", "W", "W-NW", "NW", "N-NW"},
+                     CType(CType(Map.Layer(0), IGeoFeatureLayer).Renderer, UniqueValueRenderer).Symbols.Keys)
         Assert.Equal(6, Map.LayerCount)
     End Sub
 
@@ -176,8 +178,14 @@ Public Class SurfaceCoreTests
         Assert.Equal({"ts208: ts91294"}, seen)
         Assert.True(z.IsDisposed)
         Assert.False(z.PageOne.FinishEnabled)
+        ' A class picked for replacing with the new-class option stays when the run updates the
+        ' layer's own class.
+        Write("old", {New Feature(New LineString({New Coordinate(0, 0), New Coordinate(1, 1)}), New AttributesTable From {{"ID", 1}})})
+        GetType(FenlaNia.frmZCharsWizard).GetField("m_PolyLinez", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(z, New Helpers.FCdetails With {.fullName = Out("old"), .locationPath = m_dir, .baseName = "old", .locationCategory = "Folder", .classReplace = True})
+        Assert.True(z.SameRadioButton.Checked)
         seen = Dialogs.Dismissing(Sub() Finish(z.MainWizard))
         Assert.Equal({"Z Characteristics: This tool is not licensed. Nothing has been computed."}, seen)
+        Assert.True(File.Exists(Path.Combine(m_dir, "old.shp")))
         Assert.Equal(2, Map.LayerCount)
     End Sub
 

@@ -150,6 +150,26 @@ Public Class TinBuilderTests
     End Sub
 
     <Fact>
+    Public Sub GridOutputFinishesOnlyWithNumericSizes()
+        AddLayer(SpotHeights("spots", 5), "spots")
+        Dim b As New FenlaNia.frmBuildTINWizard
+        b.LayerComboBox.SelectedItem = "spots"
+        b.PolygonZRadio.Checked = True
+        GetType(ETwizard.Wizard).GetMethod("cmdNext_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b.TinWizard, {Nothing, EventArgs.Empty})
+        b.ZFieldComboBox.SelectedIndex = 0
+        Assert.True(b.SecondPage.FinishEnabled)
+        For Each box In {b.AltitudeBox, b.AzimuthBox}
+            Dim kept = box.Text
+            box.Text = ""
+            Assert.False(b.SecondPage.FinishEnabled)
+            box.Text = "fifty"
+            Assert.False(b.SecondPage.FinishEnabled)
+            box.Text = kept
+            Assert.True(b.SecondPage.FinishEnabled)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CommandOpensNoWizardThatClosedItself()
         ' No ET TIN layer in the map: the PolygonZ wizard tells so and closes in its constructor,
         ' and the command does not show it.

@@ -119,6 +119,7 @@ Namespace FenlaNia
                 ' Modal: ArcMap waits until the settings dialog closes, and the result is not
                 ' acted on.
                 Dim res As System.Windows.Forms.DialogResult = f.ShowDialog()
+                f.Dispose()
             End If
         End Sub
     End Class

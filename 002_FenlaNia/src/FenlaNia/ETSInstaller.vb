@@ -77,7 +77,7 @@ Namespace FenlaNia
             End If
 
             sBase = Me.GetType().Assembly.Location
-            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + "&trg=" + sBase + "&lic="
+            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + "&trg=" + Uri.EscapeDataString(sBase) + "&lic="
 
             ' The check-version request (the address with its query) opens in the default browser.
             Process.Start(sTarget)
@@ -111,7 +111,7 @@ Namespace FenlaNia
 
             sBase = Me.GetType().Assembly.Location
             ' Same request as in Install, with src in place of trg.
-            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + "&src=" + sBase + "&lic="
+            sTarget = ET_help_url + "checkversion.php" + "?prod=" + sLang + "&src=" + Uri.EscapeDataString(sBase) + "&lic="
 
             Dim proc As Process = Process.Start(sTarget)
 

@@ -83,6 +83,7 @@ Namespace FenlaNia
             If Not f Is Nothing And Not f.Disposing Then
                 ' Modal: ArcMap waits until the log dialog closes.
                 Dim res As System.Windows.Forms.DialogResult = f.ShowDialog()
+                f.Dispose()
             End If
 
 

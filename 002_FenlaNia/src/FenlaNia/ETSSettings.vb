@@ -92,6 +92,7 @@ Public NotInheritable Class ETSSettings
         Dim EtsSett As New frmETSettings
         If Not EtsSett Is Nothing And Not EtsSett.IsDisposed Then
             EtsSett.ShowDialog()
+            EtsSett.Dispose()
         End If
     End Sub
 

@@ -262,6 +262,7 @@ Public Class frmBuildTINWizard
 
         ' Modal, so the wizard closes only after the user dismisses the result dialog.
         Dim result As DialogResult = frmBuildContourInstance.ShowDialog()
+        frmBuildContourInstance.Dispose()
         'Exit the wizard
         Me.Close()
 
@@ -392,7 +393,7 @@ Public Class frmBuildTINWizard
 #Region "Finish Contour and Select Attribute Events"
 
     'Z-Units Finish Button Check
-    Private Sub cmbZ_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ZFieldComboBox.SelectedIndexChanged
+    Private Sub cmbZ_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ZFieldComboBox.SelectedIndexChanged, AltitudeBox.TextChanged, AzimuthBox.TextChanged
         'Set finish button state depending on z-field selection
         Call SetFinishButtonState()
     End Sub
@@ -401,7 +402,8 @@ Public Class frmBuildTINWizard
         Call SetFinishButtonState()
     End Sub
     ''' <summary>
-    ''' Finish always needs a Z field. An interpolation choice is required only for TIN output.
+    ''' Finish always needs a Z field. An interpolation choice is required only for TIN output,
+    ''' numeric edge length and pixel resolution only for grid output.
     ''' </summary>
     Private Sub SetFinishButtonState()
 
@@ -415,6 +417,9 @@ Public Class frmBuildTINWizard
                 TinWizard.CurrentPage.FinishEnabled = False
                 Exit Sub
             End If
+        ElseIf Not IsNumeric(AltitudeBox.Text) Or Not IsNumeric(AzimuthBox.Text) Then
+            TinWizard.CurrentPage.FinishEnabled = False
+            Exit Sub
         End If
 
 

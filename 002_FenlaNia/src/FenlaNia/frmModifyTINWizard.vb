@@ -283,6 +283,7 @@ Public Class frmModifyTINWizard
         modifyTINFrm.Top = Me.Top
         modifyTINFrm.Owner = Me.Owner
         Dim modifyTINFrmShow As System.Windows.Forms.DialogResult = modifyTINFrm.ShowDialog()
+        modifyTINFrm.Dispose()
         Close()
         Me.Finalize()
         GeoHelpers.ET_ReleaseObject(pMxDoc)
@@ -292,7 +293,8 @@ Public Class frmModifyTINWizard
     ''' <summary>
     ''' Choosing a source reveals the target and output controls and rearranges page two. For an ET
     ''' TIN ("TIN ") the Z field moves up into the slot of the hidden triangulation combo, and the
-    ''' hillside group appears below it.
+    ''' hillside group appears below it. An output picked for the other type is cleared, and the
+    ''' method list is rebuilt for a TIN.
     ''' </summary>
     Private Sub LayerComboBox_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LayerComboBox.SelectedIndexChanged
         Me.TargetLayerLabel.Visible = True
@@ -313,6 +315,8 @@ Public Class frmModifyTINWizard
             Me.ZFieldLabel.Visible = True
             Me.ZFieldComboBox.Visible = True
             Me.HillGroup.Visible = False
+            If Me.txtResult.Text <> m_FWdetails.wsName Then Me.txtResult.Text = String.Empty
+            If Me.TargetLayerComboBox.SelectedIndex >= 0 Then LoadTriangulationMethods(Me.TargetLayerComboBox.Text)
         ElseIf sourceSurfaceLyrType = "TIN " Then
             Me.TriangulateLabel.Visible = False
             Me.cmbTriangulate.Visible = False
@@ -322,6 +326,7 @@ Public Class frmModifyTINWizard
             Me.ZFieldLabel.Visible = True
             Me.ZFieldComboBox.Visible = True
             Me.HillGroup.Visible = True
+            If Me.txtResult.Text <> m_FCdetails.fullName Then Me.txtResult.Text = String.Empty
         End If
         SetMoveNextButtonWizardPage1()
 
@@ -390,14 +395,14 @@ Public Class frmModifyTINWizard
         End If
         SetFinishVisibleForm()
     End Sub
-    Private Sub ZFieldComboBox_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ZFieldComboBox.SelectedIndexChanged
+    Private Sub ZFieldComboBox_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ZFieldComboBox.SelectedIndexChanged, AzimuthTextBox.TextChanged, AltitudeTextBox.TextChanged
         Me.SetFinishVisibleForm()
 
     End Sub
     ''' <summary>
     ''' For "TIN", Finish needs a method, plus a Z field unless the method is cdl_70493. Any
     ''' unrecognised method text keeps Finish off. For an ET TIN ("TIN "), Finish needs a Z field and
-    ''' non-empty azimuth and altitude text.
+    ''' numeric azimuth and altitude text.
     ''' </summary>
     Private Sub SetFinishVisibleForm()
         If Me.TargetLayerComboBox.SelectedIndex < 0 Then
@@ -431,7 +436,7 @@ Public Class frmModifyTINWizard
                 SurfaceWizard.CurrentPage.FinishEnabled = False
                 Exit Sub
             End If
-            If Me.AzimuthTextBox.Text = String.Empty Or Me.AltitudeTextBox.Text = String.Empty Then
+            If Not IsNumeric(Me.AzimuthTextBox.Text) Or Not IsNumeric(Me.AltitudeTextBox.Text) Then
                 SurfaceWizard.CurrentPage.FinishEnabled = False
                 Exit Sub
             End If

@@ -173,6 +173,7 @@ Partial Public Class frmPolygonZToESRITINWizard
         f.Top = Me.Top
         f.Owner = Me.Owner
         Dim dlg As DialogResult = f.ShowDialog()
+        f.Dispose()
         Me.Close()
 
         Me.Finalize()

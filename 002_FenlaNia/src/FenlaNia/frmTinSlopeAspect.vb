@@ -200,10 +200,12 @@ DoAction:
             ' The progress dialog is modal, opens at this form's top-left corner and shares its
             ' owner. This form closes only after the dialog is dismissed.
             Dim res As System.Windows.Forms.DialogResult = myForm.ShowDialog()
+            myForm.Dispose()
             Me.Close()
             Call Me.Finalize()
 
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, sFuncName)
         Finally
             ' Finally also runs on the early Exit Sub paths, so the document and map references
             ' are always released.
@@ -448,8 +450,8 @@ DoAction:
                 pColor = New RgbColor
                 pColor.RGB = 45068207
                 pSimpFillSymbol.Color = pColor
-                ' Nine values, from N clockwise to S, are added below. Any other Value string uses
-                ' the default symbol.
+                ' Sixteen values, from N clockwise to N-NW, are added below. Any other Value string
+                ' (Flat) uses the default symbol.
                 .AddValue("N", "Aspect", pSimpFillSymbol)
                 .Label(("N")) = "N"
 
@@ -524,6 +526,69 @@ DoAction:
                 pSimpFillSymbol.Color = pColor
                 .AddValue("S", "Aspect", pSimpFillSymbol)
                 .Label(("S")) = "S"
+
+                pSimpFillSymbol = New SimpleFillSymbol
+                pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
+                pSimpFillSymbol.Outline.Width = 0.4
+                pColor = New RgbColor
+                pColor.RGB = 41943040
+                pSimpFillSymbol.Color = pColor
+                .AddValue("S-SW", "Aspect", pSimpFillSymbol)
+                .Label(("S-SW")) = "S-SW"
+
+                pSimpFillSymbol = New SimpleFillSymbol
+                pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
+                pSimpFillSymbol.Outline.Width = 0.4
+                pColor = New RgbColor
+                pColor.RGB = 41964032
+                pSimpFillSymbol.Color = pColor
+                .AddValue("SW", "Aspect", pSimpFillSymbol)
+                .Label(("SW")) = "SW"
+
+                pSimpFillSymbol = New SimpleFillSymbol
+                pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
+                pSimpFillSymbol.Outline.Width = 0.4
+                pColor = New RgbColor
+                pColor.RGB = 41975808
+                pSimpFillSymbol.Color = pColor
+                .AddValue("W-SW", "Aspect", pSimpFillSymbol)
+                .Label(("W-SW")) = "W-SW"
+
+                pSimpFillSymbol = New SimpleFillSymbol
+                pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
+                pSimpFillSymbol.Outline.Width = 0.4
+                pColor = New RgbColor
+                pColor.RGB = 33587200
+                pSimpFillSymbol.Color = pColor
+                .AddValue("W", "Aspect", pSimpFillSymbol)
+                .Label(("W")) = "W"
+
+                pSimpFillSymbol = New SimpleFillSymbol
+                pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
+                pSimpFillSymbol.Outline.Width = 0.4
+                pColor = New RgbColor
+                pColor.RGB = 33587328
+                pSimpFillSymbol.Color = pColor
+                .AddValue("W-NW", "Aspect", pSimpFillSymbol)
+                .Label(("W-NW")) = "W-NW"
+
+                pSimpFillSymbol = New SimpleFillSymbol
+                pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
+                pSimpFillSymbol.Outline.Width = 0.4
+                pColor = New RgbColor
+                pColor.RGB = 33575552
+                pSimpFillSymbol.Color = pColor
+                .AddValue("NW", "Aspect", pSimpFillSymbol)
+                .Label(("NW")) = "NW"
+
+                pSimpFillSymbol = New SimpleFillSymbol
+                pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
+                pSimpFillSymbol.Outline.Width = 0.4
+                pColor = New RgbColor
+                pColor.RGB = 33554560
+                pSimpFillSymbol.Color = pColor
+                .AddValue("N-NW", "Aspect", pSimpFillSymbol)
+                .Label(("N-NW")) = "N-NW"
 
                 .FieldType(0) = True
                 pGFLayer.Renderer = pUniqValueRender

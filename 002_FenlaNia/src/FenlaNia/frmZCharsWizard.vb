@@ -104,9 +104,9 @@ Public Class frmZCharsWizard
         Dim strResult As String
         Dim strShapeName As String
         strShapeName = m_PolyLinez.fullName
-        ' An existing class is deleted before the run; if deletion fails, the error shows in red
-        ' and the form stays open.
-        If m_PolyLinez.classReplace Then
+        ' An existing class is deleted before a run into a new class; if deletion fails, the error
+        ' shows in red and the form stays open.
+        If isTin And m_PolyLinez.classReplace Then
             If ETHelperFunctions.ET_DeleteFC(m_PolyLinez.locationPath, m_PolyLinez.baseName, m_PolyLinez.locationCategory) = False Then
                 Me.MainWizard.labDescription.Text = ResourceStrings.GetThemeString(37045) & m_PolyLinez.fullName & ResourceStrings.GetThemeString(128147)
                 Me.MainWizard.labDescription.ForeColor = Color.Red
