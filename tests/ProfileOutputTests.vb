@@ -99,8 +99,7 @@ Public Class ProfileOutputTests
         Assert.Equal("Profile layer saved as:  """ & name, Assert.Single(seen).Split({": "}, 2, StringSplitOptions.None)(1))
         Dim layer = CType(map.Layer(0), IFeatureLayer)
         Assert.Equal(name, layer.Name)
-        ' Drawing the layer reads its records, which writes them; the file holds them.
-        layer.FeatureClass.Search(Nothing, False)
+        ' The file holds the records once the layer is reported saved.
         Dim file = IO.Path.Combine(PathHelper.ETG_GetDir(), name & ".shp")
         Try
             Dim rows = NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(file).Select(
@@ -113,6 +112,20 @@ Public Class ProfileOutputTests
                 IO.File.Delete(f)
             Next
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AVertexWithoutDataClosesTheMapProfileLine()
+        ' The last vertex has no height: the line ends on the alignment there.
+        Dim p As New Profile With {.Name = "p"}
+        For Each s In {({0.0, 110, 1}), ({50.0, 120, 0}), ({100.0, -1000000000.0, 1})}
+            p.pointList.Add(New profPoint With {.Station = s(0), .Height = s(1), .Type = CInt(s(2))})
+        Next
+        m_main.ShowProfile(p, m_main.ProfileLine)
+        Dim v = MapDialog(True)
+        v.cmdPreview.PerformClick()
+        Assert.Equal({"0,20 50,40 100,0"}, CType(Doc.FocusMap, Map).Elements.Where(Function(e) CType(e, IElementProperties).Name = "ETSProfile_ProfileLine").Select(Function(e) Coords(e.Geometry)))
+        v.Close()
     End Sub
 
     ''' <summary>The layout group previewed at 1:10000 with Z factor 2: its frame and profile line.</summary>
@@ -149,5 +162,26 @@ Public Class ProfileOutputTests
             frm.cmdCancel.PerformClick()
             Assert.Empty(CType(Doc.PageLayout, PageLayout).Elements)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub TheLayoutDrawsPointFeaturesWithoutACategoryDefinition()
+        ' Features with no category, or one that no definition names, keep the layer's own size.
+        Dim feature = Function(st As Single, top As Single, bottom As Single, cat As String) New sPoint With {.Station = st, .pHeight = top, .bHeight = bottom, .pCategory = cat, .Description = "f"}
+        Dim spots As New pPoint With {.Name = "spots", .Type = "Puntos"}
+        spots.pointList.AddRange({feature(50, 120, -1000000000.0F, ""), feature(100, 105, -1000000000.0F, "x")})
+        Dim wells As New pPoint With {.Name = "wells", .Type = "Línea"}
+        wells.pointList.Add(feature(25, 115, 105, "x"))
+        m_main.cControl.addProfile(spots)
+        m_main.cControl.addProfile(wells)
+        ' The layout draws vertical lines for the type its resource names; the chart styled them as lines.
+        wells.Type = ResourceStrings.GetString(49695)
+        Dim group As GroupElement = Nothing
+        LayoutDrawing("UNIT[""Meter"",1.0]", group)
+        Dim at = Function(x As Double, z As Double) Math.Round(x / 254, 4) & "," & Math.Round((z - m_main.cControl.chartPane.chartBase) * 2 / 254, 4)
+        Dim markers = group.Elements.OfType(Of MarkerElement)().Select(Function(e) CType(e.Geometry, IPoint)).Select(Function(q) Math.Round(q.X, 4) & "," & Math.Round(q.Y, 4)).ToList()
+        Assert.Contains(at(50, 120), markers)
+        Assert.Contains(at(100, 105), markers)
+        Assert.Contains(at(25, 115) & " " & at(25, 105), group.Elements.OfType(Of LineElement)().Select(Function(e) Coords(e.Geometry)))
     End Sub
 End Class

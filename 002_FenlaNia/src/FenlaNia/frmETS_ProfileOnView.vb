@@ -291,7 +291,7 @@ Public Class frmETS_ProfileOnView
             ' Grab control settings for the profile
             vScale = CDbl(Me.txtZScale.Text)
             ' This parse and the Z scale parse above throw on text such as "-" or "."; the catch
-            ' only logs it, and the lists stay as far as they were filled.
+            ' logs it and throws it on, so neither Preview nor Save goes on with the lists.
             Me.pBase = CDbl(Me.txtBase.Text)
 
 
@@ -335,9 +335,12 @@ Public Class frmETS_ProfileOnView
                             dPoint.PutCoords(tPoint.X, tPoint.Y)
                             ' j counts alignment segments already passed, and the guard keeps
                             ' Point(j + 2) inside the collection. With three vertices, the first
-                            ' inner vertex moves j from 0 to 1, and a later one leaves it at 1.
+                            ' inner vertex moves j from 0 to 1; the last vertex closes the
+                            ' profile segment into pLines.
                             If j + 2 < pPointColl.PointCount Then
                                 j = j + 1
+                            Else
+                                Me.pLines.Add(pPointColl2)
                             End If
                         Else
                             np.AddPoint(tPoint)
@@ -400,6 +403,7 @@ Public Class frmETS_ProfileOnView
             Dim eMsg As String = ex.Message & GeoHelpers.ET_GetVerString()
             Dim source As String = Me.Name & ":makeSymGraphics"
             Call LogWriter.ET_WriteLogEntry(eMsg, source, False)
+            Throw
         End Try
 
     End Sub
@@ -446,10 +450,11 @@ Public Class frmETS_ProfileOnView
         Dim pMap As IMap = pMxDoc.FocusMap
 
         Dim pGenSTE As STE_GenFR = New STE_GenFRClass()
+        Dim pCursor As IFeatureCursor = Nothing
 
         Try
             Dim pFClass As IFeatureClass = pGenSTE.PE_CreateProfileFClass(pResultLayerName, "ESRI Shapefile", pApp)
-            Dim pCursor As IFeatureCursor = pFClass.Insert(True)
+            pCursor = pFClass.Insert(True)
             ' One feature buffer is reused for every insert, so the shape and the type value are
             ' set again before each InsertFeature.
             Dim pFBuff As IFeatureBuffer = pFClass.CreateFeatureBuffer
@@ -514,6 +519,8 @@ Public Class frmETS_ProfileOnView
                 Next
             End If
 
+            ' The buffered inserts are written before the layer is added and reported.
+            pCursor.Flush()
             ' Add the layer to the current map
             LayerQueries.ET_AddLayerToMap(pFClass, pMap)
             MsgBox("Profile layer saved as:  """ & Me.pResultLayerName)
@@ -523,6 +530,7 @@ Public Class frmETS_ProfileOnView
             Dim source As String = Me.Name & ":SaveResults_Click"
             Call LogWriter.ET_WriteLogEntry(eMsg, source, False)
         Finally
+            GeoHelpers.ET_ReleaseObject(pCursor)
             pMxDoc = Nothing
             pMap = Nothing
         End Try
@@ -563,7 +571,7 @@ Public Class frmETS_ProfileOnView
             Me.cmdPreview.Enabled = False
             Me.cmdOK.Enabled = False
             ' Only emptiness is checked here. Numeric parsing happens in makeLayoutGraphics, where
-            ' a failed parse is only logged.
+            ' a failed parse is logged and stops the preview or save.
             If cmbSurface.Text <> String.Empty AndAlso txtZScale.Text <> String.Empty AndAlso txtBase.Text <> String.Empty Then
                 Me.cmdSave.Enabled = True
                 Me.cmdPreview.Enabled = True
