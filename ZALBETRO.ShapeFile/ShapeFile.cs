@@ -212,7 +212,7 @@ namespace ZALBETRO.ShapeFile
     }
 
     /// <summary>
-    /// A PointZ has the same function as rhe Point structure, but also provides
+    /// A PointZ has the same function as the Point structure, but also provides
     /// elevation and measure information.
     /// </summary>
     public class PointZ
@@ -480,7 +480,7 @@ namespace ZALBETRO.ShapeFile
         /// </summary>
         private void WriteEmptyHeader()
         {
-            binWriter.Seek(00, SeekOrigin.Begin);
+            binWriter.Seek(0, SeekOrigin.Begin);
             for (int i = 0; i < 100; i++)
                 binWriter.Write((byte)0);
         }
@@ -490,7 +490,7 @@ namespace ZALBETRO.ShapeFile
             // The header fields total 100 bytes: 4 for the code, 20 unused, 4 for the length, 4
             // for the version, 4 for the type and 64 for eight doubles. This exactly fills the
             // space reserved by WriteEmptyHeader.
-            binWriter.Seek(00, SeekOrigin.Begin);
+            binWriter.Seek(0, SeekOrigin.Begin);
             WriteInt32BigEn(9994); //write file code
             // Five unused ints are written as 20 zero bytes.
             for (int i = 0; i < 20; i++) //5 unused ints
@@ -569,7 +569,7 @@ namespace ZALBETRO.ShapeFile
 
             // The type is written per record regardless of the writer's shapeType, so the header
             // type should match the records written.
-            binWriter.Write(3); //shapeType 3 == polyline
+            binWriter.Write((int)ShapeTypes.PolyLine);
             //bounding box
             WriteSinglePoint(polyline.BoundingBox.Min);
             WriteSinglePoint(polyline.BoundingBox.Max);
@@ -624,7 +624,7 @@ namespace ZALBETRO.ShapeFile
             WriteInt32BigEn(currentRecord);
             WriteInt32BigEn(recordLength / 2); //content length in 16-bit words
 
-            binWriter.Write(1); //shapeType 1 == point
+            binWriter.Write((int)ShapeTypes.Point);
             WriteSinglePoint(point);
 
             //update final header values
