@@ -501,24 +501,19 @@ Public Class clsTin
     ''' corners as x,y doubles, then two zero doubles.
     ''' </summary>
     Public Function writeThiesen(ByVal outFileName As String, ByVal dBuffer As Double) As Boolean
-        Dim lodX, hidX, lodY, hidY, px, py, xa, ya, xbd, ybd, ytd, x1, y1 As Double
-        Dim tCenter1 As Boolean
+        Dim lodX, hidX, lodY, hidY, px, py, xa, ya, xbd, ybd, lastSide, x1, y1 As Double
+        Dim firstInside As Boolean
         Dim voidD As Double = 0
         Dim lastTriangle As clsTriangle = Nothing
         Dim hullEdge As clsHEdge = Nothing
         Dim pCol As New List(Of clsPoint)
         Dim intPnt As clsPoint = Nothing
-        Dim lastPoint As clsPoint = Nothing
+        Dim firstPoint As clsPoint = Nothing
         Dim lastPnt As clsPoint = Nothing
         Dim lastInside As Boolean
         Dim thiessenW As New System.IO.BinaryWriter(System.IO.File.Open(outFileName, IO.FileMode.Create))
-        Dim numSegs As Double
-        Dim segInt As Integer
         Try
-            numSegs = Math.Floor(Math.Log10(_vList.Count - 4))
-            segInt = 1
-            If numSegs > 1 Then segInt = CInt(Math.Pow(10.0#, numSegs - 1))
-            ' Corners are the getCenter1 points of the triangles around the vertex, clipped to the
+            ' Corners are the getCircumcenter points of the triangles around the vertex, clipped to the
             ' data extents grown by dBuffer on every side. With xmin 0, xmax 100 and dBuffer 10,
             ' the window runs from -10 to 110.
             lodX = _xmin - dBuffer : lodY = _ymin - dBuffer
@@ -530,23 +525,23 @@ Public Class clsTin
                 lastPnt = Nothing
                 Dim startEdge As clsHEdge = v1.he
                 Dim firstTriangle As clsTriangle = startEdge.triangle
-                firstTriangle.getCenter1(_vList, px, py)
+                firstTriangle.getCircumcenter(_vList, px, py)
                 ' The comparisons are strict, so a centre exactly on the window edge counts as
                 ' outside. Inside points get flag 0 and outside points -1, and outside points are
-                ' never written. lastPoint keeps a copy of the first centre for closing the ring.
+                ' never written. firstPoint keeps a copy of the first centre for closing the ring.
                 If px > lodX And px < hidX And py > lodY And py < hidY Then
                     intPnt = New clsPoint(px, py, 0)
-                    lastPoint = New clsPoint(px, py, 0)
+                    firstPoint = New clsPoint(px, py, 0)
                     pCol.Add(intPnt)
                     lastPnt = intPnt
                     lastInside = True
-                    tCenter1 = True
+                    firstInside = True
                 Else
                     intPnt = New clsPoint(px, py, -1)
-                    lastPoint = New clsPoint(px, py, -1)
+                    firstPoint = New clsPoint(px, py, -1)
                     lastPnt = intPnt
                     lastInside = False
-                    tCenter1 = False
+                    firstInside = False
                 End If
                 ' twinHE.nextHE.nextHE moves to the next halfedge arriving at v1 in the
                 ' neighbouring triangle. Data vertices lie inside the bounding diamond, so every
@@ -554,7 +549,7 @@ Public Class clsTin
                 Dim countEdge As clsHEdge = startEdge.twinHE.nextHE.nextHE
                 While Not countEdge Is startEdge
                     Dim curTriangle As clsTriangle = countEdge.triangle
-                    curTriangle.getCenter1(_vList, px, py)
+                    curTriangle.getCircumcenter(_vList, px, py)
                     If px > lodX And px < hidX And py > lodY And py < hidY Then
                         intPnt = New clsPoint(px, py, 0)
                         If lastInside Then
@@ -724,11 +719,11 @@ Public Class clsTin
                     countEdge = countEdge.twinHE.nextHE.nextHE
                 End While
                 'if the lastinside and fistinside were different, two more segments are needed
-                If lastInside <> tCenter1 Then
+                If lastInside <> firstInside Then
                     If lastInside Then
-                        x1 = lastPoint.x : y1 = lastPoint.y
+                        x1 = firstPoint.x : y1 = firstPoint.y
                     Else
-                        x1 = lastPnt.x : y1 = lastPnt.y : lastPnt = lastPoint
+                        x1 = lastPnt.x : y1 = lastPnt.y : lastPnt = firstPoint
                     End If
                     If x1 <= lodX Then
                         xa = (y1 - lastPnt.y) / (x1 - lastPnt.x) : ya = lastPnt.y - xa * lastPnt.x
@@ -772,17 +767,17 @@ Public Class clsTin
                 End If
                 ' done with triangle
                 ' write segments into file 
-                ytd = 0
+                lastSide = 0
                 For cpPointID As Integer = 0 To pCol.Count - 1
                     lastPnt = pCol(cpPointID)
                     If lastPnt.z = 0 Then
-                        thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : ytd = lastPnt.z
+                        thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : lastSide = lastPnt.z
                     Else
-                        If ytd = 0 Then
-                            thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : ytd = lastPnt.z
+                        If lastSide = 0 Then
+                            thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : lastSide = lastPnt.z
                         Else
-                            If ytd <> lastPnt.z Then
-                                Select Case ytd
+                            If lastSide <> lastPnt.z Then
+                                Select Case lastSide
                                     Case 1
                                         thiessenW.Write(lodX) : thiessenW.Write(lodY)
                                     Case 2
@@ -792,21 +787,21 @@ Public Class clsTin
                                     Case 4
                                         thiessenW.Write(hidX) : thiessenW.Write(lodY)
                                 End Select
-                                thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : ytd = lastPnt.z
+                                thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : lastSide = lastPnt.z
                             Else
-                                thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : ytd = lastPnt.z
+                                thiessenW.Write(lastPnt.x) : thiessenW.Write(lastPnt.y) : lastSide = lastPnt.z
                             End If
                         End If
                     End If
                 Next
                 ' Closes the ring. If the last and first written points are crossings on different
                 ' sides, the corner for the last side is added.
-                If ytd <> 0 Then
+                If lastSide <> 0 Then
                     lastPnt = pCol(0)
                     If lastPnt.z <> 0 Then
-                        If lastPnt.z <> ytd Then
+                        If lastPnt.z <> lastSide Then
                             ' if the start and end points are different flag 
-                            Select Case ytd
+                            Select Case lastSide
                                 Case 1
                                     thiessenW.Write(lodX)
                                     thiessenW.Write(lodY)
@@ -845,12 +840,7 @@ Public Class clsTin
     Public Function writeTriangles(ByVal triFileName As String) As Boolean
         Dim thisTriangle As clsTriangle
         Dim triangleW As New System.IO.BinaryWriter(System.IO.File.Open(triFileName, IO.FileMode.Create))
-        Dim numSegs As Double
-        Dim segInt As Integer
         Try
-            numSegs = Math.Floor(Math.Log10(_vList.Count - 4))
-            segInt = 1
-            If numSegs > 1 Then segInt = CInt(Math.Pow(10.0#, numSegs - 1))
 
             triangleW.Write(_xmin) : triangleW.Write(_ymin) : triangleW.Write(_zmin)
             triangleW.Write(_xmax) : triangleW.Write(_ymax) : triangleW.Write(_zmax)
@@ -878,9 +868,6 @@ Public Class clsTin
 
     Private Function processPoints(ByRef binReader As System.IO.BinaryReader, ByVal pntNum As Integer) As Boolean
         Try
-            Dim numSegs As Double = Math.Floor(Math.Log10(pntNum))
-            Dim segInt As Integer = 1
-            If numSegs > 1 Then segInt = CInt(Math.Pow(10.0#, numSegs - 1))
             Dim circleTest As Double
             Dim s2 As clsHEdge
             Dim xd, yd As Double
@@ -1306,19 +1293,19 @@ Public Class clsTin
         'starting point to the given point.  A random starting edge would be another approach.
         ' For an X, Y calculation, the triangle contains the point if all three edges give the same sign.
         Try
-            Dim hit_ed As clsHEdge
+            Dim startEdge As clsHEdge
             Dim incounter As Boolean
             Dim leftright As Double
 
             'find coordinates of a vertex near the target point to start searching
-            hit_ed = _vList.Item(0).he
-            Do Until (hit_ed.twinHE Is Nothing)
-                hit_ed = hit_ed.twinHE.nextHE.nextHE
+            startEdge = _vList.Item(0).he
+            Do Until (startEdge.twinHE Is Nothing)
+                startEdge = startEdge.twinHE.nextHE.nextHE
             Loop
             'Begin Dynamic Sampling to find the correct starting point
             '  to speed up location of points in huge datasets
-            Dim i_numSamplesInt As Integer
-            i_numSamplesInt = 0
+            Dim sampleIndex As Integer
+            sampleIndex = 0
             ' _samples is not reset while the TIN has 100 or more triangles, so it only grows. The
             ' loop stops at the first value where 11 * s^3 * 32 is at least the triangle count;
             ' with 1000 triangles, s = 1 gives 352 and s = 2 gives 2816, so 2 samples are taken.
@@ -1332,77 +1319,77 @@ Public Class clsTin
             Dim seedDistance As Double, distance As Double
             ' Squared distances are compared, so no square root is needed. Each candidate is
             ' measured to the vertex its halfedge arrives at.
-            seedDistance = (x - _vList.Item(hit_ed.v2 - 1).x) * (x - _vList.Item(hit_ed.v2 - 1).x) + (y - _vList.Item(hit_ed.v2 - 1).y) * (y - _vList.Item(hit_ed.v2 - 1).y)
+            seedDistance = (x - _vList.Item(startEdge.v2 - 1).x) * (x - _vList.Item(startEdge.v2 - 1).x) + (y - _vList.Item(startEdge.v2 - 1).y) * (y - _vList.Item(startEdge.v2 - 1).y)
             If _lastTriangle IsNot Nothing Then
                 distance = (x - _vList.Item(_lastTriangle.he.v2 - 1).x) * (x - _vList.Item(_lastTriangle.he.v2 - 1).x) + (y - _vList.Item(_lastTriangle.he.v2 - 1).y) * (y - _vList.Item(_lastTriangle.he.v2 - 1).y)
                 If (distance < seedDistance) Then       ' the last triangle added is closer
                     seedDistance = distance
-                    hit_ed = _lastTriangle.he
+                    startEdge = _lastTriangle.he
                 End If
             End If
             Dim randGen As New Random()       'we randomly choose sample points
             For i As Integer = 0 To _samples - 1
                 ' Random.Next excludes its upper bound, and the lower bound 4 keeps the bounding
                 ' vertices out of the sample.
-                i_numSamplesInt = randGen.Next(4, _vList.Count)
-                distance = (x - _vList.Item(i_numSamplesInt).x) * (x - _vList.Item(i_numSamplesInt).x) + (y - _vList.Item(i_numSamplesInt).y) * (y - _vList.Item(i_numSamplesInt).y)
+                sampleIndex = randGen.Next(4, _vList.Count)
+                distance = (x - _vList.Item(sampleIndex).x) * (x - _vList.Item(sampleIndex).x) + (y - _vList.Item(sampleIndex).y) * (y - _vList.Item(sampleIndex).y)
                 If distance < seedDistance Then                                   'find the closest to the point.
                     seedDistance = distance
-                    hit_ed = _vList.Item(i_numSamplesInt).he
+                    startEdge = _vList.Item(sampleIndex).he
                 End If
             Next
 
             'Now the line of sight crawl can begin tracking to target
             Dim startS, endS As clsVertex
-            startS = _vList(hit_ed.nextHE.nextHE.v2 - 1)
-            endS = _vList(hit_ed.v2 - 1)
+            startS = _vList(startEdge.nextHE.nextHE.v2 - 1)
+            endS = _vList(startEdge.v2 - 1)
             ' A point equal to a vertex returns Nothing, so duplicate points are dropped.
             If startS.x = x And startS.y = y Then Return Nothing
             If endS.x = x And endS.y = y Then Return Nothing
-            Dim triangle3 As clsTriangle = Nothing
+            Dim foundTriangle As clsTriangle = Nothing
             incounter = False
-            leftright = RightOf(hit_ed, x, y)
+            leftright = RightOf(startEdge, x, y)
             If (leftright = 0) Then
                 ' is the point on the line, but inside the line not extensions beyond
                 If (((startS.x < x) = (x < endS.x)) And ((startS.y < y) = (y < endS.y))) Then
                     ' if so return
-                    Return hit_ed
+                    Return startEdge
                 End If
             ElseIf leftright > 0 Then
                 ' it points away in the wrong direction, so flip the segment
-                hit_ed = hit_ed.twinHE
+                startEdge = startEdge.twinHE
             End If
-            Dim M_EDGE As clsHEdge = hit_ed
-            Dim hitVertex As Boolean
-            hitVertex = False
+            Dim walkEdge As clsHEdge = startEdge
+            Dim inTriangle As Boolean
+            inTriangle = False
 
-            Do While Not hitVertex
-                startS = _vList(M_EDGE.nextHE.nextHE.v2 - 1)
-                endS = _vList(M_EDGE.v2 - 1)
-                Dim pointE As clsVertex = _vList(M_EDGE.nextHE.v2 - 1)
+            Do While Not inTriangle
+                startS = _vList(walkEdge.nextHE.nextHE.v2 - 1)
+                endS = _vList(walkEdge.v2 - 1)
+                Dim pointE As clsVertex = _vList(walkEdge.nextHE.v2 - 1)
                 If (pointE.x = x And pointE.y = y) Then
                     ' if point is directly on top of a vertex skip everything and exit with a null
                     Return Nothing
                 End If
                 ' Gives the orientation of the point with respect to the other two edges
-                Dim rtStart1 As Double = RightOf(M_EDGE.nextHE, x, y)
-                Dim rtEnde1 As Double = RightOf(M_EDGE.nextHE.nextHE, x, y)
+                Dim rtStart1 As Double = RightOf(walkEdge.nextHE, x, y)
+                Dim rtEnde1 As Double = RightOf(walkEdge.nextHE.nextHE, x, y)
                 If rtStart1 = 0 Then
                     ' if point is on the line but not inside the line extensions
                     If (((endS.x < x) = (x < pointE.x)) And ((endS.y < y) = (y < pointE.y))) Then
-                        Return M_EDGE.nextHE                 ' return the next edge around
+                        Return walkEdge.nextHE                 ' return the next edge around
                     End If
                 ElseIf rtEnde1 = 0 Then
                     ' if point is on the line but not inside the line extensions
                     If (((pointE.x < x) = (x < startS.x)) And ((pointE.y < y) = (y < startS.y))) Then ' if so return
-                        Return M_EDGE.nextHE.nextHE            ' return the next edge up
+                        Return walkEdge.nextHE.nextHE            ' return the next edge up
                     End If
                 End If
 
                 ' When both other edges give non-positive values, the point lies in this triangle.
                 ' Otherwise the walk crosses the edge whose value is positive. When both are
                 ' positive, the sign of the dot product of the point-to-apex vector with the
-                ' M_EDGE direction picks one.
+                ' walkEdge direction picks one.
                 If (rtStart1 > 0.0) Then
                     If (rtEnde1 > 0.0) Then
                         ' test whether the dot product decides the direction of the walk
@@ -1415,20 +1402,20 @@ Public Class clsTin
                         incounter = False
                     Else
                         ' the point is inside this triangle
-                        hitVertex = True
-                        triangle3 = M_EDGE.triangle
+                        inTriangle = True
+                        foundTriangle = walkEdge.triangle
                     End If
                 End If
                 If incounter Then
                     ' Each move crosses into the next triangle through a twin. The crossed edge
                     ' had a positive value, so its twin is negative and the point stays on the
-                    ' non-positive side of M_EDGE.
-                    M_EDGE = M_EDGE.nextHE.twinHE
+                    ' non-positive side of walkEdge.
+                    walkEdge = walkEdge.nextHE.twinHE
                 Else
-                    M_EDGE = M_EDGE.nextHE.nextHE.twinHE
+                    walkEdge = walkEdge.nextHE.nextHE.twinHE
                 End If
             Loop
-            Return triangle3
+            Return foundTriangle
         Catch ex As Exception
             MsgBox("Error in locatePoint: " & ex.Message)
             Return Nothing
@@ -1470,46 +1457,30 @@ Public Class clsTin
             Dim envData As System.IO.BinaryReader
             envStream = New System.IO.FileStream(envFName, IO.FileMode.Open, IO.FileAccess.Read)
             envData = New System.IO.BinaryReader(envStream)
-            Dim verInt, i As Integer
-            i = readEndianInt(envData)           ' nodes
-            _nodes = i
-            i = readEndianInt(envData)           ' triangles
-            _triangles = i
-            i = readEndianInt(envData)           ' convex hull
-            _chull = i
-            i = readEndianInt(envData)           ' unused
-            i = readEndianInt(envData)           ' dtriangles
-            _dtriangles = i
-            i = readEndianInt(envData)           ' dnodes
-            _dnodes = i
-            i = readEndianInt(envData)           ' snodes
-            _snodes = i
-            Dim s As Single
-            s = readEndianSng(envData)           ' zmin
-            _zmin = s
-            s = readEndianSng(envData)           ' zmax
-            _zmax = s
-            i = readEndianInt(envData)           ' unused
+            _nodes = readEndianInt(envData)           ' nodes
+            _triangles = readEndianInt(envData)           ' triangles
+            _chull = readEndianInt(envData)           ' convex hull
+            readEndianInt(envData)           ' unused
+            _dtriangles = readEndianInt(envData)           ' dtriangles
+            _dnodes = readEndianInt(envData)           ' dnodes
+            _snodes = readEndianInt(envData)           ' snodes
+            _zmin = readEndianSng(envData)           ' zmin
+            _zmax = readEndianSng(envData)           ' zmax
+            readEndianInt(envData)           ' unused
 
-            Dim d As Double
-            d = readEndianDbl(envData)           ' xmin
-            _xmin = d
-            d = readEndianDbl(envData)           ' ymin
-            _ymin = d
-            d = readEndianDbl(envData)           ' xmax
-            _xmax = d
-            d = readEndianDbl(envData)           ' ymax
-            _ymax = d
+            _xmin = readEndianDbl(envData)           ' xmin
+            _ymin = readEndianDbl(envData)           ' ymin
+            _xmax = readEndianDbl(envData)           ' xmax
+            _ymax = readEndianDbl(envData)           ' ymax
 
-            i = readEndianInt(envData)           ' unused
-            i = readEndianInt(envData)           ' unused
-            i = readEndianInt(envData)           ' unused
-            i = readEndianInt(envData)           ' unused
-            verInt = readEndianInt(envData)           ' version number
-            _version = verInt
-            i = readEndianInt(envData)           ' unused
-            i = readEndianInt(envData)           ' unused
-            i = readEndianInt(envData)           ' unused
+            readEndianInt(envData)           ' unused
+            readEndianInt(envData)           ' unused
+            readEndianInt(envData)           ' unused
+            readEndianInt(envData)           ' unused
+            _version = readEndianInt(envData)           ' version number
+            readEndianInt(envData)           ' unused
+            readEndianInt(envData)           ' unused
+            readEndianInt(envData)           ' unused
 
             envData.Close()
             envStream.Close()
@@ -1644,7 +1615,7 @@ Public Class clsTin
                     _tList(t).he.nextHE.nextHE.twinHE = Nothing
                 End If
             Next
-            tedgStream.Close()
+            tedgData.Close()
             tedgStream.Close()
         End If
     End Sub
@@ -1731,9 +1702,9 @@ Public Class clsTin
             Next
             tmskData.Close()
             'the Int array is the quickest to build the bit array from
-            Dim seBArr As System.Collections.BitArray = New System.Collections.BitArray(tmskIntArr)
+            Dim maskBits As System.Collections.BitArray = New System.Collections.BitArray(tmskIntArr)
             For t As Integer = 0 To _mskEndIndex - 1                               'sets the inda property for each triangle
-                tList(t).inDA = Not seBArr.Get(t)
+                tList(t).inDA = Not maskBits.Get(t)
             Next
             tmsxStream.Close()
             tmskStream.Close()
@@ -1844,7 +1815,6 @@ Public Class clsTin
         Dim edgData As New System.IO.BinaryWriter(System.IO.File.Open(edgFName, IO.FileMode.Create))
 
         Dim edge As clsHEdge
-        Dim out_tedg As Integer
         For cCount As Integer = 0 To _tList.Count - 1
             writeEndianInt(_tList(cCount).he.v2, triData)
             writeEndianInt(_tList(cCount).he.nextHE.v2, triData)
@@ -1852,27 +1822,21 @@ Public Class clsTin
 
             edge = _tList(cCount).he.twinHE
             If edge Is Nothing Then
-                out_tedg = 0
-                writeEndianInt(out_tedg, edgData)
+                writeEndianInt(0, edgData)
             Else
-                out_tedg = edge.index
-                writeEndianInt(out_tedg, edgData)
+                writeEndianInt(edge.index, edgData)
             End If
             edge = _tList(cCount).he.nextHE.twinHE
             If edge Is Nothing Then
-                out_tedg = 0
-                writeEndianInt(out_tedg, edgData)
+                writeEndianInt(0, edgData)
             Else
-                out_tedg = edge.index
-                writeEndianInt(out_tedg, edgData)
+                writeEndianInt(edge.index, edgData)
             End If
             edge = _tList(cCount).he.nextHE.nextHE.twinHE
             If edge Is Nothing Then
-                out_tedg = 0
-                writeEndianInt(out_tedg, edgData)
+                writeEndianInt(0, edgData)
             Else
-                out_tedg = edge.index
-                writeEndianInt(out_tedg, edgData)
+                writeEndianInt(edge.index, edgData)
             End If
         Next
 

@@ -10,7 +10,7 @@ Public Class clsTriangle
     ''' <summary>
     ''' The centre of the circle through the triangle's three vertices (1-based numbers into vList).
     ''' </summary>
-    Public Sub getCenter1(ByVal vList As List(Of clsVertex), ByRef px As Double, ByRef py As Double)
+    Public Sub getCircumcenter(ByVal vList As List(Of clsVertex), ByRef px As Double, ByRef py As Double)
         Dim a As clsVertex = vList(he.v2 - 1)
         Dim b As clsVertex = vList(he.nextHE.v2 - 1)
         Dim c As clsVertex = vList(he.nextHE.nextHE.v2 - 1)
