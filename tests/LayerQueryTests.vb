@@ -93,7 +93,7 @@ Public Class LayerQueryTests
         ' The toolbar's layer combo lists the surfaces; the one chosen becomes the active layer.
         Helpers.formCommand.Application = m_app
         Helpers.formCommand.ListSurfaceLayers()
-        Helpers.formCommand.frl.SelectedItem = "surf"
+        Helpers.formCommand.LayerCombo.SelectedItem = "surf"
         Assert.Equal("surf", CoreHolder.g_strActiveLayer)
     End Sub
 

@@ -112,8 +112,8 @@ Namespace FenlaNia
 
                 Dim lrv As Integer = ETHelperFunctions.formCommand.Handle.ToInt32
                 ' ArcMap places the window whose handle this property returns on the toolbar; the
-                ' value returned is that of formCommand.frl.
-                lrv = ETHelperFunctions.formCommand.frl.Handle.ToInt32
+                ' value returned is that of formCommand.LayerCombo.
+                lrv = ETHelperFunctions.formCommand.LayerCombo.Handle.ToInt32
 
                 Return lrv
 

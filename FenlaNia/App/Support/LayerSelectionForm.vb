@@ -41,7 +41,7 @@ Partial Friend Class LayerSelectionForm
     ''' <summary>
     ''' The layer combo: the window that ETSCommand (the toolbar's tool control) hands the host.
     ''' </summary>
-    Public ReadOnly Property frl() As ComboBox
+    Public ReadOnly Property LayerCombo() As ComboBox
         Get
             Return LayerComboBox
         End Get
