@@ -1,6 +1,6 @@
 Namespace App.Support
 Module HtmlHelpModule
-    Private hwndHelp As String
+    Private sHelpFile As String
     Private returnValue As Integer
     Const HH_DISPLAY_TOPIC As Int32 = &H0 ': Display a topic of the help file
     Const HH_SET_WIN_TYPE As Int32 = &H4
@@ -19,9 +19,9 @@ Module HtmlHelpModule
     Sub ET_ShowHelp(ByVal hwndCaller As Integer, ByRef sTopic As String)
         ' The help file path is the install directory joined directly to the resource text, with
         ' no separator added here.
-        hwndHelp = b.InstallInfo.Info.DirectoryPath + ResourceStrings.uj(6770)
+        sHelpFile = b.InstallInfo.Info.DirectoryPath + ResourceStrings.uj(6770)
 
-        returnValue = HtmlHelpA(hwndCaller, hwndHelp, HH_DISPLAY_TOPIC, sTopic)
+        returnValue = HtmlHelpA(hwndCaller, sHelpFile, HH_DISPLAY_TOPIC, sTopic)
 
     End Sub
 End Module
