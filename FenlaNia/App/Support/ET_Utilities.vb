@@ -4,7 +4,7 @@ Imports System.Reflection
 Imports System.Configuration.Install
 
 Namespace App.Support
-Module WebServiceTypeModule
+Module WorkspaceTypeModule
 
     '**********************************************************************************************
     ' ET_GetWSType
@@ -49,7 +49,7 @@ Module StyleParsingModule
     ''' One shared generator for the module, so successive colour requests continue a single random
     ''' sequence.
     ''' </summary>
-    Private ep As New Random
+    Private rndColor As New Random
 
     Public Function getDashStyle(ByVal dashString As String) As System.Drawing.Drawing2D.DashStyle
         'converts saved style to correct enumeration for dashstyle, default to solid
@@ -146,7 +146,7 @@ Module StyleParsingModule
             Dim random_bytes(2) As Byte
 
             'Put three random bytes into the array. 
-            ep.NextBytes(random_bytes)
+            rndColor.NextBytes(random_bytes)
 
             'Convert the bytes into a color. 
             Return Color.FromArgb( _
