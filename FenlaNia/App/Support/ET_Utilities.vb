@@ -150,9 +150,9 @@ Module StyleParsingModule
 
             'Convert the bytes into a color. 
             Return Color.FromArgb( _
-                CInt(random_bytes(0)), _
-                CInt(random_bytes(1)), _
-                CInt(random_bytes(2)))
+                random_bytes(0), _
+                random_bytes(1), _
+                random_bytes(2))
         Catch ex As Exception
         End Try
     End Function
