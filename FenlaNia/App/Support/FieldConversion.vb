@@ -65,35 +65,35 @@ Partial Module FieldConversion
 
             Dim iCount As Integer
             Dim pField As IField
-            Dim pTrunFName As String
+            Dim sTrunFName As String
             For iCount = 0 To pFields.FieldCount - 1
                 pField = pFields.Field(iCount)
 
-                Dim pOldField As String = pField.Name
-                Dim pNewField As String
+                Dim sOldFName As String = pField.Name
+                Dim sNewFName As String
 
                 ' Names from dFNameDic apply only when bTrunc is True after the call. Indexes
                 ' missing from the dictionary keep their own name.
                 If bTrunc Then
                     If dFNameDic.ContainsKey(iCount) Then
-                        pNewField = dFNameDic(iCount)
+                        sNewFName = dFNameDic(iCount)
                     Else
-                        pNewField = pOldField
+                        sNewFName = sOldFName
                     End If
                 Else
-                    pNewField = pOldField
+                    sNewFName = sOldFName
                 End If
 
-                pTrunFName = pNewField
-                If InStr(pTrunFName, ":") <> 0 Then
-                    pTrunFName = Replace(pTrunFName, ":", "_")
+                sTrunFName = sNewFName
+                If InStr(sTrunFName, ":") <> 0 Then
+                    sTrunFName = Replace(sTrunFName, ":", "_")
                 End If
-                If Not fieldNameList.Contains(pTrunFName) Then
-                    fieldNameList.Add(pTrunFName)
+                If Not fieldNameList.Contains(sTrunFName) Then
+                    fieldNameList.Add(sTrunFName)
                 End If
 
-                If Not fieldDic.ContainsKey(pOldField) Then
-                    fieldDic.Add(pOldField, pTrunFName)
+                If Not fieldDic.ContainsKey(sOldFName) Then
+                    fieldDic.Add(sOldFName, sTrunFName)
                 End If
 
 
@@ -107,7 +107,7 @@ Partial Module FieldConversion
 
                 Dim pNewFieldEdit As IFieldEdit
                 pNewFieldEdit = pNewClone
-                pNewFieldEdit.Name = pTrunFName
+                pNewFieldEdit.Name = sTrunFName
 
                 pRetFieldsEdit.Field(iCount) = pNewClone
 
@@ -144,57 +144,57 @@ Partial Module FieldConversion
             pRetFieldsEdit = pRetFields
 
 
-            Dim nofdigits As Integer = 0
+            Dim iOutFieldCount As Integer = 0
 
             For i As Integer = 0 To pFields.FieldCount - 1
                 Dim ipField As IField = pFields.Field(i)
                 ' This filter must match the one in the copy loop. FieldCount is sized from it,
                 ' and j fills exactly that many slots.
                 If Not (ipField.Type = esriFieldType.esriFieldTypeRaster Or ipField.Type = esriFieldType.esriFieldTypeBlob Or ipField.Type = esriFieldType.esriFieldTypeGUID Or ipField.Type = esriFieldType.esriFieldTypeGlobalID) Then
-                    nofdigits += 1
+                    iOutFieldCount += 1
                 End If
             Next
-            pRetFieldsEdit.FieldCount = nofdigits
+            pRetFieldsEdit.FieldCount = iOutFieldCount
             Dim fieldNameList As New List(Of String)
 
             Dim iCount As Integer
             Dim pField As IField
-            Dim pTrunFName As String
+            Dim sTrunFName As String
             ' Output index, separate from iCount because skipped fields leave no slot.
             Dim j As Integer = 0
             For iCount = 0 To pFields.FieldCount - 1
                 pField = pFields.Field(iCount)
                 If Not (pField.Type = esriFieldType.esriFieldTypeRaster Or pField.Type = esriFieldType.esriFieldTypeBlob Or pField.Type = esriFieldType.esriFieldTypeGUID Or pField.Type = esriFieldType.esriFieldTypeGlobalID) Then
 
-                    Dim pOldField As String = pField.Name
-                    Dim pNewField As String
+                    Dim sOldFName As String = pField.Name
+                    Dim sNewFName As String
 
                     If bTrunc Then
                         If dFNameDic.ContainsKey(iCount) Then
-                            pNewField = dFNameDic(iCount)
+                            sNewFName = dFNameDic(iCount)
                         Else
-                            pNewField = pOldField
+                            sNewFName = sOldFName
                         End If
                     Else
-                        pNewField = pOldField
+                        sNewFName = sOldFName
                     End If
 
                     ' Truncation runs before colon replacement. The swap is one character for one,
                     ' so the length stays at ten.
-                    If Len(pNewField) > 10 Then
-                        pTrunFName = Left(pNewField, 10)
+                    If Len(sNewFName) > 10 Then
+                        sTrunFName = Left(sNewFName, 10)
 
-                        If InStr(pTrunFName, ":") <> 0 Then
-                            pTrunFName = Replace(pTrunFName, ":", "_")
+                        If InStr(sTrunFName, ":") <> 0 Then
+                            sTrunFName = Replace(sTrunFName, ":", "_")
                         End If
 
-                        If fieldNameList.Contains(pTrunFName) Then
+                        If fieldNameList.Contains(sTrunFName) Then
                             Dim fieldcounter As Integer = 1
-                            Do While fieldNameList.Contains(pTrunFName)
+                            Do While fieldNameList.Contains(sTrunFName)
                                 ' A clash keeps eight characters plus a counter from 1 to 98. For
                                 ' example, ELEVATION_MAX becomes ELEVATION_, then ELEVATIO1, then
                                 ' ELEVATIO2.
-                                pTrunFName = Left(Replace(pNewField, ":", "_"), 8) & CStr(fieldcounter)
+                                sTrunFName = Left(Replace(sNewFName, ":", "_"), 8) & CStr(fieldcounter)
                                 fieldcounter += 1
                                 If fieldcounter > 98 Then
                                     Exit Do
@@ -203,14 +203,14 @@ Partial Module FieldConversion
                         End If
 
                     Else
-                        pTrunFName = pNewField
-                        If InStr(pTrunFName, ":") <> 0 Then
-                            pTrunFName = Replace(pTrunFName, ":", "_")
+                        sTrunFName = sNewFName
+                        If InStr(sTrunFName, ":") <> 0 Then
+                            sTrunFName = Replace(sTrunFName, ":", "_")
                         End If
-                        If fieldNameList.Contains(pTrunFName) Then
+                        If fieldNameList.Contains(sTrunFName) Then
                             Dim fieldcounter As Integer = 1
-                            Do While fieldNameList.Contains(pTrunFName)
-                                pTrunFName = Left(Replace(pNewField, ":", "_"), 8) & CStr(fieldcounter)
+                            Do While fieldNameList.Contains(sTrunFName)
+                                sTrunFName = Left(Replace(sNewFName, ":", "_"), 8) & CStr(fieldcounter)
                                 fieldcounter += 1
                                 If fieldcounter > 98 Then
                                     Exit Do
@@ -218,10 +218,10 @@ Partial Module FieldConversion
                             Loop
                         End If
                     End If
-                    fieldNameList.Add(pTrunFName)
+                    fieldNameList.Add(sTrunFName)
                     ' Add throws if the caller's dictionary already holds this source name. The
                     ' catch then logs the error and the function returns Nothing.
-                    fieldDic.Add(pOldField, pTrunFName)
+                    fieldDic.Add(sOldFName, sTrunFName)
                     Dim pClone As IClone
                     Dim pNewClone As IField
 
@@ -230,7 +230,7 @@ Partial Module FieldConversion
 
                     Dim pNewFieldEdit As IFieldEdit
                     pNewFieldEdit = pNewClone
-                    pNewFieldEdit.Name = pTrunFName
+                    pNewFieldEdit.Name = sTrunFName
 
                     pRetFieldsEdit.Field(j) = pNewClone
 
