@@ -194,7 +194,7 @@ Partial Module FieldConversion
                                 ' A clash keeps eight characters plus a counter from 1 to 98. For
                                 ' example, ELEVATION_MAX becomes ELEVATION_, then ELEVATIO1, then
                                 ' ELEVATIO2.
-                                sTrunFName = Left(Replace(sNewFName, ":", "_"), 8) & CStr(fieldcounter)
+                                sTrunFName = Left(Replace(sNewFName, ":", "_"), 8) & fieldcounter
                                 fieldcounter += 1
                                 If fieldcounter > 98 Then
                                     Exit Do
@@ -210,7 +210,7 @@ Partial Module FieldConversion
                         If fieldNameList.Contains(sTrunFName) Then
                             Dim fieldcounter As Integer = 1
                             Do While fieldNameList.Contains(sTrunFName)
-                                sTrunFName = Left(Replace(sNewFName, ":", "_"), 8) & CStr(fieldcounter)
+                                sTrunFName = Left(Replace(sNewFName, ":", "_"), 8) & fieldcounter
                                 fieldcounter += 1
                                 If fieldcounter > 98 Then
                                     Exit Do

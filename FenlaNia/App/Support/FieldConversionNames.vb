@@ -26,7 +26,7 @@ Partial Module FieldConversion
                 Dim sNew As String = Left(sName, 10)
                 Dim n As Integer = 1
                 While used.Contains(sNew) AndAlso n < 99
-                    sNew = Left(sName, 8) & CStr(n)
+                    sNew = Left(sName, 8) & n
                     n += 1
                 End While
                 used.Add(sNew)
