@@ -924,7 +924,7 @@ Module ETHelperFunctions
 
                 pFC = pFLayer.FeatureClass
 
-                fMinTolerance = ET_CalcFuzzyToleranceFC2(pFC)
+                fMinTolerance = ET_CalcFuzzyToleranceFC(pFC)
             End If
 
             ' validate the max tolerance size

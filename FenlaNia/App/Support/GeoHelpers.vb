@@ -13,13 +13,13 @@ Imports ESRI.ArcGIS.Geometry
 Namespace App.Support
 Partial Module GeoHelpers
 
-    Public Function ET_GetETSVersion(ByRef sArcGIS As String) As String
+    Public Function ET_GetETSVersion(ByRef sVersion As String) As String
         Dim sProduct As String = "Desktop"
         Dim sRuntime As String = "ArcGIS"
 
         ' The version string is returned through the ByRef argument, and the function value is the
         ' product name.
-        sArcGIS = "4.1"
+        sVersion = "4.1"
 
         Return sRuntime & " " & sProduct
 
@@ -152,12 +152,12 @@ Partial Module GeoHelpers
         Dim pMxDoc As IMxDocument
         Dim pMap As IMap
         Dim dTol As Double
-        Dim dDivisor As Double
+        Dim dTolerance As Double
         Dim dWidth As Double
         Dim dHeight As Double
         Dim pSRef As ISpatialReference
         Dim pOutSref As ISpatialReference
-        Dim pCount As Long
+        Dim lCount As Long
 
         pApp = FenlaNia.ETHelperFunctions.m_App
         pArcMap = CType(pApp.Document, IMxDocument)
@@ -171,10 +171,10 @@ Partial Module GeoHelpers
 
             pSRef = pDS.SpatialReference
 
-            pCount = pFC.FeatureCount(Nothing)
+            lCount = pFC.FeatureCount(Nothing)
 
             ' A feature class with no features returns 0 before the extent is read.
-            If pCount = 0 Then
+            If lCount = 0 Then
                 Return 0
             End If
 
@@ -186,7 +186,7 @@ Partial Module GeoHelpers
             pEnvClone = pEnvelope
             If pEnvelope.IsEmpty Then
                 ' An empty extent gets a fixed, very small tolerance instead of 0.
-                dDivisor = 0.000000001
+                dTolerance = 0.000000001
             Else
                 'must be in map units (meters)
                 If ET_CompareSrefWithMapSref(pSRef) = False Then
@@ -208,10 +208,10 @@ Partial Module GeoHelpers
                 End If
                 ' The tolerance is the mean of width and height divided by one million. Example:
                 ' 1000 wide and 500 high gives (1000 + 500) / 2000000 = 0.00075.
-                dDivisor = (dWidth + dHeight) / 2000000
+                dTolerance = (dWidth + dHeight) / 2000000
             End If
 
-            Return dDivisor
+            Return dTolerance
 
         Catch
             LogWriter.ET_WriteLogEntry(Err.Description + ET_GetVerString(), "ET_CalcFuzzyTolerance", False)
@@ -223,25 +223,25 @@ Partial Module GeoHelpers
 
     End Function
 
-    Public Function ET_CalcFuzzyToleranceFC2(ByVal inFeatureClass As IFeatureClass) As Double
+    Public Function ET_CalcFuzzyToleranceFC(ByVal inFeatureClass As IFeatureClass) As Double
 
         Dim pEnvelope As IEnvelope
         Dim pEnvClone As IEnvelope
         Dim dTol As Double
-        Dim dDivisor As Double
+        Dim dTolerance As Double
         Dim dWidth As Double
         Dim dHeight As Double
         Dim pSRef As ISpatialReference
         Dim pOutSref As ISpatialReference
-        Dim pCount As Long
+        Dim lCount As Long
         Dim pDS As IGeoDataset
 
         Try
             pDS = inFeatureClass
             pSRef = pDS.SpatialReference
-            pCount = inFeatureClass.FeatureCount(Nothing)
+            lCount = inFeatureClass.FeatureCount(Nothing)
 
-            If pCount = 0 Then
+            If lCount = 0 Then
                 Return 0
             End If
 
@@ -250,7 +250,7 @@ Partial Module GeoHelpers
             pEnvelope.SpatialReference = pSRef
             pEnvClone = pEnvelope
             If pEnvelope.IsEmpty Then
-                dDivisor = 0.000000001
+                dTolerance = 0.000000001
             Else
                 'must be in map units (meters)
                 dWidth = pEnvClone.Width
@@ -263,10 +263,10 @@ Partial Module GeoHelpers
                 End If
                 ' No projection is done in this function, so the result is in the feature class's
                 ' own coordinate units.
-                dDivisor = (dWidth + dHeight) / 2000000
+                dTolerance = (dWidth + dHeight) / 2000000
             End If
 
-            Return dDivisor
+            Return dTolerance
 
         Catch
             LogWriter.ET_WriteLogEntry(Err.Description + ET_GetVerString(), "ET_CalcFuzzyToleranceFC2", False)
@@ -283,7 +283,7 @@ Partial Module GeoHelpers
     Public Function ET_CalcFuzzyToleranceEnvelope(ByVal inEnvelope As IEnvelope) As Double
 
         Dim dTol As Double
-        Dim dDivisor As Double
+        Dim dTolerance As Double
         Dim dWidth As Double
         Dim dHeight As Double
 
@@ -295,18 +295,18 @@ Partial Module GeoHelpers
                 dWidth = inEnvelope.Width
                 dHeight = inEnvelope.Height
 
-                ' The same rules apply as in ET_CalcFuzzyToleranceFC2: a zero or negative side
+                ' The same rules apply as in ET_CalcFuzzyToleranceFC: a zero or negative side
                 ' gives 0, an empty envelope gives 0.000000001, and the result is in the
                 ' envelope's own units.
                 If dWidth <= 0 Or dHeight <= 0 Then
                     Return 0
                 End If
-                dDivisor = (dWidth + dHeight) / 2000000
+                dTolerance = (dWidth + dHeight) / 2000000
             Else
-                dDivisor = 0.000000001
+                dTolerance = 0.000000001
             End If
 
-            Return dDivisor
+            Return dTolerance
 
         Catch
             LogWriter.ET_WriteLogEntry(Err.Description + ET_GetVerString(), "ET_CalcFuzzyToleranceEnvelope", False)
