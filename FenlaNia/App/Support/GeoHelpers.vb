@@ -148,7 +148,6 @@ Partial Module GeoHelpers
         Dim pEnvelope As IEnvelope
         Dim pEnvClone As IEnvelope
         Dim pApp As ESRI.ArcGIS.Framework.IApplication
-        Dim pArcMap As ESRI.ArcGIS.ArcMapUI.IMxDocument
         Dim pMxDoc As IMxDocument
         Dim pMap As IMap
         Dim dTol As Double
@@ -156,12 +155,10 @@ Partial Module GeoHelpers
         Dim dWidth As Double
         Dim dHeight As Double
         Dim pSRef As ISpatialReference
-        Dim pOutSref As ISpatialReference
         Dim lCount As Long
 
         pApp = FenlaNia.ETHelperFunctions.m_App
-        pArcMap = CType(pApp.Document, IMxDocument)
-        pMxDoc = pArcMap
+        pMxDoc = pApp.Document
         pMap = pMxDoc.FocusMap
 
         Try
@@ -194,8 +191,7 @@ Partial Module GeoHelpers
                     ' report a mismatch. ET_CompareGCS returns True whenever either side is an
                     ' unknown coordinate system, so such extents are never projected.
                     If ET_CompareGCS(pSRef, pMap.SpatialReference) = False Then
-                        pOutSref = pMap.SpatialReference
-                        pEnvClone.Project(pOutSref)
+                        pEnvClone.Project(pMap.SpatialReference)
                     End If
                 End If
                 dWidth = pEnvClone.Width
@@ -217,7 +213,7 @@ Partial Module GeoHelpers
             LogWriter.ET_WriteLogEntry(Err.Description + ET_GetVerString(), "ET_CalcFuzzyTolerance", False)
             Return 0
         Finally
-            ET_ReleaseObject(pArcMap)
+            ET_ReleaseObject(pMxDoc)
             ET_ReleaseObject(pMap)
         End Try
 
@@ -618,9 +614,7 @@ Partial Module GeoHelpers
                 .Geometry = pGeometry
             End With
 
-            Dim iCount As Integer = pFeatureClass.FeatureCount(pSpatialFilter)
-
-            Return iCount
+            Return pFeatureClass.FeatureCount(pSpatialFilter)
 
         Catch ex As Exception
             ' Errors also return 0, so a failed query cannot be told apart from one that has no
@@ -665,9 +659,7 @@ Partial Module GeoHelpers
             ' With recycling off, each feature from the cursor is a separate object and can be
             ' kept after the cursor moves on. The caller owns the cursor. Nothing means the search
             ' failed.
-            Dim pCursor As IFeatureCursor = pFeatureClass.Search(pSpatialFilter, False)
-
-            Return pCursor
+            Return pFeatureClass.Search(pSpatialFilter, False)
 
         Catch ex As Exception
             Return Nothing
@@ -683,7 +675,7 @@ Partial Module GeoHelpers
             If Not o Is Nothing Then
                 ' ReleaseComObject throws for objects that are not COM wrappers, and the empty
                 ' Catch swallows that. The caller's variable is not set to Nothing.
-                Dim iRefCount As Integer = System.Runtime.InteropServices.Marshal.ReleaseComObject(o)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(o)
             End If
         Catch
         Finally
@@ -714,8 +706,7 @@ Partial Module GeoHelpers
                 Return False
             End If
         Catch
-            Dim sMessage As String = Err.Description + ET_GetVerString()
-            LogWriter.ET_WriteLogEntry(sMessage, "ET_FCHasZ", False)
+            LogWriter.ET_WriteLogEntry(Err.Description + ET_GetVerString(), "ET_FCHasZ", False)
             Return False
         Finally
             pFields = Nothing
@@ -747,8 +738,7 @@ Partial Module GeoHelpers
                 Return False
             End If
         Catch
-            Dim sMessage As String = Err.Description + ET_GetVerString()
-            LogWriter.ET_WriteLogEntry(sMessage, "ET_FCHasM", False)
+            LogWriter.ET_WriteLogEntry(Err.Description + ET_GetVerString(), "ET_FCHasM", False)
             Return False
         Finally
             pFields = Nothing
