@@ -794,7 +794,7 @@ Partial Module GeoHelpers
 
         Dim browser As String = String.Empty
         Dim key As Microsoft.Win32.RegistryKey = Nothing
-        Dim quoteChar As String = System.Convert.ToChar(34)
+        Dim quoteChar As String = ControlChars.Quote
 
         Try
             'read default browser path from win xp registry key
@@ -869,24 +869,24 @@ Partial Module GeoHelpers
             'check to see if we have any connection strings
             Dim sConnections As String
 
-            sConnections = ConfigValues.bGetRegValue(-2147483646, "SOFTWARE\FenlaNia\Connections", "0", "")   'LM
+            sConnections = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.LocalMachine, "SOFTWARE\FenlaNia\Connections", "0", "")   'LM
             If sConnections = "" Then
-                sConnections = ConfigValues.bGetRegValue(-2147483647, "Software\FenlaNia\Connections", "0", "")   'CU
+                sConnections = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\FenlaNia\Connections", "0", "")   'CU
                 If sConnections = "" Then
                     'nothing to import from 2.0
                     Exit Sub
                 Else
                     'Read the Key-Values
-                    Dim invalued As String = ConfigValues.bGetRegValue(-2147483647, "Software\FenlaNia", "InValued", "")
-                    Dim outvalued As String = ConfigValues.bGetRegValue(-2147483647, "Software\FenlaNia", "OutValued", "")
+                    Dim invalued As String = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\FenlaNia", "InValued", "")
+                    Dim outvalued As String = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\FenlaNia", "OutValued", "")
 
                     'write to registry
                     Dim bSuc As Boolean = PathHelper.bSetRegValue(sConnections, invalued, outvalued) 'write 3.0 OK
                 End If
             Else
                 'Read the Key-Values
-                Dim invalued As String = ConfigValues.bGetRegValue(-2147483646, "SOFTWARE\FenlaNia", "InValued", "")
-                Dim outvalued As String = ConfigValues.bGetRegValue(-2147483646, "SOFTWARE\FenlaNia", "OutValued", "")
+                Dim invalued As String = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.LocalMachine, "SOFTWARE\FenlaNia", "InValued", "")
+                Dim outvalued As String = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.LocalMachine, "SOFTWARE\FenlaNia", "OutValued", "")
 
                 'write to registry
                 Dim bSuc As Boolean = PathHelper.bSetRegValue(sConnections, invalued, outvalued) 'write 3.0 OK
