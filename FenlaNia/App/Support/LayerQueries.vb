@@ -596,7 +596,7 @@ Partial Module LayerQueries
         Dim bVisibility As Boolean
         Dim bValid As Boolean
         Dim iPos1 As Integer
-        Dim bIsRaster As Boolean
+        Dim bIsSurface As Boolean
 
         Dim m_application As ESRI.ArcGIS.Framework.IApplication
         m_application = FenlaNia.ETHelperFunctions.m_App
@@ -662,25 +662,25 @@ Partial Module LayerQueries
                             ' is counted as invalid.
                             If sPixelType = "CHAR" Then
                                 lInvalidCount = lInvalidCount + 1
-                                bIsRaster = False
+                                bIsSurface = False
                             Else
-                                bIsRaster = True
+                                bIsSurface = True
                             End If
                         Else
                             ' Layers of this enumeration that are not raster layers, such as TINs,
                             ' are accepted on the ETG_IsValidRasterCS test alone, with no pixel
                             ' check.
-                            bIsRaster = True
+                            bIsSurface = True
                         End If
                     Else
                         lInvalidCount = lInvalidCount + 1
-                        bIsRaster = False
+                        bIsSurface = False
                     End If
                 Else
-                    bIsRaster = False
+                    bIsSurface = False
                 End If
 
-                If bIsRaster Then
+                If bIsSurface Then
                     Select Case pTyp
                         Case "Raster"
                             If TypeOf pLayer Is IRasterLayer Then
@@ -813,14 +813,14 @@ Partial Module LayerQueries
                                 pField = pFields.Field(lPos)
                                 pGeometryDef = pField.GeometryDef
                                 If pGeometryDef.HasZ Then
-                                    Dim lFind1 As Integer = pFClass.FindField("A")
-                                    Dim lFind2 As Integer = pFClass.FindField("E")
-                                    Dim lFind3 As Integer = pFClass.FindField("STIN_ID")
+                                    Dim lPosA As Integer = pFClass.FindField("A")
+                                    Dim lPosE As Integer = pFClass.FindField("E")
+                                    Dim lPosStinID As Integer = pFClass.FindField("STIN_ID")
                                     ' This uses the same field rule as ETS_GetETTINLayers (STIN_ID
                                     ' plus A or E) but skips the visibility and
                                     ' ETG_IsValidRasterCS tests. So a layer can get a type here
                                     ' and still be missing from that list.
-                                    If (lFind1 > -1 Or lFind2 > -1) And (lFind3 > -1) Then
+                                    If (lPosA > -1 Or lPosE > -1) And (lPosStinID > -1) Then
                                         ET_SurfaceLayerType = "TIN "
                                         Exit Function
                                     End If
@@ -1127,7 +1127,7 @@ Partial Module LayerQueries
         Dim bVisibility As Boolean
         Dim bValid As Boolean
         Dim iPos1 As Integer
-        Dim bIsRaster As Boolean
+        Dim bIsSurface As Boolean
 
         Dim m_application As ESRI.ArcGIS.Framework.IApplication
         m_application = FenlaNia.ETHelperFunctions.m_App
@@ -1177,19 +1177,19 @@ Partial Module LayerQueries
 
                         If bVisibility Then
                             If ETG_IsValidRasterCS(pLayer) Then
-                                bIsRaster = True
+                                bIsSurface = True
                             Else
                                 ' Hidden layers are never counted as invalid, because the
                                 ' coordinate system test runs only on layers that pass the
                                 ' visibility filter.
                                 lInvalidCount = lInvalidCount + 1
-                                bIsRaster = False
+                                bIsSurface = False
                             End If
                         Else
-                            bIsRaster = False
+                            bIsSurface = False
                         End If
 
-                        If bIsRaster Then
+                        If bIsSurface Then
                             pFClass = pLayer.FeatureClass
                             If pFClass.ShapeType = esriGeometryType.esriGeometryPolygon And pFClass.FeatureType <> esriFeatureType.esriFTAnnotation Then
                                 Dim pFields As IFields
@@ -1201,14 +1201,14 @@ Partial Module LayerQueries
                                 pField = pFields.Field(lPos)
                                 pGeometryDef = pField.GeometryDef
                                 If pGeometryDef.HasZ Then
-                                    Dim lFind1 As Integer = pFClass.FindField("A")
-                                    Dim lFind2 As Integer = pFClass.FindField("E")
-                                    Dim lFind3 As Integer = pFClass.FindField("STIN_ID")
+                                    Dim lPosA As Integer = pFClass.FindField("A")
+                                    Dim lPosE As Integer = pFClass.FindField("E")
+                                    Dim lPosStinID As Integer = pFClass.FindField("STIN_ID")
                                     ' A layer counts as an ET TIN surface only if it has a STIN_ID
                                     ' field and at least one of the fields A or E. FindField gives
                                     ' -1 for a missing field. Example: fields A and STIN_ID
                                     ' qualify; E alone or STIN_ID alone do not.
-                                    If (lFind1 > -1 Or lFind2 > -1) And (lFind3 > -1) Then
+                                    If (lPosA > -1 Or lPosE > -1) And (lPosStinID > -1) Then
                                         ' Names are added without a key, so duplicates are kept.
                                         ' ET_GfenlaNiaLayers removes them when merging.
                                         pSurfaceLayDefCol.Add(pLayer.Name)
