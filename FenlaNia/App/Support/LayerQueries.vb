@@ -944,7 +944,6 @@ Partial Module LayerQueries
         'Returns the TIN layer
         'modified Sept 2010: needs to return TIN layer regardless 
         'of spatial reference (Projected/Unprojected)
-        Dim pTinLayer As ITinLayer = Nothing
         Dim pEnumLayer As IEnumLayer = Nothing
         Dim pLayerDef As ILayer
         Dim pMap As IMap = Nothing
@@ -971,8 +970,7 @@ Partial Module LayerQueries
                 ' returned. Nothing is returned when none matches or on error.
                 If TypeOf pLayerDef Is ITinLayer Then
                     If pLayerDef.Name = sTLName Then
-                        pTinLayer = pLayerDef
-                        ET_GetTinLayer = pTinLayer
+                        ET_GetTinLayer = pLayerDef
                         Exit Function
                     End If
                 End If
@@ -1424,7 +1422,6 @@ SkipLayer:      pLayerDef = pEnumLayer.Next()
         Dim pLayer As IFeatureLayer
         Dim pEnumLayer As IEnumLayer
         Dim pLayerDef As ILayer
-        Dim pFLayer As IFeatureLayer
         Dim pUID As UID
 
         Try
@@ -1461,8 +1458,7 @@ SkipLayer:      pLayerDef = pEnumLayer.Next()
             'loop through the layers
             Do Until pLayer Is Nothing
                 If pLayer.Valid Then
-                    pFLayer = pLayer
-                    If pFLayer Is Nothing OrElse pFLayer.Name <> sName Then GoTo SkipLayer
+                    If pLayer Is Nothing OrElse pLayer.Name <> sName Then GoTo SkipLayer
                     ET_GetLayerType = "Event"
                     Exit Function
                 End If
