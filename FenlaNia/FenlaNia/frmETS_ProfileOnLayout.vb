@@ -985,7 +985,7 @@ Public Class frmETS_ProfileOnLayout
             pMajorTick = createChartLine(mainForm.cControl.xAxis.majorTick)
             pMinorTick = createChartLine(mainForm.cControl.xAxis.minorTick)
             'create the font for the grid labels
-            pTextSymbol = createSymbolFont(mainForm.cControl.xAxis.axizFont, mainForm.cControl.xAxis.tColor)
+            pTextSymbol = createSymbolFont(mainForm.cControl.xAxis.axisFont, mainForm.cControl.xAxis.tColor)
             pTextSymbol.HorizontalAlignment = esriTextHorizontalAlignment.esriTHACenter
             pTextSymbol.VerticalAlignment = esriTextVerticalAlignment.esriTVATop
 
@@ -1154,7 +1154,7 @@ Public Class frmETS_ProfileOnLayout
             pMajorTick = createChartLine(mainForm.cControl.yAxis.majorTick)
             pMinorTick = createChartLine(mainForm.cControl.yAxis.minorTick)
             'create the font for the grid labels
-            pTextSymbol = createSymbolFont(mainForm.cControl.yAxis.axizFont, mainForm.cControl.yAxis.tColor)
+            pTextSymbol = createSymbolFont(mainForm.cControl.yAxis.axisFont, mainForm.cControl.yAxis.tColor)
             pTextSymbol.HorizontalAlignment = esriTextHorizontalAlignment.esriTHARight
             pTextSymbol.VerticalAlignment = esriTextVerticalAlignment.esriTVACenter
             lCounter = 0

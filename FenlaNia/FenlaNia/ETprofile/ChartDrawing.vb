@@ -182,7 +182,7 @@ Namespace FenlaNia.ETprofile
     ''' ten, as the layout does; for example 1000 over 8 labels gives 200.
     ''' </summary>
     Public MustInherit Class ChartAxis
-        Public Property axizFont As Font
+        Public Property axisFont As Font
         Public Property tColor As Color = System.Drawing.Color.Black
         Public Property majorScale As Double
         Public Property minorScale As Double = 1
@@ -200,8 +200,8 @@ Namespace FenlaNia.ETprofile
         Protected Function LabelStep(ByVal range As Double) As Double
             Dim raw As Double = range / Math.Max(numLabels, 1)
             If Not raw > 0 OrElse Double.IsInfinity(raw) Then Return 0
-            Dim zero As Double = 10 ^ Math.Floor(Math.Log10(raw))
-            Dim m As Double = raw / zero
+            Dim magnitude As Double = 10 ^ Math.Floor(Math.Log10(raw))
+            Dim m As Double = raw / magnitude
             If m > 5 Then
                 m = 10
             ElseIf m > 2 Then
@@ -209,7 +209,7 @@ Namespace FenlaNia.ETprofile
             ElseIf m > 1 Then
                 m = 2
             End If
-            Return m * zero
+            Return m * magnitude
         End Function
 
         ''' <summary>
@@ -240,7 +240,7 @@ Namespace FenlaNia.ETprofile
 
         Protected Sub DrawText(ByVal g As Graphics, ByVal text As String, ByVal x As Single, ByVal y As Single)
             Using b As New SolidBrush(tColor)
-                g.DrawString(text, axizFont, b, x, y)
+                g.DrawString(text, axisFont, b, x, y)
             End Using
         End Sub
     End Class
@@ -263,7 +263,7 @@ Namespace FenlaNia.ETprofile
                     DrawTickLine(g, major, New PointF(x, pane.pxTop), New PointF(x, bottom), New PointF(x, bottom), New PointF(x, bottom + len))
                     If major Then
                         Dim text As String = v.ToString(fmt)
-                        DrawText(g, text, x - g.MeasureString(text, axizFont).Width / 2, textTop)
+                        DrawText(g, text, x - g.MeasureString(text, axisFont).Width / 2, textTop)
                     End If
                 End Sub)
         End Sub
@@ -287,7 +287,7 @@ Namespace FenlaNia.ETprofile
                     DrawTickLine(g, major, New PointF(pane.pxLeft, y), New PointF(pane.pxLeft + pane.paneWidth, y), New PointF(pane.pxLeft - len, y), New PointF(pane.pxLeft, y))
                     If major Then
                         Dim text As String = v.ToString(fmt)
-                        Dim size As SizeF = g.MeasureString(text, axizFont)
+                        Dim size As SizeF = g.MeasureString(text, axisFont)
                         DrawText(g, text, textRight - size.Width, y - size.Height / 2)
                     End If
                 End Sub)

@@ -220,11 +220,11 @@ Public Class chartControl
             ' Top visible height in data units. Example: offsetY 500, paneHeight 300, scaleY 0.5
             ' gives 1600.
             Dim valueMax As String = ((m_chartPane.offsetY + m_chartPane.paneHeight) / m_chartPane.scaleY).ToString(fvalue)
-            msMax = e.Graphics.MeasureString(valueMax, m_yAxis.axizFont)
+            msMax = e.Graphics.MeasureString(valueMax, m_yAxis.axisFont)
 
             'Ordenada mínima
             Dim valueMin As String = ((m_chartPane.offsetY / m_chartPane.scaleY)).ToString(fvalue)
-            msMin = e.Graphics.MeasureString(valueMin, m_yAxis.axizFont)
+            msMin = e.Graphics.MeasureString(valueMin, m_yAxis.axisFont)
 
             'Máxima longitud de la ordenada
             Dim widthYmax As Integer = Math.Max(msMax.Width, msMin.Width)
@@ -239,7 +239,7 @@ Public Class chartControl
             valueMax = m_chartPane.xMax.ToString("#,0")
             ' The bottom margin uses only the label height. Example: height 13 and tick 6 give (13
             ' + 6 + 10) \ 10 = 2, so 30.
-            msMax = e.Graphics.MeasureString(valueMax, m_xAxis.axizFont)
+            msMax = e.Graphics.MeasureString(valueMax, m_xAxis.axisFont)
 
             'vMajorMinorLenght
             MaxMajorMinorLenght = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
@@ -574,12 +574,12 @@ Public Class chartControl
             'Ordenada máxima
             Dim valueMax As String = m_maxHeight.ToString(valueString)
             Dim msMax As SizeF
-            msMax = g.MeasureString(valueMax, m_yAxis.axizFont)
+            msMax = g.MeasureString(valueMax, m_yAxis.axisFont)
 
             'Ordenada mínima
             Dim valueMin As String = m_minHeight.ToString(valueString)
             Dim msMin As SizeF 'Tamaño de la cadena
-            msMin = g.MeasureString(valueMin, m_yAxis.axizFont)
+            msMin = g.MeasureString(valueMin, m_yAxis.axisFont)
 
             'Máxima longitud de la ordenada
             Dim widthYmax As Integer = Math.Max(msMax.Width, msMin.Width)
@@ -590,7 +590,7 @@ Public Class chartControl
 
             'Abscisa máxima
             valueMax = m_chartPane.xMax.ToString("#,0")
-            msMax = g.MeasureString(valueMax, m_xAxis.axizFont)
+            msMax = g.MeasureString(valueMax, m_xAxis.axisFont)
             g.Dispose()
 
             'vMajorMinorLenght
@@ -695,7 +695,7 @@ Public Class chartControl
         'Configurar los ejes
         Try
             m_xAxis = New AxisX
-            m_xAxis.axizFont = Configuration2.Settings.AxisXFont
+            m_xAxis.axisFont = Configuration2.Settings.AxisXFont
             m_xAxis.tColor = Configuration2.Settings.AxisXFontColor
             m_xAxis.majorScale = 200
             m_xAxis.minorScale = 5
@@ -735,7 +735,7 @@ Public Class chartControl
         'Configurar los ejes
         Try
             m_yAxis = New AxisY
-            m_yAxis.axizFont = Configuration2.Settings.AxisYFont
+            m_yAxis.axisFont = Configuration2.Settings.AxisYFont
             m_yAxis.tColor = Configuration2.Settings.AxisYFontColor
             m_yAxis.majorScale = 200
             m_yAxis.minorScale = 5
