@@ -15,7 +15,7 @@ Namespace FenlaNia.ETprofile
         Public Const ES_CHARTBOUND As String = ".configExtent"
         Public Const ES_CHARTADDPROFILE As String = ".addProfile"
         Public Const ES_CHARTREMOVEPROFILE As String = ".removeProfile"
-        Public Const ES_CHARTPANING As String = ".ChartMouseWheel"
+        Public Const ES_CHARTWHEEL As String = ".ChartMouseWheel"
         Public Const ES_CHARTZEXTENT As String = ".zoomAll"
         Public Const ES_CHARTGPOINT As String = ".ShowStationLabel"
         Public Const ES_CHARTSTATION As String = ".ComputeLabelPoints"
@@ -25,10 +25,9 @@ Namespace FenlaNia.ETprofile
         Public Const ES_TERRAFUNCTION As String = ".BuildVisibility"
 
         ' The station label: station, height and grade at the clicked station, one per line.
-        Public Const ES_SPOINTSTATION As String = "Station: "
-        Public Const ES_LABEL2 As String = vbCrLf
-        Public Const ES_LABEL04 As String = "Height: "
-        Public Const ES_ELEVATION As String = "Grade (%): "
+        Public Const ES_STATION As String = "Station: "
+        Public Const ES_HEIGHT As String = "Height: "
+        Public Const ES_GRADE As String = "Grade (%): "
         Public Const ES_SECTION As String = "Station"
         Public Const ES_SLAYERVISIBLE As String = "The active profile is hidden. Show it to read its stations."
         Public Const ES_SPROFILE As String = "There is no active profile to read stations from."

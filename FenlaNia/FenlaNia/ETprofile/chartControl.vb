@@ -1245,7 +1245,7 @@ Public Class chartControl
         Catch ex As Exception
             'Escribir log de errores
             Dim pError As String = ES_MWARNING & ex.Message & ET_GetVerString()
-            Dim pFunction As String = Me.Name & ES_CHARTPANING
+            Dim pFunction As String = Me.Name & ES_CHARTWHEEL
             ET_WriteLogEntry(pError, pFunction, False)
         End Try
     End Sub
@@ -1373,9 +1373,9 @@ Public Class chartControl
                     Dim sGraphics As Graphics = Me.CreateGraphics
                     Dim sRectangleF As New RectangleF
                     Dim sPointList As New List(Of profPoint)
-                    Dim descriptionLabel As String = ES_SPOINTSTATION & stationX.ToString("#,0") & ES_LABEL2
-                    descriptionLabel = descriptionLabel & ES_LABEL04 & LabelSt & ES_LABEL2
-                    descriptionLabel = descriptionLabel & ES_ELEVATION & LabelHeight
+                    Dim descriptionLabel As String = ES_STATION & stationX.ToString("#,0") & vbCrLf
+                    descriptionLabel = descriptionLabel & ES_HEIGHT & LabelSt & vbCrLf
+                    descriptionLabel = descriptionLabel & ES_GRADE & LabelHeight
                     Dim sPoint As New profPoint
                     Dim ActiveXDM As New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
                     sPoint.Station = stationX
