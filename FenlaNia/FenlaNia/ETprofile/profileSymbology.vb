@@ -221,14 +221,14 @@ Namespace FenlaNia.ETprofile
                     If record.bHeight <> -1.0E+09 Then bankHeight = record.bHeight Else bankHeight = chartBase
                     ln.AddLine(record.Station, streamHeight, record.Station, bankHeight)
                     ln.Transform(trMatrix)
-                    Dim hieghtDif As Single
+                    Dim heightDif As Single
                     ' This is measured after the transform, so it is the bar length in device
                     ' units and its sign follows the matrix.
-                    hieghtDif = ln.PathPoints(1).Y - ln.PathPoints(0).Y
+                    heightDif = ln.PathPoints(1).Y - ln.PathPoints(0).Y
                     Dim rectF As RectangleF
                     Dim goodRect As Boolean
                     goodRect = True
-                    Select Case hieghtDif
+                    Select Case heightDif
 
                         Case 0
                             'If both bank and streambed are contant the use a squar symbol centered on the stream height
@@ -243,8 +243,8 @@ Namespace FenlaNia.ETprofile
                             End If
                         Case Else 'Symbol is a rectangle
                             ' The rectangle is centred on the station and runs from the
-                            ' transformed stream height over hieghtDif.
-                            rectF = New RectangleF(ln.PathPoints(0).X - rectSize / 2, ln.PathPoints(0).Y, rectSize, hieghtDif)
+                            ' transformed stream height over heightDif.
+                            rectF = New RectangleF(ln.PathPoints(0).X - rectSize / 2, ln.PathPoints(0).Y, rectSize, heightDif)
                     End Select
                     ln.Dispose()
 
@@ -308,14 +308,14 @@ Restore:
                         If record.bHeight <> -1.0E+09 Then bankHeight = record.bHeight Else bankHeight = chartBase
                         linePath.AddLine(record.Station, streamHeight, record.Station, bankHeight)
                         linePath.Transform(trMatrix)
-                        Dim lineLenght As Single
+                        Dim lineLength As Single
                         ' Unlike DrawBars, this difference is taken in data units before the
                         ' transform.
-                        lineLenght = streamHeight - bankHeight
+                        lineLength = streamHeight - bankHeight
                         Dim lFPath As New Drawing2D.GraphicsPath
                         Dim goodLine As Boolean
                         goodLine = True
-                        Select Case lineLenght
+                        Select Case lineLength
 
                             Case 0
                                 'If both bank and streambed are contant the use a short line centered on the stream height
@@ -407,16 +407,16 @@ Restore:
                     If vSegment.Description = ResourceStrings.GetString(50893) Then line.color = Configuration2.Settings.VisColorNoData
                 End If
                 If Configuration2.Settings.VisDrawBreaklines = False Then Exit Sub
-                Dim bPath2 As New System.Drawing.Drawing2D.GraphicsPath
+                Dim breakPath As New System.Drawing.Drawing2D.GraphicsPath
                 If vSegment.vList Is Nothing Then Exit Sub
                 ' A breakline needs at least two points.
                 If vSegment.vList.Count <= 1 Then Exit Sub
                 'Draw the left and right bank lines
-                bPath2.AddLines(vSegment.vList.ToArray)
-                bPath2.Transform(trMatrix)
+                breakPath.AddLines(vSegment.vList.ToArray)
+                breakPath.Transform(trMatrix)
                 ' Breaklines use width 1 with the colour and dash style set above.
                 line.width = 1
-                line.Draw(g, bPath2)
+                line.Draw(g, breakPath)
 Complete:
                 Exit Sub
             Catch ex As Exception
