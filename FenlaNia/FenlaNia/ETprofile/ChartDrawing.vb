@@ -1,4 +1,5 @@
 Imports System.Drawing.Drawing2D
+Imports App.Support
 
 Namespace FenlaNia.ETprofile
     Friend Module ChartGeometry
@@ -429,7 +430,7 @@ Namespace FenlaNia.ETprofile
         End Function
 
         Private Function PointHeight(ByVal h As Double, ByVal chartBase As Single) As Double
-            Return If(h = -1000000000, chartBase, h)
+            Return If(h = NO_DATA, chartBase, h)
         End Function
 
         ''' <summary>
@@ -515,7 +516,7 @@ Namespace FenlaNia.ETprofile
 
         Private Function LabelPointText(ByVal p As profPoint, ByVal text As String) As String
             If text <> String.Empty Then Return text
-            If p.Height = -1000000000 Then Return "No Data"
+            If p.Height = NO_DATA Then Return "No Data"
             Return p.Height.ToString("F" & labelPrecision)
         End Function
 

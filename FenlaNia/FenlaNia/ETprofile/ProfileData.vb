@@ -1,4 +1,5 @@
 Imports System.Drawing.Drawing2D
+Imports App.Support
 
 Namespace FenlaNia.ETprofile
     ''' <summary>
@@ -48,7 +49,7 @@ Namespace FenlaNia.ETprofile
             Get
                 Dim v As Double = 1000000000
                 For Each p As profPoint In pointList
-                    If p.Height <> -1000000000 AndAlso p.Height < v Then v = p.Height
+                    If p.Height <> NO_DATA AndAlso p.Height < v Then v = p.Height
                 Next
                 Return v
             End Get
@@ -58,7 +59,7 @@ Namespace FenlaNia.ETprofile
             Get
                 Dim v As Double = -1000000000
                 For Each p As profPoint In pointList
-                    If p.Height <> -1000000000 AndAlso p.Height > v Then v = p.Height
+                    If p.Height <> NO_DATA AndAlso p.Height > v Then v = p.Height
                 Next
                 Return v
             End Get
@@ -103,10 +104,10 @@ Namespace FenlaNia.ETprofile
 
         Public ReadOnly Property MinHeight() As Double
             Get
-                Dim v As Double = -1000000000
+                Dim v As Double = NO_DATA
                 For Each p As sPoint In pointList
                     For Each h As Single In New Single() {p.pHeight, p.bHeight}
-                        If h <> -1000000000 AndAlso (v = -1000000000 OrElse h < v) Then v = h
+                        If h <> NO_DATA AndAlso (v = NO_DATA OrElse h < v) Then v = h
                     Next
                 Next
                 Return v
@@ -115,10 +116,10 @@ Namespace FenlaNia.ETprofile
 
         Public ReadOnly Property MaxHeight() As Double
             Get
-                Dim v As Double = -1000000000
+                Dim v As Double = NO_DATA
                 For Each p As sPoint In pointList
                     For Each h As Single In New Single() {p.pHeight, p.bHeight}
-                        If h <> -1000000000 AndAlso h > v Then v = h
+                        If h <> NO_DATA AndAlso h > v Then v = h
                     Next
                 Next
                 Return v

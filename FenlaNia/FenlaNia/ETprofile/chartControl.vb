@@ -354,7 +354,7 @@ Public Class chartControl
                             For k As Integer = 0 To sLine.grPath.PathPoints.Length - 1
 
                                 Dim gP As PointF = sLine.grPath.PathPoints(k)
-                                If gP.Y = -1000000000 Then
+                                If gP.Y = NO_DATA Then
                                     ' A marker at the first point needs no drop from a previous
                                     ' point.
                                     If k = 0 Then
@@ -808,10 +808,10 @@ Public Class chartControl
                 If TypeOf obj Is pPoint Then
                     Dim cP As pPoint = CType(obj, pPoint)
                     ' pPoint bounds equal to the no-height marker are skipped.
-                    If cP.MinHeight <> -1000000000 Then
+                    If cP.MinHeight <> NO_DATA Then
                         If cP.MinHeight < m_minHeight Then m_minHeight = cP.MinHeight
                     End If
-                    If cP.MaxHeight <> -1000000000 Then
+                    If cP.MaxHeight <> NO_DATA Then
                         If cP.MaxHeight > m_maxHeight Then m_maxHeight = cP.MaxHeight
                     End If
                 End If
@@ -1349,7 +1349,7 @@ Public Class chartControl
                             Exit For
                         Else
                             Dim sP2 As profPoint = pR
-                            If sP2.Height <> -1000000000 And p1.Height <> -1000000000 Then
+                            If sP2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                 Dim deltaZ As Double = (sP2.Height - p1.Height) / (sP2.Station - p1.Station)
                                 heightZ = deltaZ * (stationX - p1.Station) + p1.Height
                                 dPercent = deltaZ * 100
@@ -1436,7 +1436,7 @@ Public Class chartControl
                                 p2 = grIterator
                                 ' When a neighbour has no height the search continues, and a later
                                 ' point is paired with the same p1.
-                                If p2.Height <> -1000000000 And p1.Height <> -1000000000 Then
+                                If p2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                     deltaZ = (p2.Height - p1.Height) / (p2.Station - p1.Station)
                                     heightZ = grIterator.Height
                                     deltaXY = deltaZ * 100
@@ -1445,7 +1445,7 @@ Public Class chartControl
                                 End If
                             Else
                                 p2 = grIterator
-                                If p2.Height <> -1000000000 And p1.Height <> -1000000000 Then
+                                If p2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                     deltaZ = (p2.Height - p1.Height) / (p2.Station - p1.Station)
                                     heightZ = deltaZ * (station - p1.Station) + p1.Height
                                     deltaXY = deltaZ * 100
@@ -1627,7 +1627,7 @@ Public Class chartControl
                 If j = 0 Then
                     ' The -1000000000 height marks a point without height. If the observer has
                     ' none, the method ends without changing m_visCollection.
-                    If pControl.Height = -1000000000 Then
+                    If pControl.Height = NO_DATA Then
                         'Si el primer punto de la serie no tiene altura, terminar el cálculo
                         Exit Sub
                     End If
@@ -1637,7 +1637,7 @@ Public Class chartControl
                     ' -999999 means the first point can never become the max-slope point. Since
                     ' maxSlope starts at the same value, the first real point always sets it.
                     ms = -999999
-                ElseIf pControl.Height = -1000000000 Then
+                ElseIf pControl.Height = NO_DATA Then
                     'Trabajando con un punto con valor espúreo
                     Zvd = chartPane.chartBase
                     [cStr] = ES_DEPRESSION

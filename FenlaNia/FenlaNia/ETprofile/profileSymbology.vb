@@ -126,7 +126,7 @@ Namespace FenlaNia.ETprofile
                 Dim gap As Boolean = False
                 For i As Integer = 0 To pointList.Count - 1
                     Dim p As profPoint = pointList(i)
-                    If p.Height = -1000000000 Then
+                    If p.Height = NO_DATA Then
                         If i > 0 AndAlso Not gap Then pts.Add(New PointF(pointList(i - 1).Station, chartBase))
                         pts.Add(New PointF(p.Station, chartBase))
                         gap = True
@@ -154,11 +154,11 @@ Namespace FenlaNia.ETprofile
                 For pass As Integer = 0 To 2
                     For Each p As profPoint In pointList
                         If p.Type = 0 Then Continue For
-                        Dim pt As PointF = ToScreen(trMatrix, p.Station, If(p.Height = -1000000000, chartBase, p.Height))
+                        Dim pt As PointF = ToScreen(trMatrix, p.Station, If(p.Height = NO_DATA, chartBase, p.Height))
                         If pass = 0 AndAlso (p.Type And _symbol.verticalVisible) = p.Type Then
                             _symbol.Vertical.DrawLine(g, pt, ToScreen(trMatrix, p.Station, chartBase))
                         ElseIf pass = 1 AndAlso (p.Type And _symbol.labelVisible) = p.Type Then
-                            _symbol.DrawLabel(g, pt, If(p.Height = -1000000000, "No Data", p.Height.ToString("F" & _symbol.labelPrecision)), _symbol.Size / 2)
+                            _symbol.DrawLabel(g, pt, If(p.Height = NO_DATA, "No Data", p.Height.ToString("F" & _symbol.labelPrecision)), _symbol.Size / 2)
                         ElseIf pass = 2 AndAlso (p.Type And _symbol.pointVisible) = p.Type Then
                             _symbol.DrawMarker(g, pt)
                         End If
@@ -215,10 +215,10 @@ Namespace FenlaNia.ETprofile
                     Dim streamHeight As Single
                     ' A height of -1.0E+09 marks a missing value, and that end of the bar falls
                     ' back to chartBase.
-                    If record.pHeight <> -1.0E+09 Then streamHeight = record.pHeight Else streamHeight = chartBase
+                    If record.pHeight <> NO_DATA Then streamHeight = record.pHeight Else streamHeight = chartBase
                     'Draw a bar representing the banktop height
                     Dim bankHeight As Single
-                    If record.bHeight <> -1.0E+09 Then bankHeight = record.bHeight Else bankHeight = chartBase
+                    If record.bHeight <> NO_DATA Then bankHeight = record.bHeight Else bankHeight = chartBase
                     ln.AddLine(record.Station, streamHeight, record.Station, bankHeight)
                     ln.Transform(trMatrix)
                     Dim heightDif As Single
@@ -232,7 +232,7 @@ Namespace FenlaNia.ETprofile
 
                         Case 0
                             'If both bank and streambed are contant the use a squar symbol centered on the stream height
-                            If record.pHeight = -1.0E+09 And record.bHeight = -1.0E+09 Then
+                            If record.pHeight = NO_DATA And record.bHeight = NO_DATA Then
                                 ' Both heights are missing, so a square of rectSize is centred on
                                 ' chartBase.
                                 rectF = New RectangleF(ln.PathPoints(0).X - rectSize / 2, ln.PathPoints(0).Y - rectSize / 2, rectSize, rectSize)
@@ -303,9 +303,9 @@ Restore:
                     If _line.width > 0 Then
                         Dim linePath As New Drawing2D.GraphicsPath
                         Dim streamHeight As Single
-                        If record.pHeight <> -1.0E+09 Then streamHeight = record.pHeight Else streamHeight = chartBase
+                        If record.pHeight <> NO_DATA Then streamHeight = record.pHeight Else streamHeight = chartBase
                         Dim bankHeight As Single
-                        If record.bHeight <> -1.0E+09 Then bankHeight = record.bHeight Else bankHeight = chartBase
+                        If record.bHeight <> NO_DATA Then bankHeight = record.bHeight Else bankHeight = chartBase
                         linePath.AddLine(record.Station, streamHeight, record.Station, bankHeight)
                         linePath.Transform(trMatrix)
                         Dim lineLength As Single
@@ -319,7 +319,7 @@ Restore:
 
                             Case 0
                                 'If both bank and streambed are contant the use a short line centered on the stream height
-                                If record.pHeight = -1.0E+09 And record.bHeight = -1.0E+09 Then
+                                If record.pHeight = NO_DATA And record.bHeight = NO_DATA Then
                                     ' Both heights are missing, so a vertical stroke line.width
                                     ' long is centred on chartBase, e.g. width 4 gives a stroke 4
                                     ' device units tall.
