@@ -634,7 +634,7 @@ Public Class chartControl
                     Dim profSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                     profSymbol.Size = 4
                     profSymbol.Border = New BaseLine(Color.Black, 1, True)
-                    profSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                    profSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                     profSymbol.pointVisible = 7
                     profSymbol.labelFont = New Font("Arial", 8)
                     profSymbol.labelColor = Color.Red
@@ -973,7 +973,7 @@ Public Class chartControl
                         Dim pSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                         pSymbol.Size = 4
                         pSymbol.Border = New BaseLine(Color.Black, 1, True)
-                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                         pSymbol.pointVisible = 7
                         pSymbol.labelFont = New Font("Arial", 8)
                         pSymbol.labelColor = Color.Red
@@ -1025,7 +1025,7 @@ Public Class chartControl
 
                             kSymbol.Size = 4
                             kSymbol.Border = New BaseLine(Color.Black, 1, True)
-                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                             kSymbol.pointVisible = 1
                             kSymbol.labelFont = New Font("Arial", 8)
                             kSymbol.labelColor = Color.Red
@@ -1053,7 +1053,7 @@ Public Class chartControl
                             Dim kSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                             kSymbol.Size = 4
                             kSymbol.Border = New BaseLine(Color.Black, 1, True)
-                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
 
                             kSymbol.pointVisible = 7 'Siempre es visible
                             kSymbol.labelFont = New Font("Arial", 8)
@@ -1081,7 +1081,7 @@ Public Class chartControl
                             Dim kSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                             kSymbol.Size = 4
                             kSymbol.Border = New BaseLine(Color.Black, 1, True)
-                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
 
                             kSymbol.pointVisible = 7 'Siempre es visible
                             kSymbol.labelFont = New Font("Arial", 8)
@@ -1138,7 +1138,7 @@ Public Class chartControl
                         Dim pSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                         pSymbol.Size = 4
                         pSymbol.Border = New BaseLine(Color.Black, 1, True)
-                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
 
                         pSymbol.pointVisible = 7 'Siempre es visible
                         pSymbol.labelFont = New Font("Arial", 8)
@@ -1752,7 +1752,7 @@ Public Class chartControl
                 Dim vSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                 vSymbol.Size = 4
                 vSymbol.Border = New BaseLine(Color.Black, 1, True)
-                vSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                vSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                 vSymbol.pointVisible = 7
                 vSymbol.labelFont = New Font("Arial", 8)
                 vSymbol.labelColor = Color.Red
