@@ -213,7 +213,7 @@ Public Class chartControl
             'Calcular márgenes a partir del rectángulo de dibujo
             Dim msMax As SizeF
             Dim msMin As SizeF
-            Dim ActiveXDM As Matrix
+            Dim trMatrix As Matrix
 
             'Ordenada máxima
             Dim fvalue As String = "F" & yAxis.decimals.ToString
@@ -230,10 +230,10 @@ Public Class chartControl
             Dim widthYmax As Integer = Math.Max(msMax.Width, msMin.Width)
             ' Left margin = widest Y label + longest tick + 5, truncated to tens, plus one ten.
             ' Example: 37 + 6 + 5 = 48, which gives 50.
-            Dim MaxMajorMinorLenght As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
+            Dim maxTickLength As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
 
             'Ajustar el margen izquierdo
-            m_controlPane.Margin.Left = (((widthYmax + MaxMajorMinorLenght + 5) \ 10) + 1) * 10
+            m_controlPane.Margin.Left = (((widthYmax + maxTickLength + 5) \ 10) + 1) * 10
 
             'Abscisa máxima
             valueMax = m_chartPane.xMax.ToString("#,0")
@@ -241,11 +241,11 @@ Public Class chartControl
             ' + 6 + 10) \ 10 = 2, so 30.
             msMax = e.Graphics.MeasureString(valueMax, m_xAxis.axisFont)
 
-            'vMajorMinorLenght
-            MaxMajorMinorLenght = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
+            'maxTickLength
+            maxTickLength = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
 
             'Ajustar el margen inferior
-            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + MaxMajorMinorLenght + 10) \ 10) + 1) * 10
+            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + maxTickLength + 10) \ 10) + 1) * 10
 
             'Verificar cambios en el tamaño de la pane de dibujo
             m_chartPane.pxLeft = m_controlPane.Rect.Left + m_controlPane.Margin.Left
@@ -283,8 +283,8 @@ Public Class chartControl
             m_chartFill.Draw(e.Graphics, rectPresentation)
 
             'Dibujar el chart
-            ActiveXDM = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
-            ' ActiveXDM maps data to pixels: x = station·scaleX + pxLeft + offsetX and y = pxTop +
+            trMatrix = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
+            ' trMatrix maps data to pixels: x = station·scaleX + pxLeft + offsetX and y = pxTop +
             ' paneHeight + offsetY − height·scaleY. The negative Y scale makes height grow upward.
             ' Example: scaleX 0.5, pxLeft 50, offsetX 0 puts station 200 at x 150.
             m_xAxis.Draw(e.Graphics, chartPane)
@@ -303,11 +303,11 @@ Public Class chartControl
                 If TypeOf (ColProfiles.Item(cName)) Is Profile Then
                     Dim ProfileSelect As Profile = CType(ColProfiles.Item(cName), Profile)
                     Dim cSymbology As profileSymbology = CType(ColSymbology.Item(cName), profileSymbology)
-                    cSymbology.DrawProfile(e.Graphics, ProfileSelect.pointList, ActiveXDM, chartPane.chartBase, ProfileSelect.Type)
+                    cSymbology.DrawProfile(e.Graphics, ProfileSelect.pointList, trMatrix, chartPane.chartBase, ProfileSelect.Type)
                     If m_colLabelPoints.Contains(ProfileSelect.Name) Then
                         Dim ps As List(Of profPoint) = CType(ColLabelPoints.Item(ProfileSelect.Name), List(Of profPoint))
                         If ps.Count > 0 AndAlso cSymbology.visible Then
-                            cSymbology.symbol.DrawLabelPoints(e.Graphics, ps, ActiveXDM, chartPane.chartBase, String.Empty)
+                            cSymbology.symbol.DrawLabelPoints(e.Graphics, ps, trMatrix, chartPane.chartBase, String.Empty)
                         End If
                     End If
 
@@ -318,13 +318,13 @@ Public Class chartControl
                     ' The Type strings must match exactly, accents included. Any other value draws
                     ' nothing.
                     If pntSelect.Type = "Puntos" Then
-                        pSymbology.DrawPoints(e.Graphics, pntSelect.pointList, pntSelect.definitionList, ActiveXDM, chartPane.chartBase)
+                        pSymbology.DrawPoints(e.Graphics, pntSelect.pointList, pntSelect.definitionList, trMatrix, chartPane.chartBase)
 
                     ElseIf pntSelect.Type = "Línea" Then
-                        pSymbology.DrawLines(e.Graphics, pntSelect.pointList, pntSelect.definitionList, ActiveXDM, chartPane.chartBase)
+                        pSymbology.DrawLines(e.Graphics, pntSelect.pointList, pntSelect.definitionList, trMatrix, chartPane.chartBase)
 
                     ElseIf pntSelect.Type = "Barras" Then
-                        pSymbology.DrawBars(e.Graphics, pntSelect.pointList, pntSelect.definitionList, ActiveXDM, chartPane.chartBase)
+                        pSymbology.DrawBars(e.Graphics, pntSelect.pointList, pntSelect.definitionList, trMatrix, chartPane.chartBase)
 
                     End If
 
@@ -333,7 +333,7 @@ Public Class chartControl
                     If pInterSelect.Type = "Puntos" Then
                         Dim pISymbology As profileSymbology = CType(ColSymbology.Item(cName), profileSymbology)
                         For Each puntoI As sInter In pInterSelect.pointList
-                            pISymbology.DrawPointInter(e.Graphics, puntoI, ActiveXDM, chartPane.chartBase)
+                            pISymbology.DrawPointInter(e.Graphics, puntoI, trMatrix, chartPane.chartBase)
                         Next
                     ElseIf pInterSelect.Type = "Línea" Then
                         Dim sInterColor As Color
@@ -383,7 +383,7 @@ Public Class chartControl
 
                             lPath.AddLines(points.ToArray)
                             ' After this the path is in pixel coordinates.
-                            lPath.Transform(ActiveXDM)
+                            lPath.Transform(trMatrix)
                             ' With layerSymbol set, each segment uses its own ARGB colour. The
                             ' shared colour saved above is restored after the loop, so later
                             ' paints start from it.
@@ -391,11 +391,11 @@ Public Class chartControl
                                 pISymbology.line.color = Color.FromArgb(sLine.Color)
                             End If
 
-                            pISymbology.DrawPathInter(e.Graphics, lPath, ActiveXDM)
+                            pISymbology.DrawPathInter(e.Graphics, lPath, trMatrix)
                             lPath.Dispose()
                         Next
                         pISymbology.line.color = sInterColor
-                        pISymbology.DrawLabelInter(e.Graphics, pInterSelect.pointList, ActiveXDM, chartPane.chartBase)
+                        pISymbology.DrawLabelInter(e.Graphics, pInterSelect.pointList, trMatrix, chartPane.chartBase)
                     End If
                 End If
             Next
@@ -405,7 +405,7 @@ Public Class chartControl
                 ' Visibility zones are drawn after all series so they stay on top. Nothing is
                 ' drawn while m_visCollection is Nothing.
                 For Each visib As sVisibility In m_visCollection
-                    m_visSymbology.DrawVisibility(e.Graphics, visib, ActiveXDM)
+                    m_visSymbology.DrawVisibility(e.Graphics, visib, trMatrix)
                 Next
             End If
 
@@ -446,16 +446,16 @@ Public Class chartControl
         xDespl = xPos * (1 - xFactor)
 
         ' Actualizar la escala en X
-        Dim d As Double
-        d = chartPane.scaleX * xFactor
+        Dim newScaleX As Double
+        newScaleX = chartPane.scaleX * xFactor
         ' The limit checks happen before any field changes, so a refused zoom leaves scale and
         ' offsets untouched. The limits come from configExtent.
-        If d > maxScaleX Then
+        If newScaleX > maxScaleX Then
             'Establecer limites para el zoom
             MsgBox("Se ha llegado al mayor acercamiento horizontal permitido (x 1000)")
             Exit Sub
         End If
-        If d < minScaleX Then
+        If newScaleX < minScaleX Then
             MsgBox("Se ha llegado al menor acercamiento horizontal permitido (x 1/1000)")
             Exit Sub
         End If
@@ -583,21 +583,21 @@ Public Class chartControl
 
             'Máxima longitud de la ordenada
             Dim widthYmax As Integer = Math.Max(msMax.Width, msMin.Width)
-            Dim MaxMajorMinorLenght As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
+            Dim maxTickLength As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
 
             'Ajustar el margen izquierdo
-            m_controlPane.Margin.Left = (((widthYmax + MaxMajorMinorLenght + 5) \ 10) + 1) * 10
+            m_controlPane.Margin.Left = (((widthYmax + maxTickLength + 5) \ 10) + 1) * 10
 
             'Abscisa máxima
             valueMax = m_chartPane.xMax.ToString("#,0")
             msMax = g.MeasureString(valueMax, m_xAxis.axisFont)
             g.Dispose()
 
-            'vMajorMinorLenght
-            MaxMajorMinorLenght = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
+            'maxTickLength
+            maxTickLength = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
 
             'Ajustar el margen inferior
-            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + MaxMajorMinorLenght + 10) \ 10) + 1) * 10
+            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + maxTickLength + 10) \ 10) + 1) * 10
 
             ' Pane geometry must be set before configExtent, which divides by paneWidth and
             ' paneHeight.
@@ -627,7 +627,7 @@ Public Class chartControl
 
                 'Verificar que este incluido en la colección de simbologías
                 If Not ColSymbology.Contains(cName) Then
-                    Dim proflLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
+                    Dim profLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
                     Dim profFill As New Fill(StyleParsingModule.GetRandomColor)
 
                     'Configurar un valor por omisión para la simbología
@@ -653,7 +653,7 @@ Public Class chartControl
                         profSymbol.verticalVisible = 0
                     End If
 
-                    Dim profSym As New profileSymbology(cName, proflLine, profFill)
+                    Dim profSym As New profileSymbology(cName, profLine, profFill)
                     profSym.Type = "Polilínea"
                     profSym.symbol = profSymbol
                     profSym.visible = True
@@ -666,17 +666,17 @@ Public Class chartControl
                 'Agregar el perfil a la lista de perfiles iniciales disponibles en la primera pantalla
                 Dim cImage As Bitmap = createProfileImage(cName)
                 Dim newCol As New layerDef(cName, "Polilínea", cImage)
-                Dim flagInsert As Boolean = False
+                Dim alreadyListed As Boolean = False
 
                 'Verificar que no este incluido en la lista anterior
                 For Each profile As layerDef In m_colNames
                     If profile.pName = newCol.pName Then
-                        flagInsert = True
+                        alreadyListed = True
                         Exit For
                     End If
                 Next
 
-                If Not flagInsert Then m_colNames.Add(newCol)
+                If Not alreadyListed Then m_colNames.Add(newCol)
 
             Next
             'Redibujar la pane
@@ -837,11 +837,11 @@ Public Class chartControl
             Dim toZ As Single = m_maxHeight + freeMargin
 
             Dim dimPower As Double = Math.Floor(Math.Log10(freeMargin))
-            Dim b As Double = Math.Pow(10, dimPower)
-            Dim n As Double = Math.Floor(fromZ / b)
-            Dim min As Double = n * b
-            Dim m As Double = Math.Floor(toZ / b)
-            Dim max As Double = (m + 1) * b
+            Dim zStep As Double = Math.Pow(10, dimPower)
+            Dim n As Double = Math.Floor(fromZ / zStep)
+            Dim min As Double = n * zStep
+            Dim m As Double = Math.Floor(toZ / zStep)
+            Dim max As Double = (m + 1) * zStep
 
             m_chartPane.yMin = min
             m_chartPane.yMax = max
@@ -908,11 +908,11 @@ Public Class chartControl
             Dim toZ As Single = m_maxHeight + freeMargin
 
             Dim dimPower As Double = Math.Floor(Math.Log10(freeMargin))
-            Dim b As Double = Math.Pow(10, dimPower)
-            Dim n As Double = Math.Floor(fromZ / b)
-            Dim min As Double = n * b
-            Dim m As Double = Math.Floor(toZ / b)
-            Dim max As Double = (m + 1) * b
+            Dim zStep As Double = Math.Pow(10, dimPower)
+            Dim n As Double = Math.Floor(fromZ / zStep)
+            Dim min As Double = n * zStep
+            Dim m As Double = Math.Floor(toZ / zStep)
+            Dim max As Double = (m + 1) * zStep
 
             m_chartPane.yMin = min
             m_chartPane.yMax = max
@@ -966,7 +966,7 @@ Public Class chartControl
 
                     'Configurar la simbología
                     If Not ColSymbology.Contains(newP.Name) Then
-                        Dim proflLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
+                        Dim profLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
                         Dim profFill As New Fill(StyleParsingModule.GetRandomColor)
 
                         'Configurar un valor por omisión para la simbología
@@ -987,7 +987,7 @@ Public Class chartControl
                         pSymbol.visible = False
                         pSymbol.labelPosition = esriLabelType.MouseOver
 
-                        Dim profSym As New profileSymbology(newP.Name, proflLine, profFill)
+                        Dim profSym As New profileSymbology(newP.Name, profLine, profFill)
                         profSym.Type = "Polilínea"
                         profSym.symbol = pSymbol
                         profSym.visible = True
@@ -1016,7 +1016,7 @@ Public Class chartControl
 
                     'Configurar la simbología
                     If Not ColSymbology.Contains(newP.Name) Then
-                        Dim pSymbol1 As profileSymbology = Nothing
+                        Dim pSymbology As profileSymbology = Nothing
 
                         If newP.Type = "Puntos" Then
                             Dim kSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
@@ -1038,11 +1038,11 @@ Public Class chartControl
                             kSymbol.verticalVisible = 0
                             kSymbol.labelPosition = esriLabelType.MouseOver
 
-                            pSymbol1 = New profileSymbology(newP.Name, kLine, kFill)
-                            pSymbol1.Type = "Puntos"
-                            pSymbol1.symbol = kSymbol
-                            pSymbol1.visible = True
-                            pSymbol1.labelPoints = False
+                            pSymbology = New profileSymbology(newP.Name, kLine, kFill)
+                            pSymbology.Type = "Puntos"
+                            pSymbology.symbol = kSymbol
+                            pSymbology.visible = True
+                            pSymbology.labelPoints = False
 
                         ElseIf newP.Type = "Línea" Then
 
@@ -1067,11 +1067,11 @@ Public Class chartControl
                             kSymbol.verticalVisible = 7
                             kSymbol.labelPosition = esriLabelType.MouseOver
 
-                            pSymbol1 = New profileSymbology(newP.Name, kLine, kFill)
-                            pSymbol1.Type = "Línea"
-                            pSymbol1.symbol = kSymbol
-                            pSymbol1.visible = True
-                            pSymbol1.labelPoints = False
+                            pSymbology = New profileSymbology(newP.Name, kLine, kFill)
+                            pSymbology.Type = "Línea"
+                            pSymbology.symbol = kSymbol
+                            pSymbology.visible = True
+                            pSymbology.labelPoints = False
 
                         ElseIf newP.Type = "Barras" Then
                             Dim kLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
@@ -1095,14 +1095,14 @@ Public Class chartControl
                             kSymbol.verticalVisible = 7
                             kSymbol.labelPosition = esriLabelType.MouseOver
 
-                            pSymbol1 = New profileSymbology(newP.Name, kLine, kFill)
-                            pSymbol1.Type = "Barras"
-                            pSymbol1.symbol = kSymbol
-                            pSymbol1.visible = True
-                            pSymbol1.labelPoints = False
+                            pSymbology = New profileSymbology(newP.Name, kLine, kFill)
+                            pSymbology.Type = "Barras"
+                            pSymbology.symbol = kSymbol
+                            pSymbology.visible = True
+                            pSymbology.labelPoints = False
 
                         End If
-                        ColSymbology.Add(pSymbol1, newP.Name)
+                        ColSymbology.Add(pSymbology, newP.Name)
                     End If
 
                     'Crear la imagen del perfil proveniente de puntos
@@ -1187,16 +1187,16 @@ Public Class chartControl
         Try
             If m_colProfiles.Contains(prName) Then
                 m_colProfiles.Remove(prName)
-                Dim retPimage As layerDef = Nothing
+                Dim listedEntry As layerDef = Nothing
 
-                For Each j As layerDef In m_colNames
-                    If j.pName = prName Then
-                        retPimage = j
+                For Each entry As layerDef In m_colNames
+                    If entry.pName = prName Then
+                        listedEntry = entry
                         Exit For
                     End If
                 Next
 
-                m_colNames.Remove(retPimage)
+                m_colNames.Remove(listedEntry)
 
                 ' With no active profile, ShowStationLabel only shows its message.
                 If activeProfile = prName Then activeProfile = String.Empty
