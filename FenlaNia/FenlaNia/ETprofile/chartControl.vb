@@ -1333,8 +1333,8 @@ Public Class chartControl
                 Dim defSymbology As profileSymbology = CType(ColSymbology.Item(activeProfile), profileSymbology)
 
                 If defSymbology.visible Then
-                    Dim LabelSt As String = String.Empty
-                    Dim LabelHeight As String = String.Empty
+                    Dim heightText As String = String.Empty
+                    Dim gradeText As String = String.Empty
                     Dim p1 As profPoint
                     Dim dPercent As Double
                     For Each pR As profPoint In selectedProfileR.pointList
@@ -1353,16 +1353,16 @@ Public Class chartControl
                                 Dim deltaZ As Double = (sP2.Height - p1.Height) / (sP2.Station - p1.Station)
                                 heightZ = deltaZ * (stationX - p1.Station) + p1.Height
                                 dPercent = deltaZ * 100
-                                LabelSt = heightZ.ToString("#,0")
-                                LabelHeight = dPercent.ToString("#,0")
+                                heightText = heightZ.ToString("#,0")
+                                gradeText = dPercent.ToString("#,0")
                                 Exit For
                             Else
                                 ' A no-height neighbour puts the label on chartBase with the
                                 ' depression text.
                                 heightZ = chartPane.chartBase
                                 dPercent = 0
-                                LabelSt = ES_DEPRESSION
-                                LabelHeight = ES_DEPRESSION
+                                heightText = ES_DEPRESSION
+                                gradeText = ES_DEPRESSION
                                 Exit For
                             End If
                         End If
@@ -1374,18 +1374,18 @@ Public Class chartControl
                     Dim sRectangleF As New RectangleF
                     Dim sPointList As New List(Of profPoint)
                     Dim descriptionLabel As String = ES_STATION & stationX.ToString("#,0") & vbCrLf
-                    descriptionLabel = descriptionLabel & ES_HEIGHT & LabelSt & vbCrLf
-                    descriptionLabel = descriptionLabel & ES_GRADE & LabelHeight
-                    Dim sPoint As New profPoint
-                    Dim ActiveXDM As New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
-                    sPoint.Station = stationX
-                    sPoint.Height = heightZ
-                    sPoint.Type = 0 'Punto de usuario
-                    sPointList.Add(sPoint)
+                    descriptionLabel = descriptionLabel & ES_HEIGHT & heightText & vbCrLf
+                    descriptionLabel = descriptionLabel & ES_GRADE & gradeText
+                    Dim userPoint As New profPoint
+                    Dim trMatrix As New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
+                    userPoint.Station = stationX
+                    userPoint.Height = heightZ
+                    userPoint.Type = 0 'Punto de usuario
+                    sPointList.Add(userPoint)
 
                     sGraphics.SetClip(New RectangleF(m_chartPane.pxLeft + 1, m_chartPane.pxTop, m_chartPane.paneWidth - 1, m_chartPane.paneHeight))
 
-                    defSymbology.symbol.DrawLabelPoints(sGraphics, sPointList, ActiveXDM, chartPane.chartBase, descriptionLabel)
+                    defSymbology.symbol.DrawLabelPoints(sGraphics, sPointList, trMatrix, chartPane.chartBase, descriptionLabel)
                     sGraphics.ResetClip()
                     sGraphics.Dispose()
 
@@ -1418,55 +1418,55 @@ Public Class chartControl
             'abscisa ingresada
             For Each lProfile As Object In m_colProfiles
                 If TypeOf lProfile Is Profile Then
-                    Dim newProfile As Profile = CType(lProfile, Profile)
+                    Dim cProfile As Profile = CType(lProfile, Profile)
                     ' Every Profile in the collection needs symbology under its name.
-                    Dim pSymbol As profileSymbology = CType(ColSymbology(newProfile.Name), profileSymbology)
+                    Dim pSymbol As profileSymbology = CType(ColSymbology(cProfile.Name), profileSymbology)
                     If pSymbol.visible And pSymbol.labelPoints Then
-                        Dim flag As Boolean = False
+                        Dim found As Boolean = False
                         Dim p1 As profPoint
                         Dim p2 As profPoint
                         Dim deltaZ As Double
                         Dim heightZ As Double
-                        Dim deltaXY As Double
-                        For Each grIterator As profPoint In newProfile.pointList
-                            If station > grIterator.Station Then
-                                p1 = grIterator
+                        Dim dPercent As Double
+                        For Each pt As profPoint In cProfile.pointList
+                            If station > pt.Station Then
+                                p1 = pt
                                 Continue For
-                            ElseIf station = grIterator.Station Then
-                                p2 = grIterator
+                            ElseIf station = pt.Station Then
+                                p2 = pt
                                 ' When a neighbour has no height the search continues, and a later
                                 ' point is paired with the same p1.
                                 If p2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                     deltaZ = (p2.Height - p1.Height) / (p2.Station - p1.Station)
-                                    heightZ = grIterator.Height
-                                    deltaXY = deltaZ * 100
-                                    flag = True
+                                    heightZ = pt.Height
+                                    dPercent = deltaZ * 100
+                                    found = True
                                     Exit For
                                 End If
                             Else
-                                p2 = grIterator
+                                p2 = pt
                                 If p2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                     deltaZ = (p2.Height - p1.Height) / (p2.Station - p1.Station)
                                     heightZ = deltaZ * (station - p1.Station) + p1.Height
-                                    deltaXY = deltaZ * 100
-                                    flag = True
+                                    dPercent = deltaZ * 100
+                                    found = True
                                     Exit For
                                 End If
                             End If
                         Next
 
-                        If flag Then
+                        If found Then
                             Dim pointStation As New profPoint
                             pointStation.Station = station
                             pointStation.Height = heightZ
                             pointStation.Type = 0
-                            If m_colLabelPoints.Contains(newProfile.Name) Then
-                                Dim flags As List(Of profPoint) = CType(m_colLabelPoints.Item(newProfile.Name), List(Of profPoint))
-                                flags.Add(pointStation)
+                            If m_colLabelPoints.Contains(cProfile.Name) Then
+                                Dim labelPoints As List(Of profPoint) = CType(m_colLabelPoints.Item(cProfile.Name), List(Of profPoint))
+                                labelPoints.Add(pointStation)
                             Else
-                                Dim flags As New List(Of profPoint)
-                                flags.Add(pointStation)
-                                m_colLabelPoints.Add(flags, newProfile.Name)
+                                Dim labelPoints As New List(Of profPoint)
+                                labelPoints.Add(pointStation)
+                                m_colLabelPoints.Add(labelPoints, cProfile.Name)
                             End If
                         End If
                     End If
@@ -1530,22 +1530,22 @@ Public Class chartControl
         'Verificar si el punto pantalla ingresado coincide con las coordenadas de la 
         'proyección pantalla de alguno de los labels de los perfiles
 
-        Dim flag As Boolean = False
+        Dim hit As Boolean = False
         Try
             Dim graphics As Graphics = Me.CreateGraphics
-            Dim ActiveXDM As Matrix
-            ActiveXDM = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
+            Dim trMatrix As Matrix
+            trMatrix = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
 
             For Each cProfile As Object In m_colProfiles
                 If TypeOf cProfile Is Profile Then
                     Dim selectP As Profile = CType(cProfile, Profile)
-                    Dim cSymbology1 As profileSymbology = CType(ColSymbology.Item(selectP.Name), profileSymbology)
+                    Dim cSymbology As profileSymbology = CType(ColSymbology.Item(selectP.Name), profileSymbology)
                     If m_colLabelPoints.Contains(selectP.Name) Then
                         Dim auxList As List(Of profPoint) = CType(ColLabelPoints.Item(selectP.Name), List(Of profPoint))
                         If auxList.Count > 0 Then
-                            If cSymbology1.visible Then
-                                If cSymbology1.symbol.hitTest(screenPoint, graphics, auxList, ActiveXDM, label) Then
-                                    flag = True
+                            If cSymbology.visible Then
+                                If cSymbology.symbol.hitTest(screenPoint, graphics, auxList, trMatrix, label) Then
+                                    hit = True
                                     label.labelProfile = selectP.Name
                                 End If
                             End If
@@ -1555,7 +1555,7 @@ Public Class chartControl
             Next
             graphics.Dispose()
 
-            Return flag
+            Return hit
 
         Catch ex As Exception
             'Escribir log de errores
