@@ -1580,7 +1580,7 @@ Public Class chartControl
 
         Try
             'Variables comunes
-            Dim vloG As Collection
+            Dim zones As Collection
             Dim ptoList As List(Of PointF) 'Colección de puntos del objeto que se llena temporalmente con cada elemento 
             Dim Zvst, Zvd As Double 'Ordenadas del observador y del punto objetivo
             Dim Zs As Double 'Ordenada del terreno corregida por curvatura
@@ -1589,31 +1589,31 @@ Public Class chartControl
             Dim maxSlopeStation, maxSlopeHeight As Double 'Coordenadas del punto de máxima pendiente
             Dim prevStation, prevZvd As Double 'Coordenadas del punto anterior
             Dim visPoint As PointF 'Punto donde cambia la visibilidad
-            Dim poytoList As List(Of PointF)
+            Dim rayList As List(Of PointF)
             Dim loopVisible As sVisibility
 
             Dim curvTerr As Boolean 'Revisar la curvatura terrestre
             Dim curvTerr0 As Double 'Corrección por curvatura terrestre en el punto
-            Dim vGOff As Double 'Altura adicional del objetivo
-            Dim vGOff2 As Double 'Altura adicional del observador
-            Dim [cStr] As String 'Cadena auxiliar para definir el objeto visible
-            vloG = New Collection
+            Dim targetOffset As Double 'Altura adicional del objetivo
+            Dim observerOffset As Double 'Altura adicional del observador
+            Dim zoneState As String 'Cadena auxiliar para definir el objeto visible
+            zones = New Collection
             ptoList = New List(Of PointF)
             curvTerr = Configuration2.Settings.VisEarthCurv
             curvTerr0 = 0
-            vGOff2 = Configuration2.Settings.VisObserverOffset
-            vGOff = Configuration2.Settings.VisTargetOffset
+            observerOffset = Configuration2.Settings.VisObserverOffset
+            targetOffset = Configuration2.Settings.VisTargetOffset
 
             'Definir primer elemento de la serie de puntos
             Dim pProfile As profPoint = visProfile.pointList.Item(0)
             ' An empty pointList makes Item(0) throw. The error is logged and no zones are built.
-            Zvst = pProfile.Height + vGOff2
+            Zvst = pProfile.Height + observerOffset
 
             'Recorrido del perfil para encontrar los segmentos de la línea de observación obstruidos y libres
             Dim j As Integer = 0
             maxSlope = -999999
-            [cStr] = String.Empty
-            Dim cWarning As String = ES_LINESIGHT
+            zoneState = String.Empty
+            Dim prevZoneState As String = ES_LINESIGHT
 
             'Valor del índice de refracción según el perfil
             refractionIndex = ProfileGeometry.get_RIndex(visProfile.Name)
@@ -1633,20 +1633,20 @@ Public Class chartControl
                     End If
                     'Definir los datos correspondientes al primer punto del perfil
                     Zvd = Zvst
-                    [cStr] = ES_LINESIGHT
+                    zoneState = ES_LINESIGHT
                     ' -999999 means the first point can never become the max-slope point. Since
                     ' maxSlope starts at the same value, the first real point always sets it.
                     ms = -999999
                 ElseIf pControl.Height = NO_DATA Then
                     'Trabajando con un punto con valor espúreo
                     Zvd = chartPane.chartBase
-                    [cStr] = ES_DEPRESSION
+                    zoneState = ES_DEPRESSION
                 Else
                     'Trabajando con un punto con altura definida
                     Zs = pControl.Height - curvTerr0
                     ms = (Zs - Zvst) / pControl.Station
                     'Considerar que el punto objetivo tiene una altura adicional a partir de las propiedades
-                    Zvd = Zs + vGOff
+                    Zvd = Zs + targetOffset
                     mn = (Zvd - Zvst) / pControl.Station
                     ' A point is in line of sight when the slope to its target exceeds the
                     ' steepest ground slope among earlier points. maxSlope is updated only after
@@ -1655,53 +1655,53 @@ Public Class chartControl
                     ' maxSlope becomes 0.08. At station 200 with height 112 the slope is 0.05,
                     ' which is obstructed.
                     If mn > maxSlope Then
-                        [cStr] = ES_LINESIGHT
+                        zoneState = ES_LINESIGHT
                     Else
-                        [cStr] = ES_LINEOBSTRUCT
+                        zoneState = ES_LINEOBSTRUCT
                     End If
                 End If
 
                 If Zvd > m_maxHeight Then m_maxHeight = Zvd
 
                 ' Points stay in the current zone while the state repeats. A change of state
-                ' closes the zone with the previous state (cWarning) and opens a new zone.
-                If [cStr] = cWarning Then
+                ' closes the zone with the previous state (prevZoneState) and opens a new zone.
+                If zoneState = prevZoneState Then
                     ptoList.Add(New PointF(pControl.Station, Zvd))
                 Else
-                    If [cStr] <> ES_DEPRESSION And cWarning <> ES_DEPRESSION Then
+                    If zoneState <> ES_DEPRESSION And prevZoneState <> ES_DEPRESSION Then
                         'Encontrar el punto donde se corta la línea de observación con la línea del objetivo
                         visPoint = Intersect_or_Not(0, Zvst, maxSlopeStation, maxSlopeHeight, prevStation, prevZvd, pControl.Station, Zvd)
                         ' A crossing with X or Y equal to 0 counts as none, and Intersect_or_Not
                         ' returns (0,0) for parallel lines.
                         If visPoint.X <> 0 And visPoint.Y <> 0 Then ptoList.Add(visPoint)
-                    ElseIf cWarning <> ES_DEPRESSION Then
+                    ElseIf prevZoneState <> ES_DEPRESSION Then
                         ' Entering a no-height stretch closes the zone at the previous station on
                         ' chartBase, so the new zone starts from the base.
                         visPoint = New PointF(prevStation, chartPane.chartBase)
-                    ElseIf [cStr] <> ES_DEPRESSION Then
+                    ElseIf zoneState <> ES_DEPRESSION Then
                         ptoList.Add(New PointF(pControl.Station, chartPane.chartBase))
                         visPoint = Nothing
                     End If
 
                     'Cerrar el tramo anterior
                     loopVisible.pList = ptoList
-                    poytoList = New List(Of PointF)
-                    If [cStr] <> ES_DEPRESSION And cWarning <> ES_DEPRESSION Then
+                    rayList = New List(Of PointF)
+                    If zoneState <> ES_DEPRESSION And prevZoneState <> ES_DEPRESSION Then
                         ' vList holds the sight ray drawn with the zone. For a visible zone it
                         ' runs from the observer to the max-slope point. For an obstructed zone it
                         ' runs from the max-slope point to the crossing. Zones touching a
                         ' no-height stretch get an empty list.
-                        If cWarning = ES_LINESIGHT Then
-                            poytoList.Add(New PointF(0, Zvst))
-                            poytoList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
-                        ElseIf cWarning = ES_LINEOBSTRUCT Then
-                            poytoList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
-                            poytoList.Add(visPoint)
+                        If prevZoneState = ES_LINESIGHT Then
+                            rayList.Add(New PointF(0, Zvst))
+                            rayList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
+                        ElseIf prevZoneState = ES_LINEOBSTRUCT Then
+                            rayList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
+                            rayList.Add(visPoint)
                         End If
                     End If
-                    loopVisible.vList = poytoList
-                    loopVisible.Description = cWarning
-                    vloG.Add(loopVisible)
+                    loopVisible.vList = rayList
+                    loopVisible.Description = prevZoneState
+                    zones.Add(loopVisible)
 
                     'Iniciar el tramo siguiente
                     ptoList = New List(Of PointF)
@@ -1711,9 +1711,9 @@ Public Class chartControl
                     ptoList.Add(New PointF(pControl.Station, Zvd))
                 End If
 
-                ' cWarning must be updated after the zone is closed, because the closed zone takes
+                ' prevZoneState must be updated after the zone is closed, because the closed zone takes
                 ' its description from it.
-                cWarning = [cStr]
+                prevZoneState = zoneState
                 prevStation = pControl.Station
                 prevZvd = Zvd
                 If ms > maxSlope Then
@@ -1729,7 +1729,7 @@ Public Class chartControl
             sVisible.pList = ptoList
             ' The last zone gets a sight ray only when it is obstructed and a non-zero crossing
             ' was found during the loop.
-            If [cStr] = ES_LINEOBSTRUCT Then
+            If zoneState = ES_LINEOBSTRUCT Then
                 If visPoint.X <> 0 And visPoint.Y <> 0 Then
                     Dim finalList As New List(Of PointF)
                     finalList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
@@ -1737,10 +1737,10 @@ Public Class chartControl
                     sVisible.vList = finalList
                 End If
             End If
-            sVisible.Description = [cStr]
-            vloG.Add(sVisible)
+            sVisible.Description = zoneState
+            zones.Add(sVisible)
 
-            m_visCollection = vloG
+            m_visCollection = zones
 
             ' The visibility symbology is created once with random colours and kept for later
             ' calls, so colours stay stable between recalculations.
@@ -1793,27 +1793,27 @@ Public Class chartControl
     Private Function getTerrainCurvature(ByVal distance As Double) As Double
 
         Try
-            Dim Rfr As Boolean
-            Dim Rref As Double
-            Dim Rv As Boolean
-            Dim Rvf As Double
-            Dim Crf As Double
+            Dim applyRefraction As Boolean
+            Dim refractionValue As Double
+            Dim applyRadius As Boolean
+            Dim radiusValue As Double
+            Dim curvatureDivisor As Double
             Dim kRef As Double
-            Rfr = Configuration2.Settings.VisRefraction : Rref = Configuration2.Settings.VisRefractionValue
-            Rv = Configuration2.Settings.VisRadio : Rvf = Configuration2.Settings.VisRadioValue
+            applyRefraction = Configuration2.Settings.VisRefraction : refractionValue = Configuration2.Settings.VisRefractionValue
+            applyRadius = Configuration2.Settings.VisRadio : radiusValue = Configuration2.Settings.VisRadioValue
             'Si no hay índice no se aplica corrección
             If refractionIndex <> 0 Then
-                Crf = 12740000 * refractionIndex
-                If Rfr Then
-                    kRef = Rref
+                curvatureDivisor = 12740000 * refractionIndex
+                If applyRefraction Then
+                    kRef = refractionValue
                 Else
                     ' With refraction turned off, the whole curvature drop is applied.
                     kRef = 0
                 End If
-                If Rv Then
-                    Crf = Crf * Rvf
+                If applyRadius Then
+                    curvatureDivisor = curvatureDivisor * radiusValue
                 End If
-                Return (1 - kRef) * distance * distance / Crf
+                Return (1 - kRef) * distance * distance / curvatureDivisor
             Else
                 Return 0
             End If
