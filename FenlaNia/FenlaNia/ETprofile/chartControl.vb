@@ -205,8 +205,7 @@ Public Class chartControl
         ' drawn.
         Try
             'Dibujar la pane de controles
-            Dim gRect As RectangleF = New RectangleF(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
-            m_controlPane.Rect = gRect
+            m_controlPane.Rect = New RectangleF(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
             m_controlPane.Draw(e.Graphics)
             m_chartTitle.Draw(e.Graphics)
 
@@ -664,8 +663,7 @@ Public Class chartControl
                 End If
 
                 'Agregar el perfil a la lista de perfiles iniciales disponibles en la primera pantalla
-                Dim cImage As Bitmap = createProfileImage(cName)
-                Dim newCol As New layerDef(cName, "Polilínea", cImage)
+                Dim newCol As New layerDef(cName, "Polilínea", createProfileImage(cName))
                 Dim alreadyListed As Boolean = False
 
                 'Verificar que no este incluido en la lista anterior
@@ -999,8 +997,7 @@ Public Class chartControl
                     End If
 
                     'Añadir el perfil a la lista de perfiles disponibles en pantalla
-                    Dim newImage As Bitmap = createProfileImage(newP.Name)
-                    Dim newCol As New layerDef(newP.Name, "Polilínea", newImage)
+                    Dim newCol As New layerDef(newP.Name, "Polilínea", createProfileImage(newP.Name))
 
                     If Not m_colNames.Contains(newCol) Then m_colNames.Insert(0, newCol)
                 End If
@@ -1106,8 +1103,7 @@ Public Class chartControl
                     End If
 
                     'Crear la imagen del perfil proveniente de puntos
-                    Dim newImage As Bitmap = Me.createProfileImage(newP.Name)
-                    Dim newCol As New layerDef(newP.Name, "Puntos", newImage)
+                    Dim newCol As New layerDef(newP.Name, "Puntos", Me.createProfileImage(newP.Name))
 
                     If Not m_colNames.Contains(newCol) Then m_colNames.Insert(0, newCol)
 
@@ -1164,8 +1160,7 @@ Public Class chartControl
                     End If
 
                     'Crear la imagen del perfil proveniente de puntos
-                    Dim newImage As Bitmap = createProfileImage(newP.Name)
-                    Dim newCol As New layerDef(newP.Name, "ipSection.png", newImage)
+                    Dim newCol As New layerDef(newP.Name, "ipSection.png", createProfileImage(newP.Name))
 
                     If Not m_colNames.Contains(newCol) Then m_colNames.Insert(0, newCol)
 
@@ -1394,10 +1389,10 @@ Public Class chartControl
                     GraphicsHelper.CallPages(CoreHolder.TiposGeometria.pPolyline, stationX, ES_SECTION)
 
                 Else
-                    Dim selectPoVisible As MsgBoxResult = MsgBox(ES_SLAYERVISIBLE, MsgBoxStyle.OkOnly)
+                    MsgBox(ES_SLAYERVISIBLE, MsgBoxStyle.OkOnly)
                 End If
             Else
-                Dim rProfileVisible As MsgBoxResult = MsgBox(ES_SPROFILE, MsgBoxStyle.OkOnly)
+                MsgBox(ES_SPROFILE, MsgBoxStyle.OkOnly)
             End If
 
         Catch ex As Exception
@@ -1605,9 +1600,8 @@ Public Class chartControl
             targetOffset = Configuration2.Settings.VisTargetOffset
 
             'Definir primer elemento de la serie de puntos
-            Dim pProfile As profPoint = visProfile.pointList.Item(0)
             ' An empty pointList makes Item(0) throw. The error is logged and no zones are built.
-            Zvst = pProfile.Height + observerOffset
+            Zvst = visProfile.pointList.Item(0).Height + observerOffset
 
             'Recorrido del perfil para encontrar los segmentos de la línea de observación obstruidos y libres
             Dim j As Integer = 0
