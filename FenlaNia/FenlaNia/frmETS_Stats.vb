@@ -89,7 +89,7 @@ Public Class frmETS_Stats
     '****************************************************************************************
     Private Sub cmbSurface_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SurfaceCombo.TextChanged, SurfaceCombo.SelectedIndexChanged
         Try
-            Dim labSurface As String = SurfaceCombo.Text
+            Dim surfaceName As String = SurfaceCombo.Text
             ' Rows are cleared first so each selection replaces the table instead of appending to
             ' it.
             StatsGrid.Rows.Clear()
@@ -98,10 +98,10 @@ Public Class frmETS_Stats
             Dim minHeight As Double = 0
             Dim maxHeight As Double = 0
             Dim prof As FenlaNia.ETprofile.Profile
-            Dim profPoint As FenlaNia.ETprofile.profPoint
+            Dim samplePoint As FenlaNia.ETprofile.profPoint
             Dim prevPoint As FenlaNia.ETprofile.profPoint
 
-            Dim colIndex As Integer
+            Dim rowIndex As Integer
             Dim currentRow As DataGridViewRow
             Dim totalLen As Double = 0
             Dim totalActLen As Double = 0
@@ -116,17 +116,17 @@ Public Class frmETS_Stats
             Dim totPosGradient As Double
             Dim totNegGradient As Double
             Dim horizLen As Double = 0
-            Dim XYLen As Double = 0
+            Dim noDataLen As Double = 0
 
             ' The profile is looked up by the displayed text. A missing key throws, the error is
             ' logged, and the grid stays empty.
-            prof = CType(m_mainForm.cControl.ColProfiles.Item(labSurface), FenlaNia.ETprofile.Profile)
+            prof = CType(m_mainForm.cControl.ColProfiles.Item(surfaceName), FenlaNia.ETprofile.Profile)
 
             'Loop through the profile points stored in a generic list of profile points
-            For Each profPoint In prof.pointList
+            For Each samplePoint In prof.pointList
                 ' The first point only seeds prevPoint and the heights. It adds no distance.
                 If i = 0 Then
-                    prevPoint = profPoint
+                    prevPoint = samplePoint
                     ' A height of -1000000000.0 marks a point without height, as the leg checks
                     ' below also treat it.
                     If prevPoint.Height = -1000000000.0 Then
@@ -137,35 +137,35 @@ Public Class frmETS_Stats
                         maxHeight = prevPoint.Height
                     End If
                 Else
-                    Dim currPoint As FenlaNia.ETprofile.profPoint = profPoint
+                    Dim currPoint As FenlaNia.ETprofile.profPoint = samplePoint
                     Dim dist As Double = currPoint.Station - prevPoint.Station
                     totalLen += dist
 
                     ' Both ends need a height. Otherwise the leg counts only toward totalLen and
-                    ' XYLen.
+                    ' noDataLen.
                     If prevPoint.Height <> -1000000000.0 And currPoint.Height <> -1000000000.0 Then
                         Dim heightChange = currPoint.Height - prevPoint.Height
 
                         ' Atan2 gives a signed angle. For dist 100 and heightChange 10 this is
                         ' 5.71 degrees, with legLength sqrt(10000 + 100) = 100.50.
                         Dim angle = Math.Atan2(heightChange, dist)
-                        Dim degress = angle * (180.0 / Math.PI)
+                        Dim degrees = angle * (180.0 / Math.PI)
 
                         Dim legLength = Math.Sqrt(dist * dist + heightChange * heightChange)
                         totalActLen += legLength
 
                         ' The sign of the angle sorts the leg into uphill, downhill or flat. A
                         ' zero height change lands in the flat branch.
-                        If degress > 0 Then
+                        If degrees > 0 Then
                             totPosLen += legLength
                             totPosHorLen += dist
                             totPosVertLen += heightChange
 
-                            If degress > maxPosGradient Then
-                                maxPosGradient = degress
+                            If degrees > maxPosGradient Then
+                                maxPosGradient = degrees
                             End If
 
-                        ElseIf degress < 0 Then
+                        ElseIf degrees < 0 Then
                             totNegLen += legLength
                             totNegHorLen += dist
                             ' This sum stays negative, so the overall downhill angle below is
@@ -173,8 +173,8 @@ Public Class frmETS_Stats
                             totNegVertLen += heightChange
 
                             ' Steepest gradient because neg udulation is negative value
-                            If Math.Abs(degress) > maxNegGradient Then
-                                maxNegGradient = Math.Abs(degress)
+                            If Math.Abs(degrees) > maxNegGradient Then
+                                maxNegGradient = Math.Abs(degrees)
                             End If
                         Else
                             'must be 0
@@ -182,7 +182,7 @@ Public Class frmETS_Stats
                         End If
 
                     Else
-                        XYLen += dist
+                        noDataLen += dist
                     End If
                     ' Every point with a height counts, also one next to a point without.
                     If currPoint.Height <> -1000000000.0 Then
@@ -218,76 +218,76 @@ Public Class frmETS_Stats
             End If
 
             ' Populate the table
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_Name
-            currentRow.Cells("colValue").Value = labSurface
+            currentRow.Cells("colValue").Value = surfaceName
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_HorDist
             ' Msg_StatsPrecision is the format string used for every numeric value.
             currentRow.Cells("colValue").Value = totalLen.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_TotNegDist
             currentRow.Cells("colValue").Value = totalActLen.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_MinHgt
             currentRow.Cells("colValue").Value = minHeight.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_MaxHgt
             currentRow.Cells("colValue").Value = maxHeight.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_HeightDist
             currentRow.Cells("colValue").Value = totPosLen.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_TotNegSegAct
             currentRow.Cells("colValue").Value = totNegLen.ToString(My.Resources.Msg_StatsPrecision)
 
             ' The flat row and the no-data row appear only when nonzero. The row count therefore
             ' varies, and exported files cannot rely on fixed row positions.
             If horizLen > 0 Then
-                colIndex = StatsGrid.Rows.Add()
-                currentRow = StatsGrid.Rows(colIndex)
+                rowIndex = StatsGrid.Rows.Add()
+                currentRow = StatsGrid.Rows(rowIndex)
                 currentRow.Cells("colHeader").Value = My.Resources.TblStat_LenHorSeg
                 currentRow.Cells("colValue").Value = horizLen.ToString(My.Resources.Msg_StatsPrecision)
             End If
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_TotGrade
             currentRow.Cells("colValue").Value = totPosGradient.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_TotNegGrade
             currentRow.Cells("colValue").Value = totNegGradient.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_MaxPosGrad
             currentRow.Cells("colValue").Value = maxPosGradient.ToString(My.Resources.Msg_StatsPrecision)
 
-            colIndex = StatsGrid.Rows.Add()
-            currentRow = StatsGrid.Rows(colIndex)
+            rowIndex = StatsGrid.Rows.Add()
+            currentRow = StatsGrid.Rows(rowIndex)
             currentRow.Cells("colHeader").Value = My.Resources.TblStat_MaxNegGrad
             currentRow.Cells("colValue").Value = maxNegGradient.ToString(My.Resources.Msg_StatsPrecision)
 
-            If XYLen > 0 Then
-                colIndex = StatsGrid.Rows.Add()
-                currentRow = StatsGrid.Rows(colIndex)
+            If noDataLen > 0 Then
+                rowIndex = StatsGrid.Rows.Add()
+                currentRow = StatsGrid.Rows(rowIndex)
                 currentRow.Cells("colHeader").Value = My.Resources.TblStat_LenNoData
-                currentRow.Cells("colValue").Value = XYLen.ToString(My.Resources.Msg_StatsPrecision)
+                currentRow.Cells("colValue").Value = noDataLen.ToString(My.Resources.Msg_StatsPrecision)
             End If
 
         Catch ex As Exception
