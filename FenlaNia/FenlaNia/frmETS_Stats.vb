@@ -129,7 +129,7 @@ Public Class frmETS_Stats
                     prevPoint = samplePoint
                     ' A height of -1000000000.0 marks a point without height, as the leg checks
                     ' below also treat it.
-                    If prevPoint.Height = -1000000000.0 Then
+                    If prevPoint.Height = NO_DATA Then
                         minHeight = 999999
                         maxHeight = -999999
                     Else
@@ -143,7 +143,7 @@ Public Class frmETS_Stats
 
                     ' Both ends need a height. Otherwise the leg counts only toward totalLen and
                     ' noDataLen.
-                    If prevPoint.Height <> -1000000000.0 And currPoint.Height <> -1000000000.0 Then
+                    If prevPoint.Height <> NO_DATA And currPoint.Height <> NO_DATA Then
                         Dim heightChange = currPoint.Height - prevPoint.Height
 
                         ' Atan2 gives a signed angle. For dist 100 and heightChange 10 this is
@@ -185,7 +185,7 @@ Public Class frmETS_Stats
                         noDataLen += dist
                     End If
                     ' Every point with a height counts, also one next to a point without.
-                    If currPoint.Height <> -1000000000.0 Then
+                    If currPoint.Height <> NO_DATA Then
                         If currPoint.Height < minHeight Then
                             minHeight = currPoint.Height
                         End If
