@@ -48,8 +48,7 @@ Public Class frmETS_Stats
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportButton.Click
         Try
             ' Export runs only on OK. If the save dialog is cancelled, this form stays open.
-            Dim result As DialogResult = SaveDialog.ShowDialog
-            If result = Windows.Forms.DialogResult.OK Then
+            If SaveDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Dim writeOK As Boolean
                 ' StatsWriter is not used here. The Using block closes the writer even when
                 ' WriteToFile fails, but the file is already created by then and may hold only
@@ -60,7 +59,7 @@ Public Class frmETS_Stats
                 If writeOK Then
                     MsgBox("Profile statistics have been written to " & SaveDialog.FileName)
                 Else
-                    Dim msgResult As MsgBoxResult = MsgBox(My.Resources.Msg_ExportStatsFail)
+                    MsgBox(My.Resources.Msg_ExportStatsFail)
                 End If
                 ' The form closes with OK after either the success or the failure message.
                 DialogResult = Windows.Forms.DialogResult.OK
