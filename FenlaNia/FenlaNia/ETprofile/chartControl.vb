@@ -205,47 +205,46 @@ Public Class chartControl
         ' drawn.
         Try
             'Dibujar la pane de controles
-            Dim gRect As RectangleF = New RectangleF(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
-            m_controlPane.Rect = gRect
+            m_controlPane.Rect = New RectangleF(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
             m_controlPane.Draw(e.Graphics)
             m_chartTitle.Draw(e.Graphics)
 
             'Calcular márgenes a partir del rectángulo de dibujo
             Dim msMax As SizeF
             Dim msMin As SizeF
-            Dim ActiveXDM As Matrix
+            Dim trMatrix As Matrix
 
             'Ordenada máxima
             Dim fvalue As String = "F" & yAxis.decimals.ToString
             ' Top visible height in data units. Example: offsetY 500, paneHeight 300, scaleY 0.5
             ' gives 1600.
             Dim valueMax As String = ((m_chartPane.offsetY + m_chartPane.paneHeight) / m_chartPane.scaleY).ToString(fvalue)
-            msMax = e.Graphics.MeasureString(valueMax, m_yAxis.axizFont)
+            msMax = e.Graphics.MeasureString(valueMax, m_yAxis.axisFont)
 
             'Ordenada mínima
             Dim valueMin As String = ((m_chartPane.offsetY / m_chartPane.scaleY)).ToString(fvalue)
-            msMin = e.Graphics.MeasureString(valueMin, m_yAxis.axizFont)
+            msMin = e.Graphics.MeasureString(valueMin, m_yAxis.axisFont)
 
             'Máxima longitud de la ordenada
             Dim widthYmax As Integer = Math.Max(msMax.Width, msMin.Width)
             ' Left margin = widest Y label + longest tick + 5, truncated to tens, plus one ten.
             ' Example: 37 + 6 + 5 = 48, which gives 50.
-            Dim MaxMajorMinorLenght As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
+            Dim maxTickLength As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
 
             'Ajustar el margen izquierdo
-            m_controlPane.Margin.Left = (((widthYmax + MaxMajorMinorLenght + 5) \ 10) + 1) * 10
+            m_controlPane.Margin.Left = (((widthYmax + maxTickLength + 5) \ 10) + 1) * 10
 
             'Abscisa máxima
             valueMax = m_chartPane.xMax.ToString("#,0")
             ' The bottom margin uses only the label height. Example: height 13 and tick 6 give (13
             ' + 6 + 10) \ 10 = 2, so 30.
-            msMax = e.Graphics.MeasureString(valueMax, m_xAxis.axizFont)
+            msMax = e.Graphics.MeasureString(valueMax, m_xAxis.axisFont)
 
-            'vMajorMinorLenght
-            MaxMajorMinorLenght = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
+            'maxTickLength
+            maxTickLength = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
 
             'Ajustar el margen inferior
-            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + MaxMajorMinorLenght + 10) \ 10) + 1) * 10
+            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + maxTickLength + 10) \ 10) + 1) * 10
 
             'Verificar cambios en el tamaño de la pane de dibujo
             m_chartPane.pxLeft = m_controlPane.Rect.Left + m_controlPane.Margin.Left
@@ -283,8 +282,8 @@ Public Class chartControl
             m_chartFill.Draw(e.Graphics, rectPresentation)
 
             'Dibujar el chart
-            ActiveXDM = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
-            ' ActiveXDM maps data to pixels: x = station·scaleX + pxLeft + offsetX and y = pxTop +
+            trMatrix = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
+            ' trMatrix maps data to pixels: x = station·scaleX + pxLeft + offsetX and y = pxTop +
             ' paneHeight + offsetY − height·scaleY. The negative Y scale makes height grow upward.
             ' Example: scaleX 0.5, pxLeft 50, offsetX 0 puts station 200 at x 150.
             m_xAxis.Draw(e.Graphics, chartPane)
@@ -303,11 +302,11 @@ Public Class chartControl
                 If TypeOf (ColProfiles.Item(cName)) Is Profile Then
                     Dim ProfileSelect As Profile = CType(ColProfiles.Item(cName), Profile)
                     Dim cSymbology As profileSymbology = CType(ColSymbology.Item(cName), profileSymbology)
-                    cSymbology.DrawProfile(e.Graphics, ProfileSelect.pointList, ActiveXDM, chartPane.chartBase, ProfileSelect.Type)
+                    cSymbology.DrawProfile(e.Graphics, ProfileSelect.pointList, trMatrix, chartPane.chartBase, ProfileSelect.Type)
                     If m_colLabelPoints.Contains(ProfileSelect.Name) Then
                         Dim ps As List(Of profPoint) = CType(ColLabelPoints.Item(ProfileSelect.Name), List(Of profPoint))
                         If ps.Count > 0 AndAlso cSymbology.visible Then
-                            cSymbology.symbol.DrawLabelPoints(e.Graphics, ps, ActiveXDM, chartPane.chartBase, String.Empty)
+                            cSymbology.symbol.DrawLabelPoints(e.Graphics, ps, trMatrix, chartPane.chartBase, String.Empty)
                         End If
                     End If
 
@@ -318,13 +317,13 @@ Public Class chartControl
                     ' The Type strings must match exactly, accents included. Any other value draws
                     ' nothing.
                     If pntSelect.Type = "Puntos" Then
-                        pSymbology.DrawPoints(e.Graphics, pntSelect.pointList, pntSelect.definitionList, ActiveXDM, chartPane.chartBase)
+                        pSymbology.DrawPoints(e.Graphics, pntSelect.pointList, pntSelect.definitionList, trMatrix, chartPane.chartBase)
 
                     ElseIf pntSelect.Type = "Línea" Then
-                        pSymbology.DrawLines(e.Graphics, pntSelect.pointList, pntSelect.definitionList, ActiveXDM, chartPane.chartBase)
+                        pSymbology.DrawLines(e.Graphics, pntSelect.pointList, pntSelect.definitionList, trMatrix, chartPane.chartBase)
 
                     ElseIf pntSelect.Type = "Barras" Then
-                        pSymbology.DrawBars(e.Graphics, pntSelect.pointList, pntSelect.definitionList, ActiveXDM, chartPane.chartBase)
+                        pSymbology.DrawBars(e.Graphics, pntSelect.pointList, pntSelect.definitionList, trMatrix, chartPane.chartBase)
 
                     End If
 
@@ -333,7 +332,7 @@ Public Class chartControl
                     If pInterSelect.Type = "Puntos" Then
                         Dim pISymbology As profileSymbology = CType(ColSymbology.Item(cName), profileSymbology)
                         For Each puntoI As sInter In pInterSelect.pointList
-                            pISymbology.DrawPointInter(e.Graphics, puntoI, ActiveXDM, chartPane.chartBase)
+                            pISymbology.DrawPointInter(e.Graphics, puntoI, trMatrix, chartPane.chartBase)
                         Next
                     ElseIf pInterSelect.Type = "Línea" Then
                         Dim sInterColor As Color
@@ -354,7 +353,7 @@ Public Class chartControl
                             For k As Integer = 0 To sLine.grPath.PathPoints.Length - 1
 
                                 Dim gP As PointF = sLine.grPath.PathPoints(k)
-                                If gP.Y = -1000000000 Then
+                                If gP.Y = NO_DATA Then
                                     ' A marker at the first point needs no drop from a previous
                                     ' point.
                                     If k = 0 Then
@@ -383,7 +382,7 @@ Public Class chartControl
 
                             lPath.AddLines(points.ToArray)
                             ' After this the path is in pixel coordinates.
-                            lPath.Transform(ActiveXDM)
+                            lPath.Transform(trMatrix)
                             ' With layerSymbol set, each segment uses its own ARGB colour. The
                             ' shared colour saved above is restored after the loop, so later
                             ' paints start from it.
@@ -391,11 +390,11 @@ Public Class chartControl
                                 pISymbology.line.color = Color.FromArgb(sLine.Color)
                             End If
 
-                            pISymbology.DrawPathInter(e.Graphics, lPath, ActiveXDM)
+                            pISymbology.DrawPathInter(e.Graphics, lPath, trMatrix)
                             lPath.Dispose()
                         Next
                         pISymbology.line.color = sInterColor
-                        pISymbology.DrawLabelInter(e.Graphics, pInterSelect.pointList, ActiveXDM, chartPane.chartBase)
+                        pISymbology.DrawLabelInter(e.Graphics, pInterSelect.pointList, trMatrix, chartPane.chartBase)
                     End If
                 End If
             Next
@@ -405,7 +404,7 @@ Public Class chartControl
                 ' Visibility zones are drawn after all series so they stay on top. Nothing is
                 ' drawn while m_visCollection is Nothing.
                 For Each visib As sVisibility In m_visCollection
-                    m_visSymbology.DrawVisibility(e.Graphics, visib, ActiveXDM)
+                    m_visSymbology.DrawVisibility(e.Graphics, visib, trMatrix)
                 Next
             End If
 
@@ -446,16 +445,16 @@ Public Class chartControl
         xDespl = xPos * (1 - xFactor)
 
         ' Actualizar la escala en X
-        Dim d As Double
-        d = chartPane.scaleX * xFactor
+        Dim newScaleX As Double
+        newScaleX = chartPane.scaleX * xFactor
         ' The limit checks happen before any field changes, so a refused zoom leaves scale and
         ' offsets untouched. The limits come from configExtent.
-        If d > maxScaleX Then
+        If newScaleX > maxScaleX Then
             'Establecer limites para el zoom
             MsgBox("Se ha llegado al mayor acercamiento horizontal permitido (x 1000)")
             Exit Sub
         End If
-        If d < minScaleX Then
+        If newScaleX < minScaleX Then
             MsgBox("Se ha llegado al menor acercamiento horizontal permitido (x 1/1000)")
             Exit Sub
         End If
@@ -574,30 +573,30 @@ Public Class chartControl
             'Ordenada máxima
             Dim valueMax As String = m_maxHeight.ToString(valueString)
             Dim msMax As SizeF
-            msMax = g.MeasureString(valueMax, m_yAxis.axizFont)
+            msMax = g.MeasureString(valueMax, m_yAxis.axisFont)
 
             'Ordenada mínima
             Dim valueMin As String = m_minHeight.ToString(valueString)
             Dim msMin As SizeF 'Tamaño de la cadena
-            msMin = g.MeasureString(valueMin, m_yAxis.axizFont)
+            msMin = g.MeasureString(valueMin, m_yAxis.axisFont)
 
             'Máxima longitud de la ordenada
             Dim widthYmax As Integer = Math.Max(msMax.Width, msMin.Width)
-            Dim MaxMajorMinorLenght As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
+            Dim maxTickLength As Integer = Math.Max(m_yAxis.majorTickLength, m_yAxis.minorTickLength)
 
             'Ajustar el margen izquierdo
-            m_controlPane.Margin.Left = (((widthYmax + MaxMajorMinorLenght + 5) \ 10) + 1) * 10
+            m_controlPane.Margin.Left = (((widthYmax + maxTickLength + 5) \ 10) + 1) * 10
 
             'Abscisa máxima
             valueMax = m_chartPane.xMax.ToString("#,0")
-            msMax = g.MeasureString(valueMax, m_xAxis.axizFont)
+            msMax = g.MeasureString(valueMax, m_xAxis.axisFont)
             g.Dispose()
 
-            'vMajorMinorLenght
-            MaxMajorMinorLenght = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
+            'maxTickLength
+            maxTickLength = Math.Max(m_xAxis.majorTickLength, m_xAxis.minorTickLength)
 
             'Ajustar el margen inferior
-            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + MaxMajorMinorLenght + 10) \ 10) + 1) * 10
+            m_controlPane.Margin.Bottom = (((CInt(msMax.Height) + maxTickLength + 10) \ 10) + 1) * 10
 
             ' Pane geometry must be set before configExtent, which divides by paneWidth and
             ' paneHeight.
@@ -627,14 +626,14 @@ Public Class chartControl
 
                 'Verificar que este incluido en la colección de simbologías
                 If Not ColSymbology.Contains(cName) Then
-                    Dim proflLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
+                    Dim profLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
                     Dim profFill As New Fill(StyleParsingModule.GetRandomColor)
 
                     'Configurar un valor por omisión para la simbología
                     Dim profSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                     profSymbol.Size = 4
                     profSymbol.Border = New BaseLine(Color.Black, 1, True)
-                    profSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                    profSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                     profSymbol.pointVisible = 7
                     profSymbol.labelFont = New Font("Arial", 8)
                     profSymbol.labelColor = Color.Red
@@ -653,7 +652,7 @@ Public Class chartControl
                         profSymbol.verticalVisible = 0
                     End If
 
-                    Dim profSym As New profileSymbology(cName, proflLine, profFill)
+                    Dim profSym As New profileSymbology(cName, profLine, profFill)
                     profSym.Type = "Polilínea"
                     profSym.symbol = profSymbol
                     profSym.visible = True
@@ -664,19 +663,18 @@ Public Class chartControl
                 End If
 
                 'Agregar el perfil a la lista de perfiles iniciales disponibles en la primera pantalla
-                Dim cImage As Bitmap = createProfileImage(cName)
-                Dim newCol As New layerDef(cName, "Polilínea", cImage)
-                Dim flagInsert As Boolean = False
+                Dim newCol As New layerDef(cName, "Polilínea", createProfileImage(cName))
+                Dim alreadyListed As Boolean = False
 
                 'Verificar que no este incluido en la lista anterior
                 For Each profile As layerDef In m_colNames
                     If profile.pName = newCol.pName Then
-                        flagInsert = True
+                        alreadyListed = True
                         Exit For
                     End If
                 Next
 
-                If Not flagInsert Then m_colNames.Add(newCol)
+                If Not alreadyListed Then m_colNames.Add(newCol)
 
             Next
             'Redibujar la pane
@@ -695,7 +693,7 @@ Public Class chartControl
         'Configurar los ejes
         Try
             m_xAxis = New AxisX
-            m_xAxis.axizFont = Configuration2.Settings.AxisXFont
+            m_xAxis.axisFont = Configuration2.Settings.AxisXFont
             m_xAxis.tColor = Configuration2.Settings.AxisXFontColor
             m_xAxis.majorScale = 200
             m_xAxis.minorScale = 5
@@ -735,7 +733,7 @@ Public Class chartControl
         'Configurar los ejes
         Try
             m_yAxis = New AxisY
-            m_yAxis.axizFont = Configuration2.Settings.AxisYFont
+            m_yAxis.axisFont = Configuration2.Settings.AxisYFont
             m_yAxis.tColor = Configuration2.Settings.AxisYFontColor
             m_yAxis.majorScale = 200
             m_yAxis.minorScale = 5
@@ -808,10 +806,10 @@ Public Class chartControl
                 If TypeOf obj Is pPoint Then
                     Dim cP As pPoint = CType(obj, pPoint)
                     ' pPoint bounds equal to the no-height marker are skipped.
-                    If cP.MinHeight <> -1000000000 Then
+                    If cP.MinHeight <> NO_DATA Then
                         If cP.MinHeight < m_minHeight Then m_minHeight = cP.MinHeight
                     End If
-                    If cP.MaxHeight <> -1000000000 Then
+                    If cP.MaxHeight <> NO_DATA Then
                         If cP.MaxHeight > m_maxHeight Then m_maxHeight = cP.MaxHeight
                     End If
                 End If
@@ -837,11 +835,11 @@ Public Class chartControl
             Dim toZ As Single = m_maxHeight + freeMargin
 
             Dim dimPower As Double = Math.Floor(Math.Log10(freeMargin))
-            Dim b As Double = Math.Pow(10, dimPower)
-            Dim n As Double = Math.Floor(fromZ / b)
-            Dim min As Double = n * b
-            Dim m As Double = Math.Floor(toZ / b)
-            Dim max As Double = (m + 1) * b
+            Dim zStep As Double = Math.Pow(10, dimPower)
+            Dim n As Double = Math.Floor(fromZ / zStep)
+            Dim min As Double = n * zStep
+            Dim m As Double = Math.Floor(toZ / zStep)
+            Dim max As Double = (m + 1) * zStep
 
             m_chartPane.yMin = min
             m_chartPane.yMax = max
@@ -908,11 +906,11 @@ Public Class chartControl
             Dim toZ As Single = m_maxHeight + freeMargin
 
             Dim dimPower As Double = Math.Floor(Math.Log10(freeMargin))
-            Dim b As Double = Math.Pow(10, dimPower)
-            Dim n As Double = Math.Floor(fromZ / b)
-            Dim min As Double = n * b
-            Dim m As Double = Math.Floor(toZ / b)
-            Dim max As Double = (m + 1) * b
+            Dim zStep As Double = Math.Pow(10, dimPower)
+            Dim n As Double = Math.Floor(fromZ / zStep)
+            Dim min As Double = n * zStep
+            Dim m As Double = Math.Floor(toZ / zStep)
+            Dim max As Double = (m + 1) * zStep
 
             m_chartPane.yMin = min
             m_chartPane.yMax = max
@@ -966,14 +964,14 @@ Public Class chartControl
 
                     'Configurar la simbología
                     If Not ColSymbology.Contains(newP.Name) Then
-                        Dim proflLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
+                        Dim profLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
                         Dim profFill As New Fill(StyleParsingModule.GetRandomColor)
 
                         'Configurar un valor por omisión para la simbología
                         Dim pSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                         pSymbol.Size = 4
                         pSymbol.Border = New BaseLine(Color.Black, 1, True)
-                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                         pSymbol.pointVisible = 7
                         pSymbol.labelFont = New Font("Arial", 8)
                         pSymbol.labelColor = Color.Red
@@ -987,7 +985,7 @@ Public Class chartControl
                         pSymbol.visible = False
                         pSymbol.labelPosition = esriLabelType.MouseOver
 
-                        Dim profSym As New profileSymbology(newP.Name, proflLine, profFill)
+                        Dim profSym As New profileSymbology(newP.Name, profLine, profFill)
                         profSym.Type = "Polilínea"
                         profSym.symbol = pSymbol
                         profSym.visible = True
@@ -999,8 +997,7 @@ Public Class chartControl
                     End If
 
                     'Añadir el perfil a la lista de perfiles disponibles en pantalla
-                    Dim newImage As Bitmap = createProfileImage(newP.Name)
-                    Dim newCol As New layerDef(newP.Name, "Polilínea", newImage)
+                    Dim newCol As New layerDef(newP.Name, "Polilínea", createProfileImage(newP.Name))
 
                     If Not m_colNames.Contains(newCol) Then m_colNames.Insert(0, newCol)
                 End If
@@ -1016,7 +1013,7 @@ Public Class chartControl
 
                     'Configurar la simbología
                     If Not ColSymbology.Contains(newP.Name) Then
-                        Dim pSymbol1 As profileSymbology = Nothing
+                        Dim pSymbology As profileSymbology = Nothing
 
                         If newP.Type = "Puntos" Then
                             Dim kSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
@@ -1025,7 +1022,7 @@ Public Class chartControl
 
                             kSymbol.Size = 4
                             kSymbol.Border = New BaseLine(Color.Black, 1, True)
-                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                             kSymbol.pointVisible = 1
                             kSymbol.labelFont = New Font("Arial", 8)
                             kSymbol.labelColor = Color.Red
@@ -1038,11 +1035,11 @@ Public Class chartControl
                             kSymbol.verticalVisible = 0
                             kSymbol.labelPosition = esriLabelType.MouseOver
 
-                            pSymbol1 = New profileSymbology(newP.Name, kLine, kFill)
-                            pSymbol1.Type = "Puntos"
-                            pSymbol1.symbol = kSymbol
-                            pSymbol1.visible = True
-                            pSymbol1.labelPoints = False
+                            pSymbology = New profileSymbology(newP.Name, kLine, kFill)
+                            pSymbology.Type = "Puntos"
+                            pSymbology.symbol = kSymbol
+                            pSymbology.visible = True
+                            pSymbology.labelPoints = False
 
                         ElseIf newP.Type = "Línea" Then
 
@@ -1053,7 +1050,7 @@ Public Class chartControl
                             Dim kSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                             kSymbol.Size = 4
                             kSymbol.Border = New BaseLine(Color.Black, 1, True)
-                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
 
                             kSymbol.pointVisible = 7 'Siempre es visible
                             kSymbol.labelFont = New Font("Arial", 8)
@@ -1067,11 +1064,11 @@ Public Class chartControl
                             kSymbol.verticalVisible = 7
                             kSymbol.labelPosition = esriLabelType.MouseOver
 
-                            pSymbol1 = New profileSymbology(newP.Name, kLine, kFill)
-                            pSymbol1.Type = "Línea"
-                            pSymbol1.symbol = kSymbol
-                            pSymbol1.visible = True
-                            pSymbol1.labelPoints = False
+                            pSymbology = New profileSymbology(newP.Name, kLine, kFill)
+                            pSymbology.Type = "Línea"
+                            pSymbology.symbol = kSymbol
+                            pSymbology.visible = True
+                            pSymbology.labelPoints = False
 
                         ElseIf newP.Type = "Barras" Then
                             Dim kLine As New BaseLine(StyleParsingModule.GetRandomColor, 1, True)
@@ -1081,7 +1078,7 @@ Public Class chartControl
                             Dim kSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                             kSymbol.Size = 4
                             kSymbol.Border = New BaseLine(Color.Black, 1, True)
-                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                            kSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
 
                             kSymbol.pointVisible = 7 'Siempre es visible
                             kSymbol.labelFont = New Font("Arial", 8)
@@ -1095,19 +1092,18 @@ Public Class chartControl
                             kSymbol.verticalVisible = 7
                             kSymbol.labelPosition = esriLabelType.MouseOver
 
-                            pSymbol1 = New profileSymbology(newP.Name, kLine, kFill)
-                            pSymbol1.Type = "Barras"
-                            pSymbol1.symbol = kSymbol
-                            pSymbol1.visible = True
-                            pSymbol1.labelPoints = False
+                            pSymbology = New profileSymbology(newP.Name, kLine, kFill)
+                            pSymbology.Type = "Barras"
+                            pSymbology.symbol = kSymbol
+                            pSymbology.visible = True
+                            pSymbology.labelPoints = False
 
                         End If
-                        ColSymbology.Add(pSymbol1, newP.Name)
+                        ColSymbology.Add(pSymbology, newP.Name)
                     End If
 
                     'Crear la imagen del perfil proveniente de puntos
-                    Dim newImage As Bitmap = Me.createProfileImage(newP.Name)
-                    Dim newCol As New layerDef(newP.Name, "Puntos", newImage)
+                    Dim newCol As New layerDef(newP.Name, "Puntos", Me.createProfileImage(newP.Name))
 
                     If Not m_colNames.Contains(newCol) Then m_colNames.Insert(0, newCol)
 
@@ -1138,7 +1134,7 @@ Public Class chartControl
                         Dim pSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                         pSymbol.Size = 4
                         pSymbol.Border = New BaseLine(Color.Black, 1, True)
-                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                        pSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
 
                         pSymbol.pointVisible = 7 'Siempre es visible
                         pSymbol.labelFont = New Font("Arial", 8)
@@ -1164,8 +1160,7 @@ Public Class chartControl
                     End If
 
                     'Crear la imagen del perfil proveniente de puntos
-                    Dim newImage As Bitmap = createProfileImage(newP.Name)
-                    Dim newCol As New layerDef(newP.Name, "ipSection.png", newImage)
+                    Dim newCol As New layerDef(newP.Name, "ipSection.png", createProfileImage(newP.Name))
 
                     If Not m_colNames.Contains(newCol) Then m_colNames.Insert(0, newCol)
 
@@ -1187,16 +1182,16 @@ Public Class chartControl
         Try
             If m_colProfiles.Contains(prName) Then
                 m_colProfiles.Remove(prName)
-                Dim retPimage As layerDef = Nothing
+                Dim listedEntry As layerDef = Nothing
 
-                For Each j As layerDef In m_colNames
-                    If j.pName = prName Then
-                        retPimage = j
+                For Each entry As layerDef In m_colNames
+                    If entry.pName = prName Then
+                        listedEntry = entry
                         Exit For
                     End If
                 Next
 
-                m_colNames.Remove(retPimage)
+                m_colNames.Remove(listedEntry)
 
                 ' With no active profile, ShowStationLabel only shows its message.
                 If activeProfile = prName Then activeProfile = String.Empty
@@ -1245,7 +1240,7 @@ Public Class chartControl
         Catch ex As Exception
             'Escribir log de errores
             Dim pError As String = ES_MWARNING & ex.Message & ET_GetVerString()
-            Dim pFunction As String = Me.Name & ES_CHARTPANING
+            Dim pFunction As String = Me.Name & ES_CHARTWHEEL
             ET_WriteLogEntry(pError, pFunction, False)
         End Try
     End Sub
@@ -1333,8 +1328,8 @@ Public Class chartControl
                 Dim defSymbology As profileSymbology = CType(ColSymbology.Item(activeProfile), profileSymbology)
 
                 If defSymbology.visible Then
-                    Dim LabelSt As String = String.Empty
-                    Dim LabelHeight As String = String.Empty
+                    Dim heightText As String = String.Empty
+                    Dim gradeText As String = String.Empty
                     Dim p1 As profPoint
                     Dim dPercent As Double
                     For Each pR As profPoint In selectedProfileR.pointList
@@ -1349,20 +1344,20 @@ Public Class chartControl
                             Exit For
                         Else
                             Dim sP2 As profPoint = pR
-                            If sP2.Height <> -1000000000 And p1.Height <> -1000000000 Then
+                            If sP2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                 Dim deltaZ As Double = (sP2.Height - p1.Height) / (sP2.Station - p1.Station)
                                 heightZ = deltaZ * (stationX - p1.Station) + p1.Height
                                 dPercent = deltaZ * 100
-                                LabelSt = heightZ.ToString("#,0")
-                                LabelHeight = dPercent.ToString("#,0")
+                                heightText = heightZ.ToString("#,0")
+                                gradeText = dPercent.ToString("#,0")
                                 Exit For
                             Else
                                 ' A no-height neighbour puts the label on chartBase with the
                                 ' depression text.
                                 heightZ = chartPane.chartBase
                                 dPercent = 0
-                                LabelSt = ES_DEPRESSION
-                                LabelHeight = ES_DEPRESSION
+                                heightText = ES_DEPRESSION
+                                gradeText = ES_DEPRESSION
                                 Exit For
                             End If
                         End If
@@ -1373,19 +1368,19 @@ Public Class chartControl
                     Dim sGraphics As Graphics = Me.CreateGraphics
                     Dim sRectangleF As New RectangleF
                     Dim sPointList As New List(Of profPoint)
-                    Dim descriptionLabel As String = ES_SPOINTSTATION & stationX.ToString("#,0") & ES_LABEL2
-                    descriptionLabel = descriptionLabel & ES_LABEL04 & LabelSt & ES_LABEL2
-                    descriptionLabel = descriptionLabel & ES_ELEVATION & LabelHeight
-                    Dim sPoint As New profPoint
-                    Dim ActiveXDM As New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
-                    sPoint.Station = stationX
-                    sPoint.Height = heightZ
-                    sPoint.Type = 0 'Punto de usuario
-                    sPointList.Add(sPoint)
+                    Dim descriptionLabel As String = ES_STATION & stationX.ToString("#,0") & vbCrLf
+                    descriptionLabel = descriptionLabel & ES_HEIGHT & heightText & vbCrLf
+                    descriptionLabel = descriptionLabel & ES_GRADE & gradeText
+                    Dim userPoint As New profPoint
+                    Dim trMatrix As New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
+                    userPoint.Station = stationX
+                    userPoint.Height = heightZ
+                    userPoint.Type = 0 'Punto de usuario
+                    sPointList.Add(userPoint)
 
                     sGraphics.SetClip(New RectangleF(m_chartPane.pxLeft + 1, m_chartPane.pxTop, m_chartPane.paneWidth - 1, m_chartPane.paneHeight))
 
-                    defSymbology.symbol.DrawLabelPoints(sGraphics, sPointList, ActiveXDM, chartPane.chartBase, descriptionLabel)
+                    defSymbology.symbol.DrawLabelPoints(sGraphics, sPointList, trMatrix, chartPane.chartBase, descriptionLabel)
                     sGraphics.ResetClip()
                     sGraphics.Dispose()
 
@@ -1394,10 +1389,10 @@ Public Class chartControl
                     GraphicsHelper.CallPages(CoreHolder.TiposGeometria.pPolyline, stationX, ES_SECTION)
 
                 Else
-                    Dim selectPoVisible As MsgBoxResult = MsgBox(ES_SLAYERVISIBLE, MsgBoxStyle.OkOnly)
+                    MsgBox(ES_SLAYERVISIBLE, MsgBoxStyle.OkOnly)
                 End If
             Else
-                Dim rProfileVisible As MsgBoxResult = MsgBox(ES_SPROFILE, MsgBoxStyle.OkOnly)
+                MsgBox(ES_SPROFILE, MsgBoxStyle.OkOnly)
             End If
 
         Catch ex As Exception
@@ -1418,55 +1413,55 @@ Public Class chartControl
             'abscisa ingresada
             For Each lProfile As Object In m_colProfiles
                 If TypeOf lProfile Is Profile Then
-                    Dim newProfile As Profile = CType(lProfile, Profile)
+                    Dim cProfile As Profile = CType(lProfile, Profile)
                     ' Every Profile in the collection needs symbology under its name.
-                    Dim pSymbol As profileSymbology = CType(ColSymbology(newProfile.Name), profileSymbology)
+                    Dim pSymbol As profileSymbology = CType(ColSymbology(cProfile.Name), profileSymbology)
                     If pSymbol.visible And pSymbol.labelPoints Then
-                        Dim flag As Boolean = False
+                        Dim found As Boolean = False
                         Dim p1 As profPoint
                         Dim p2 As profPoint
                         Dim deltaZ As Double
                         Dim heightZ As Double
-                        Dim deltaXY As Double
-                        For Each grIterator As profPoint In newProfile.pointList
-                            If station > grIterator.Station Then
-                                p1 = grIterator
+                        Dim dPercent As Double
+                        For Each pt As profPoint In cProfile.pointList
+                            If station > pt.Station Then
+                                p1 = pt
                                 Continue For
-                            ElseIf station = grIterator.Station Then
-                                p2 = grIterator
+                            ElseIf station = pt.Station Then
+                                p2 = pt
                                 ' When a neighbour has no height the search continues, and a later
                                 ' point is paired with the same p1.
-                                If p2.Height <> -1000000000 And p1.Height <> -1000000000 Then
+                                If p2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                     deltaZ = (p2.Height - p1.Height) / (p2.Station - p1.Station)
-                                    heightZ = grIterator.Height
-                                    deltaXY = deltaZ * 100
-                                    flag = True
+                                    heightZ = pt.Height
+                                    dPercent = deltaZ * 100
+                                    found = True
                                     Exit For
                                 End If
                             Else
-                                p2 = grIterator
-                                If p2.Height <> -1000000000 And p1.Height <> -1000000000 Then
+                                p2 = pt
+                                If p2.Height <> NO_DATA And p1.Height <> NO_DATA Then
                                     deltaZ = (p2.Height - p1.Height) / (p2.Station - p1.Station)
                                     heightZ = deltaZ * (station - p1.Station) + p1.Height
-                                    deltaXY = deltaZ * 100
-                                    flag = True
+                                    dPercent = deltaZ * 100
+                                    found = True
                                     Exit For
                                 End If
                             End If
                         Next
 
-                        If flag Then
+                        If found Then
                             Dim pointStation As New profPoint
                             pointStation.Station = station
                             pointStation.Height = heightZ
                             pointStation.Type = 0
-                            If m_colLabelPoints.Contains(newProfile.Name) Then
-                                Dim flags As List(Of profPoint) = CType(m_colLabelPoints.Item(newProfile.Name), List(Of profPoint))
-                                flags.Add(pointStation)
+                            If m_colLabelPoints.Contains(cProfile.Name) Then
+                                Dim labelPoints As List(Of profPoint) = CType(m_colLabelPoints.Item(cProfile.Name), List(Of profPoint))
+                                labelPoints.Add(pointStation)
                             Else
-                                Dim flags As New List(Of profPoint)
-                                flags.Add(pointStation)
-                                m_colLabelPoints.Add(flags, newProfile.Name)
+                                Dim labelPoints As New List(Of profPoint)
+                                labelPoints.Add(pointStation)
+                                m_colLabelPoints.Add(labelPoints, cProfile.Name)
                             End If
                         End If
                     End If
@@ -1530,22 +1525,22 @@ Public Class chartControl
         'Verificar si el punto pantalla ingresado coincide con las coordenadas de la 
         'proyección pantalla de alguno de los labels de los perfiles
 
-        Dim flag As Boolean = False
+        Dim hit As Boolean = False
         Try
             Dim graphics As Graphics = Me.CreateGraphics
-            Dim ActiveXDM As Matrix
-            ActiveXDM = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
+            Dim trMatrix As Matrix
+            trMatrix = New Drawing2D.Matrix(m_chartPane.scaleX, 0, 0, -m_chartPane.scaleY, m_chartPane.pxLeft + m_chartPane.offsetX, m_chartPane.pxTop + m_chartPane.paneHeight + m_chartPane.offsetY)
 
             For Each cProfile As Object In m_colProfiles
                 If TypeOf cProfile Is Profile Then
                     Dim selectP As Profile = CType(cProfile, Profile)
-                    Dim cSymbology1 As profileSymbology = CType(ColSymbology.Item(selectP.Name), profileSymbology)
+                    Dim cSymbology As profileSymbology = CType(ColSymbology.Item(selectP.Name), profileSymbology)
                     If m_colLabelPoints.Contains(selectP.Name) Then
                         Dim auxList As List(Of profPoint) = CType(ColLabelPoints.Item(selectP.Name), List(Of profPoint))
                         If auxList.Count > 0 Then
-                            If cSymbology1.visible Then
-                                If cSymbology1.symbol.hitTest(screenPoint, graphics, auxList, ActiveXDM, label) Then
-                                    flag = True
+                            If cSymbology.visible Then
+                                If cSymbology.symbol.hitTest(screenPoint, graphics, auxList, trMatrix, label) Then
+                                    hit = True
                                     label.labelProfile = selectP.Name
                                 End If
                             End If
@@ -1555,7 +1550,7 @@ Public Class chartControl
             Next
             graphics.Dispose()
 
-            Return flag
+            Return hit
 
         Catch ex As Exception
             'Escribir log de errores
@@ -1580,7 +1575,7 @@ Public Class chartControl
 
         Try
             'Variables comunes
-            Dim vloG As Collection
+            Dim zones As Collection
             Dim ptoList As List(Of PointF) 'Colección de puntos del objeto que se llena temporalmente con cada elemento 
             Dim Zvst, Zvd As Double 'Ordenadas del observador y del punto objetivo
             Dim Zs As Double 'Ordenada del terreno corregida por curvatura
@@ -1589,31 +1584,30 @@ Public Class chartControl
             Dim maxSlopeStation, maxSlopeHeight As Double 'Coordenadas del punto de máxima pendiente
             Dim prevStation, prevZvd As Double 'Coordenadas del punto anterior
             Dim visPoint As PointF 'Punto donde cambia la visibilidad
-            Dim poytoList As List(Of PointF)
+            Dim rayList As List(Of PointF)
             Dim loopVisible As sVisibility
 
             Dim curvTerr As Boolean 'Revisar la curvatura terrestre
             Dim curvTerr0 As Double 'Corrección por curvatura terrestre en el punto
-            Dim vGOff As Double 'Altura adicional del objetivo
-            Dim vGOff2 As Double 'Altura adicional del observador
-            Dim [cStr] As String 'Cadena auxiliar para definir el objeto visible
-            vloG = New Collection
+            Dim targetOffset As Double 'Altura adicional del objetivo
+            Dim observerOffset As Double 'Altura adicional del observador
+            Dim zoneState As String 'Cadena auxiliar para definir el objeto visible
+            zones = New Collection
             ptoList = New List(Of PointF)
             curvTerr = Configuration2.Settings.VisEarthCurv
             curvTerr0 = 0
-            vGOff2 = Configuration2.Settings.VisObserverOffset
-            vGOff = Configuration2.Settings.VisTargetOffset
+            observerOffset = Configuration2.Settings.VisObserverOffset
+            targetOffset = Configuration2.Settings.VisTargetOffset
 
             'Definir primer elemento de la serie de puntos
-            Dim pProfile As profPoint = visProfile.pointList.Item(0)
             ' An empty pointList makes Item(0) throw. The error is logged and no zones are built.
-            Zvst = pProfile.Height + vGOff2
+            Zvst = visProfile.pointList.Item(0).Height + observerOffset
 
             'Recorrido del perfil para encontrar los segmentos de la línea de observación obstruidos y libres
             Dim j As Integer = 0
             maxSlope = -999999
-            [cStr] = String.Empty
-            Dim cWarning As String = ES_LINESIGHT
+            zoneState = String.Empty
+            Dim prevZoneState As String = ES_LINESIGHT
 
             'Valor del índice de refracción según el perfil
             refractionIndex = ProfileGeometry.get_RIndex(visProfile.Name)
@@ -1627,26 +1621,26 @@ Public Class chartControl
                 If j = 0 Then
                     ' The -1000000000 height marks a point without height. If the observer has
                     ' none, the method ends without changing m_visCollection.
-                    If pControl.Height = -1000000000 Then
+                    If pControl.Height = NO_DATA Then
                         'Si el primer punto de la serie no tiene altura, terminar el cálculo
                         Exit Sub
                     End If
                     'Definir los datos correspondientes al primer punto del perfil
                     Zvd = Zvst
-                    [cStr] = ES_LINESIGHT
+                    zoneState = ES_LINESIGHT
                     ' -999999 means the first point can never become the max-slope point. Since
                     ' maxSlope starts at the same value, the first real point always sets it.
                     ms = -999999
-                ElseIf pControl.Height = -1000000000 Then
+                ElseIf pControl.Height = NO_DATA Then
                     'Trabajando con un punto con valor espúreo
                     Zvd = chartPane.chartBase
-                    [cStr] = ES_DEPRESSION
+                    zoneState = ES_DEPRESSION
                 Else
                     'Trabajando con un punto con altura definida
                     Zs = pControl.Height - curvTerr0
                     ms = (Zs - Zvst) / pControl.Station
                     'Considerar que el punto objetivo tiene una altura adicional a partir de las propiedades
-                    Zvd = Zs + vGOff
+                    Zvd = Zs + targetOffset
                     mn = (Zvd - Zvst) / pControl.Station
                     ' A point is in line of sight when the slope to its target exceeds the
                     ' steepest ground slope among earlier points. maxSlope is updated only after
@@ -1655,53 +1649,53 @@ Public Class chartControl
                     ' maxSlope becomes 0.08. At station 200 with height 112 the slope is 0.05,
                     ' which is obstructed.
                     If mn > maxSlope Then
-                        [cStr] = ES_LINESIGHT
+                        zoneState = ES_LINESIGHT
                     Else
-                        [cStr] = ES_LINEOBSTRUCT
+                        zoneState = ES_LINEOBSTRUCT
                     End If
                 End If
 
                 If Zvd > m_maxHeight Then m_maxHeight = Zvd
 
                 ' Points stay in the current zone while the state repeats. A change of state
-                ' closes the zone with the previous state (cWarning) and opens a new zone.
-                If [cStr] = cWarning Then
+                ' closes the zone with the previous state (prevZoneState) and opens a new zone.
+                If zoneState = prevZoneState Then
                     ptoList.Add(New PointF(pControl.Station, Zvd))
                 Else
-                    If [cStr] <> ES_DEPRESSION And cWarning <> ES_DEPRESSION Then
+                    If zoneState <> ES_DEPRESSION And prevZoneState <> ES_DEPRESSION Then
                         'Encontrar el punto donde se corta la línea de observación con la línea del objetivo
                         visPoint = Intersect_or_Not(0, Zvst, maxSlopeStation, maxSlopeHeight, prevStation, prevZvd, pControl.Station, Zvd)
                         ' A crossing with X or Y equal to 0 counts as none, and Intersect_or_Not
                         ' returns (0,0) for parallel lines.
                         If visPoint.X <> 0 And visPoint.Y <> 0 Then ptoList.Add(visPoint)
-                    ElseIf cWarning <> ES_DEPRESSION Then
+                    ElseIf prevZoneState <> ES_DEPRESSION Then
                         ' Entering a no-height stretch closes the zone at the previous station on
                         ' chartBase, so the new zone starts from the base.
                         visPoint = New PointF(prevStation, chartPane.chartBase)
-                    ElseIf [cStr] <> ES_DEPRESSION Then
+                    ElseIf zoneState <> ES_DEPRESSION Then
                         ptoList.Add(New PointF(pControl.Station, chartPane.chartBase))
                         visPoint = Nothing
                     End If
 
                     'Cerrar el tramo anterior
                     loopVisible.pList = ptoList
-                    poytoList = New List(Of PointF)
-                    If [cStr] <> ES_DEPRESSION And cWarning <> ES_DEPRESSION Then
+                    rayList = New List(Of PointF)
+                    If zoneState <> ES_DEPRESSION And prevZoneState <> ES_DEPRESSION Then
                         ' vList holds the sight ray drawn with the zone. For a visible zone it
                         ' runs from the observer to the max-slope point. For an obstructed zone it
                         ' runs from the max-slope point to the crossing. Zones touching a
                         ' no-height stretch get an empty list.
-                        If cWarning = ES_LINESIGHT Then
-                            poytoList.Add(New PointF(0, Zvst))
-                            poytoList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
-                        ElseIf cWarning = ES_LINEOBSTRUCT Then
-                            poytoList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
-                            poytoList.Add(visPoint)
+                        If prevZoneState = ES_LINESIGHT Then
+                            rayList.Add(New PointF(0, Zvst))
+                            rayList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
+                        ElseIf prevZoneState = ES_LINEOBSTRUCT Then
+                            rayList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
+                            rayList.Add(visPoint)
                         End If
                     End If
-                    loopVisible.vList = poytoList
-                    loopVisible.Description = cWarning
-                    vloG.Add(loopVisible)
+                    loopVisible.vList = rayList
+                    loopVisible.Description = prevZoneState
+                    zones.Add(loopVisible)
 
                     'Iniciar el tramo siguiente
                     ptoList = New List(Of PointF)
@@ -1711,9 +1705,9 @@ Public Class chartControl
                     ptoList.Add(New PointF(pControl.Station, Zvd))
                 End If
 
-                ' cWarning must be updated after the zone is closed, because the closed zone takes
+                ' prevZoneState must be updated after the zone is closed, because the closed zone takes
                 ' its description from it.
-                cWarning = [cStr]
+                prevZoneState = zoneState
                 prevStation = pControl.Station
                 prevZvd = Zvd
                 If ms > maxSlope Then
@@ -1729,7 +1723,7 @@ Public Class chartControl
             sVisible.pList = ptoList
             ' The last zone gets a sight ray only when it is obstructed and a non-zero crossing
             ' was found during the loop.
-            If [cStr] = ES_LINEOBSTRUCT Then
+            If zoneState = ES_LINEOBSTRUCT Then
                 If visPoint.X <> 0 And visPoint.Y <> 0 Then
                     Dim finalList As New List(Of PointF)
                     finalList.Add(New PointF(maxSlopeStation, maxSlopeHeight))
@@ -1737,10 +1731,10 @@ Public Class chartControl
                     sVisible.vList = finalList
                 End If
             End If
-            sVisible.Description = [cStr]
-            vloG.Add(sVisible)
+            sVisible.Description = zoneState
+            zones.Add(sVisible)
 
-            m_visCollection = vloG
+            m_visCollection = zones
 
             ' The visibility symbology is created once with random colours and kept for later
             ' calls, so colours stay stable between recalculations.
@@ -1752,7 +1746,7 @@ Public Class chartControl
                 Dim vSymbol As New Symbol(symbolType.Circle, StyleParsingModule.GetRandomColor)
                 vSymbol.Size = 4
                 vSymbol.Border = New BaseLine(Color.Black, 1, True)
-                vSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, 0)
+                vSymbol.Fill = New Fill(StyleParsingModule.GetRandomColor, StyleParsingModule.GetRandomColor, fillType.Solid)
                 vSymbol.pointVisible = 7
                 vSymbol.labelFont = New Font("Arial", 8)
                 vSymbol.labelColor = Color.Red
@@ -1793,27 +1787,27 @@ Public Class chartControl
     Private Function getTerrainCurvature(ByVal distance As Double) As Double
 
         Try
-            Dim Rfr As Boolean
-            Dim Rref As Double
-            Dim Rv As Boolean
-            Dim Rvf As Double
-            Dim Crf As Double
+            Dim applyRefraction As Boolean
+            Dim refractionValue As Double
+            Dim applyRadius As Boolean
+            Dim radiusValue As Double
+            Dim curvatureDivisor As Double
             Dim kRef As Double
-            Rfr = Configuration2.Settings.VisRefraction : Rref = Configuration2.Settings.VisRefractionValue
-            Rv = Configuration2.Settings.VisRadio : Rvf = Configuration2.Settings.VisRadioValue
+            applyRefraction = Configuration2.Settings.VisRefraction : refractionValue = Configuration2.Settings.VisRefractionValue
+            applyRadius = Configuration2.Settings.VisRadio : radiusValue = Configuration2.Settings.VisRadioValue
             'Si no hay índice no se aplica corrección
             If refractionIndex <> 0 Then
-                Crf = 12740000 * refractionIndex
-                If Rfr Then
-                    kRef = Rref
+                curvatureDivisor = 12740000 * refractionIndex
+                If applyRefraction Then
+                    kRef = refractionValue
                 Else
                     ' With refraction turned off, the whole curvature drop is applied.
                     kRef = 0
                 End If
-                If Rv Then
-                    Crf = Crf * Rvf
+                If applyRadius Then
+                    curvatureDivisor = curvatureDivisor * radiusValue
                 End If
-                Return (1 - kRef) * distance * distance / Crf
+                Return (1 - kRef) * distance * distance / curvatureDivisor
             Else
                 Return 0
             End If

@@ -126,7 +126,7 @@ Namespace FenlaNia.ETprofile
                 Dim gap As Boolean = False
                 For i As Integer = 0 To pointList.Count - 1
                     Dim p As profPoint = pointList(i)
-                    If p.Height = -1000000000 Then
+                    If p.Height = NO_DATA Then
                         If i > 0 AndAlso Not gap Then pts.Add(New PointF(pointList(i - 1).Station, chartBase))
                         pts.Add(New PointF(p.Station, chartBase))
                         gap = True
@@ -154,11 +154,11 @@ Namespace FenlaNia.ETprofile
                 For pass As Integer = 0 To 2
                     For Each p As profPoint In pointList
                         If p.Type = 0 Then Continue For
-                        Dim pt As PointF = ToScreen(trMatrix, p.Station, If(p.Height = -1000000000, chartBase, p.Height))
+                        Dim pt As PointF = ToScreen(trMatrix, p.Station, If(p.Height = NO_DATA, chartBase, p.Height))
                         If pass = 0 AndAlso (p.Type And _symbol.verticalVisible) = p.Type Then
                             _symbol.Vertical.DrawLine(g, pt, ToScreen(trMatrix, p.Station, chartBase))
                         ElseIf pass = 1 AndAlso (p.Type And _symbol.labelVisible) = p.Type Then
-                            _symbol.DrawLabel(g, pt, If(p.Height = -1000000000, "No Data", p.Height.ToString("F" & _symbol.labelPrecision)), _symbol.Size / 2)
+                            _symbol.DrawLabel(g, pt, If(p.Height = NO_DATA, "No Data", p.Height.ToString("F" & _symbol.labelPrecision)), _symbol.Size / 2)
                         ElseIf pass = 2 AndAlso (p.Type And _symbol.pointVisible) = p.Type Then
                             _symbol.DrawMarker(g, pt)
                         End If
@@ -215,24 +215,24 @@ Namespace FenlaNia.ETprofile
                     Dim streamHeight As Single
                     ' A height of -1.0E+09 marks a missing value, and that end of the bar falls
                     ' back to chartBase.
-                    If record.pHeight <> -1.0E+09 Then streamHeight = record.pHeight Else streamHeight = chartBase
+                    If record.pHeight <> NO_DATA Then streamHeight = record.pHeight Else streamHeight = chartBase
                     'Draw a bar representing the banktop height
                     Dim bankHeight As Single
-                    If record.bHeight <> -1.0E+09 Then bankHeight = record.bHeight Else bankHeight = chartBase
+                    If record.bHeight <> NO_DATA Then bankHeight = record.bHeight Else bankHeight = chartBase
                     ln.AddLine(record.Station, streamHeight, record.Station, bankHeight)
                     ln.Transform(trMatrix)
-                    Dim hieghtDif As Single
+                    Dim heightDif As Single
                     ' This is measured after the transform, so it is the bar length in device
                     ' units and its sign follows the matrix.
-                    hieghtDif = ln.PathPoints(1).Y - ln.PathPoints(0).Y
+                    heightDif = ln.PathPoints(1).Y - ln.PathPoints(0).Y
                     Dim rectF As RectangleF
                     Dim goodRect As Boolean
                     goodRect = True
-                    Select Case hieghtDif
+                    Select Case heightDif
 
                         Case 0
                             'If both bank and streambed are contant the use a squar symbol centered on the stream height
-                            If record.pHeight = -1.0E+09 And record.bHeight = -1.0E+09 Then
+                            If record.pHeight = NO_DATA And record.bHeight = NO_DATA Then
                                 ' Both heights are missing, so a square of rectSize is centred on
                                 ' chartBase.
                                 rectF = New RectangleF(ln.PathPoints(0).X - rectSize / 2, ln.PathPoints(0).Y - rectSize / 2, rectSize, rectSize)
@@ -243,8 +243,8 @@ Namespace FenlaNia.ETprofile
                             End If
                         Case Else 'Symbol is a rectangle
                             ' The rectangle is centred on the station and runs from the
-                            ' transformed stream height over hieghtDif.
-                            rectF = New RectangleF(ln.PathPoints(0).X - rectSize / 2, ln.PathPoints(0).Y, rectSize, hieghtDif)
+                            ' transformed stream height over heightDif.
+                            rectF = New RectangleF(ln.PathPoints(0).X - rectSize / 2, ln.PathPoints(0).Y, rectSize, heightDif)
                     End Select
                     ln.Dispose()
 
@@ -303,23 +303,23 @@ Restore:
                     If _line.width > 0 Then
                         Dim linePath As New Drawing2D.GraphicsPath
                         Dim streamHeight As Single
-                        If record.pHeight <> -1.0E+09 Then streamHeight = record.pHeight Else streamHeight = chartBase
+                        If record.pHeight <> NO_DATA Then streamHeight = record.pHeight Else streamHeight = chartBase
                         Dim bankHeight As Single
-                        If record.bHeight <> -1.0E+09 Then bankHeight = record.bHeight Else bankHeight = chartBase
+                        If record.bHeight <> NO_DATA Then bankHeight = record.bHeight Else bankHeight = chartBase
                         linePath.AddLine(record.Station, streamHeight, record.Station, bankHeight)
                         linePath.Transform(trMatrix)
-                        Dim lineLenght As Single
+                        Dim lineLength As Single
                         ' Unlike DrawBars, this difference is taken in data units before the
                         ' transform.
-                        lineLenght = streamHeight - bankHeight
+                        lineLength = streamHeight - bankHeight
                         Dim lFPath As New Drawing2D.GraphicsPath
                         Dim goodLine As Boolean
                         goodLine = True
-                        Select Case lineLenght
+                        Select Case lineLength
 
                             Case 0
                                 'If both bank and streambed are contant the use a short line centered on the stream height
-                                If record.pHeight = -1.0E+09 And record.bHeight = -1.0E+09 Then
+                                If record.pHeight = NO_DATA And record.bHeight = NO_DATA Then
                                     ' Both heights are missing, so a vertical stroke line.width
                                     ' long is centred on chartBase, e.g. width 4 gives a stroke 4
                                     ' device units tall.
@@ -407,16 +407,16 @@ Restore:
                     If vSegment.Description = ResourceStrings.GetString(50893) Then line.color = Configuration2.Settings.VisColorNoData
                 End If
                 If Configuration2.Settings.VisDrawBreaklines = False Then Exit Sub
-                Dim bPath2 As New System.Drawing.Drawing2D.GraphicsPath
+                Dim breakPath As New System.Drawing.Drawing2D.GraphicsPath
                 If vSegment.vList Is Nothing Then Exit Sub
                 ' A breakline needs at least two points.
                 If vSegment.vList.Count <= 1 Then Exit Sub
                 'Draw the left and right bank lines
-                bPath2.AddLines(vSegment.vList.ToArray)
-                bPath2.Transform(trMatrix)
+                breakPath.AddLines(vSegment.vList.ToArray)
+                breakPath.Transform(trMatrix)
                 ' Breaklines use width 1 with the colour and dash style set above.
                 line.width = 1
-                line.Draw(g, bPath2)
+                line.Draw(g, breakPath)
 Complete:
                 Exit Sub
             Catch ex As Exception
