@@ -340,7 +340,7 @@ Public Class frmETS_ProfileOnLayout
             pPolygon.AddGeometry(pRing)
 
             ' The frame is passed to the group before any other part.
-            GraphicsHelper.ETS_DrawPolygon1(pPolygon, False, ET_Constants.strDefaultGraphicElementName, fillSymbol, pgElement)
+            GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon, False, ET_Constants.strDefaultGraphicElementName, fillSymbol, pgElement)
 
             'Display the grids and scales
             ETS_DisplayResizableGrids()
@@ -1033,18 +1033,18 @@ Public Class frmETS_ProfileOnLayout
                             pPoint.PutCoords(pX, -mTickLength)
                             pPolyline1.ToPoint = pPoint
                             If mainForm.cControl.xAxis.majorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
                             End If 'end of "if major greed lines visible then"
 
                             If mainForm.cControl.xAxis.majorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
                             End If 'end of "if major tick marks are visible then"
 
                             ' The label shows the station value, not the page coordinate.
                             ' Centered, top alignment hangs the text below the end of the tick.
                             Dim txtString As String = pEnd.ToString(ET_Constants.sDblFormat)
                             inTolerance = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
-                            GraphicsHelper.ETS_DrawText1(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
+                            GraphicsHelper.ETS_DrawTextInGroup(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
 
                         Case Else
                             pPoint = New ESRI.ArcGIS.Geometry.Point
@@ -1053,12 +1053,12 @@ Public Class frmETS_ProfileOnLayout
 
                             'if the gridline visible is on, then create grid line
                             If mainForm.cControl.xAxis.minorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
                             End If 'end of "if minor gridlines are visible, then"
 
                             'if the ticks visible is on, then create tick marks
                             If mainForm.cControl.xAxis.minorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
                             End If 'end of "if minor tick marks are visible, then"
                     End Select
                 End If 'end of "if the gridlines fit within the chart, then"
@@ -1198,18 +1198,18 @@ Public Class frmETS_ProfileOnLayout
                             pPolyline1.ToPoint = pPoint
                             'if the gridline visible is on, then create grid line
                             If mainForm.cControl.yAxis.majorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
                             End If 'end of "if major gridlines are visible, then"
 
                             'if the ticks visible is on, then create tick marks
                             If mainForm.cControl.yAxis.majorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
                             End If 'end of "if major tick marks are visible then"
 
                             ' The label shows the elevation value itself, not the page y.
                             Dim txtString As String = pEnd.ToString(ET_Constants.sDblFormat)
                             Dim inTolerance As ESRI.ArcGIS.Geometry.IEnvelope = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
-                            GraphicsHelper.ETS_DrawText1(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
+                            GraphicsHelper.ETS_DrawTextInGroup(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
                         Case Else
                             pPoint = New ESRI.ArcGIS.Geometry.Point
                             pPoint.PutCoords(-mISTickLength, pY)
@@ -1217,12 +1217,12 @@ Public Class frmETS_ProfileOnLayout
 
                             'if the gridline visible is on, then create grid line
                             If mainForm.cControl.yAxis.minorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
                             End If 'end of "if minor gridlines are visible, then"
 
                             'if the ticks visible is on, then create tick marks
                             If mainForm.cControl.yAxis.minorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
                             End If 'end of "if minor tick marks are visible, then"
                     End Select
                 End If 'end of "if the gridlines fit within the chart, then"
@@ -1391,16 +1391,16 @@ Public Class frmETS_ProfileOnLayout
             ' The calls go fill, line, verticals, labels with their boxes, then markers. Keep this
             ' order where later parts must lie over earlier ones.
             If Not psFill Is Nothing Then
-                GraphicsHelper.ETS_DrawPolygon1(pPolygon, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
+                GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
             End If
-            GraphicsHelper.ETS_DrawPolyline1(pPLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
+            GraphicsHelper.ETS_DrawPolylineInGroup(pPLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
 
             ' symbol.visible controls only the verticals, labels and markers collected above. The
             ' line and the fill are drawn regardless.
             If pD.symbol.visible = True Then
                 If pLineList.Count > 0 Then
                     For Each pPolyline As IPolyline In pLineList
-                        GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pVertical, pgElement)
+                        GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pVertical, pgElement)
                     Next
                 End If
 
@@ -1459,15 +1459,15 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If
-                        GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                     Next
                 End If
 
                 If pPointList.Count > 0 Then
                     For Each pPnt As IPoint In pPointList
-                        GraphicsHelper.ETS_DrawPoint1(pPnt, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                        GraphicsHelper.ETS_DrawPointInGroup(pPnt, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                     Next
                 End If
             End If
@@ -1532,10 +1532,10 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If 'end of "if label background is displayed, the display it"
-                        GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
-                        GraphicsHelper.ETS_DrawPoint1(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                        GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        GraphicsHelper.ETS_DrawPointInGroup(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                     Next
                 End If
             End If
@@ -1647,12 +1647,12 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            Call GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If
-                        Call GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        Call GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
 
                     End If
-                    Call GraphicsHelper.ETS_DrawPoint1(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                    Call GraphicsHelper.ETS_DrawPointInGroup(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                 Next
 
             ElseIf pProf.Type = "Línea" Then
@@ -1727,7 +1727,7 @@ Public Class frmETS_ProfileOnLayout
                         pLine.Color = pRGB
                     End If
 
-                    Call GraphicsHelper.ETS_DrawPolyline1(pPPline, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
+                    Call GraphicsHelper.ETS_DrawPolylineInGroup(pPPline, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
                     If pD.symbol.labelVisible > 0 Then
                         'the label is attached to the start, middle or end of the line
                         pPoint = New ESRI.ArcGIS.Geometry.Point
@@ -1778,10 +1778,10 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            Call GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If 'end of "if label background is displayed, the display it"
 
-                        Call GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        Call GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
 
                     End If
 
@@ -1904,11 +1904,11 @@ Public Class frmETS_ProfileOnLayout
                                 Dim pPolygon1 As ISegmentCollection
                                 pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                                 pPolygon1.SetRectangle(pEnv1)
-                                Call GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                                Call GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                             End If 'end of "if label background is displayed, the display it"
-                            Call GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                            Call GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                         End If
-                        Call GraphicsHelper.ETS_DrawPoint1(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                        Call GraphicsHelper.ETS_DrawPointInGroup(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                     End If
                 Next
 
@@ -1986,7 +1986,7 @@ Public Class frmETS_ProfileOnLayout
                         End If
 
                         If lineSize > 0 Then
-                            GraphicsHelper.ETS_DrawPolyline1(pVLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
+                            GraphicsHelper.ETS_DrawPolylineInGroup(pVLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
                             If pD.symbol.labelVisible > 0 Then
                                 Dim pEnv As IEnvelope
                                 pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
@@ -2022,9 +2022,9 @@ Public Class frmETS_ProfileOnLayout
                                     Dim pPolygon1 As ISegmentCollection
                                     pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                                     pPolygon1.SetRectangle(pEnv1)
-                                    GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                                    GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                                 End If
-                                GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                                GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                             End If
                         End If
                     End If
@@ -2105,7 +2105,7 @@ Public Class frmETS_ProfileOnLayout
                             pBarEnv.Height = Math.Abs(cTop - cBottom)
                             Dim pBar As ISegmentCollection = New ESRI.ArcGIS.Geometry.Polygon
                             pBar.SetRectangle(pBarEnv)
-                            GraphicsHelper.ETS_DrawPolygon1(pBar, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
+                            GraphicsHelper.ETS_DrawPolygonInGroup(pBar, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
                             pPoint = New ESRI.ArcGIS.Geometry.Point
                             ' This point only serves as the anchor for measuring the text. The
                             ' label position is computed from cX, cTop and cBottom.
@@ -2142,9 +2142,9 @@ Public Class frmETS_ProfileOnLayout
                                 If labelBack Then
                                     Dim pPolygon1 As ISegmentCollection = New ESRI.ArcGIS.Geometry.Polygon
                                     pPolygon1.SetRectangle(pEnv1)
-                                    GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                                    GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                                 End If
-                                GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                                GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                             End If
                         End If
                     End If
@@ -2233,9 +2233,9 @@ Public Class frmETS_ProfileOnLayout
                 ' ES_LINESIGHT gets the visible color and ES_LINEOBSTRUCT the invisible color. Any
                 ' other description draws no main line.
                 If vProf.Description = ETprofile.ES_LINESIGHT Then
-                    Call GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
+                    Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
                 ElseIf vProf.Description = ETprofile.ES_LINEOBSTRUCT Then
-                    Call GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
+                    Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
                 ElseIf vProf.Description = ETprofile.ES_DEPRESSION Then
                 End If
 
@@ -2260,9 +2260,9 @@ Public Class frmETS_ProfileOnLayout
                         pMainLine.Width = 1
                         pBackLine.Width = 1
                         If vProf.Description = ETprofile.ES_LINESIGHT Then
-                            Call GraphicsHelper.ETS_DrawPolyline1(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
                         ElseIf vProf.Description = ETprofile.ES_LINEOBSTRUCT Then
-                            Call GraphicsHelper.ETS_DrawPolyline1(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
                         End If
                     End If
                 End If

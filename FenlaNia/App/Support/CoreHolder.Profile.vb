@@ -3,7 +3,7 @@ Imports ESRI.ArcGIS.Geometry
 Namespace App.Support
 Partial Module CoreHolder
 
-    ''' <summary>The kind of geometry a chart station is shown on (GraphicsHelper.CallPages).</summary>
+    ''' <summary>The kind of geometry a chart station is shown on (GraphicsHelper.ShowStationOnMap).</summary>
     Public Enum TiposGeometria
         pPolyline
     End Enum

@@ -11,26 +11,26 @@ Namespace App.Support
 ''' </summary>
 Partial Module GraphicsHelper
 
-    Public Sub ETS_DrawPolygon1(ByVal pGeometry As IGeometry, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As IFillSymbol, ByVal pGroup As IGroupElement)
+    Public Sub ETS_DrawPolygonInGroup(ByVal pGeometry As IGeometry, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As IFillSymbol, ByVal pGroup As IGroupElement)
         Dim pElement As IFillShapeElement = New PolygonElement
         pElement.Symbol = pSymbol
         AddToGroup(pElement, pGeometry, sName, pGroup, bRefresh)
     End Sub
 
-    Public Sub ETS_DrawPolyline1(ByVal pGeometry As IGeometry, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As ILineSymbol, ByVal pGroup As IGroupElement)
+    Public Sub ETS_DrawPolylineInGroup(ByVal pGeometry As IGeometry, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As ILineSymbol, ByVal pGroup As IGroupElement)
         Dim pElement As ILineElement = New LineElement
         pElement.Symbol = pSymbol
         AddToGroup(pElement, pGeometry, sName, pGroup, bRefresh)
     End Sub
 
-    Public Sub ETS_DrawText1(ByVal pPoint As IPoint, ByVal sText As String, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As ITextSymbol, ByVal pGroup As IGroupElement)
+    Public Sub ETS_DrawTextInGroup(ByVal pPoint As IPoint, ByVal sText As String, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As ITextSymbol, ByVal pGroup As IGroupElement)
         Dim pElement As ITextElement = New TextElement
         pElement.Text = sText
         pElement.Symbol = pSymbol
         AddToGroup(pElement, pPoint, sName, pGroup, bRefresh)
     End Sub
 
-    Public Sub ETS_DrawPoint1(ByVal pPoint As IPoint, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As IMarkerSymbol, ByVal pGroup As IGroupElement)
+    Public Sub ETS_DrawPointInGroup(ByVal pPoint As IPoint, ByVal bRefresh As Boolean, ByVal sName As String, ByVal pSymbol As IMarkerSymbol, ByVal pGroup As IGroupElement)
         Dim pElement As IMarkerElement = New MarkerElement
         pElement.Symbol = pSymbol
         AddToGroup(pElement, pPoint, sName, pGroup, bRefresh)

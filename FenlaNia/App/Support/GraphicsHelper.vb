@@ -54,7 +54,7 @@ Partial Module GraphicsHelper
     ''' Shows a chart station on the map: a marker tagged sTag where the station lies along the
     ''' profile window's line, in place of the last one.
     ''' </summary>
-    Public Sub CallPages(ByVal eType As CoreHolder.TiposGeometria, ByVal dStation As Double, ByVal sTag As String)
+    Public Sub ShowStationOnMap(ByVal eType As CoreHolder.TiposGeometria, ByVal dStation As Double, ByVal sTag As String)
         If eType <> CoreHolder.TiposGeometria.pPolyline OrElse CoreHolder.g_frmParent Is Nothing Then Exit Sub
         Dim pLine As IPolyline = CoreHolder.g_frmParent.ProfileLine
         If pLine Is Nothing Then Exit Sub

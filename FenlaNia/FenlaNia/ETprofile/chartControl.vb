@@ -1391,7 +1391,7 @@ Public Class chartControl
 
                     'Retornar a la aplicación una geometría que represente la abscisa 
                     'para la sección del perfil activo prendida
-                    GraphicsHelper.CallPages(CoreHolder.TiposGeometria.pPolyline, stationX, ES_SECTION)
+                    GraphicsHelper.ShowStationOnMap(CoreHolder.TiposGeometria.pPolyline, stationX, ES_SECTION)
 
                 Else
                     Dim selectPoVisible As MsgBoxResult = MsgBox(ES_SLAYERVISIBLE, MsgBoxStyle.OkOnly)
