@@ -164,7 +164,7 @@ Public Class frmETS_ProfileOnLayout
         Try
             ' Changing the text only switches the buttons on or off. The layout shows new values
             ' only after another Preview.
-            LayoutOptionPreview()
+            checkInputs()
         Catch ex As Exception
 
         End Try
@@ -185,7 +185,7 @@ Public Class frmETS_ProfileOnLayout
 
     Private Sub txtZFactor_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtZFactor.TextChanged
         Try
-            LayoutOptionPreview()
+            checkInputs()
         Catch ex As Exception
 
         End Try
@@ -206,16 +206,16 @@ Public Class frmETS_ProfileOnLayout
             pEnvelope = activeView.Extent
             ' The previous preview is removed by its group name before a new one is built, so
             ' repeated previews replace each other instead of stacking.
-            deleteLayoutQGIS() 'delete old graphics
+            deleteLayoutGraphics() 'delete old graphics
             pgElement = New GroupElement
             Dim pElementProp As IElementProperties = pgElement
-            ' deleteLayoutQGIS looks for this name later. The elements created by the drawing
+            ' deleteLayoutGraphics looks for this name later. The elements created by the drawing
             ' helpers carry the default name instead.
             pElementProp.Name = strGraphicElementName
 
             ' This call fills pgElement with every part of the chart. It logs its own errors, so
             ' the group is still added below with whatever was drawn before a failure.
-            getLayoutProperties()
+            drawLayoutChart()
             'refresh the Layout view
             pGraphicsContainer.AddElement(pgElement, 0)
             activeView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
@@ -258,7 +258,7 @@ Public Class frmETS_ProfileOnLayout
     ''' Z-factor, and draws every chart part into pgElement. pgElement must already exist;
     ''' cmdPreview creates it.
     ''' </summary>
-    Private Sub getLayoutProperties()
+    Private Sub drawLayoutChart()
         Dim chartRight As Double
         Dim chartHeight As Double
         Dim chartWidth As Double
@@ -398,12 +398,12 @@ Public Class frmETS_ProfileOnLayout
     End Sub
 
     ' Enables drawing only when both the Z-factor and the output scale are given
-    Private Sub LayoutOptionPreview()
+    Private Sub checkInputs()
         Try
             cmdPreview.Enabled = False
             cmdOK.Enabled = False
             ' This only tests for non-empty text. Whether the text parses as a number is first
-            ' found out by CDbl in getLayoutProperties.
+            ' found out by CDbl in drawLayoutChart.
             If txtZFactor.Text <> "" AndAlso txtScale.Text <> "" Then
                 cmdPreview.Enabled = True
                 cmdOK.Enabled = True
@@ -524,26 +524,26 @@ Public Class frmETS_ProfileOnLayout
     End Function
 
     ' Creates a solid fill symbol with an outline from a graph definition
-    Private Function createWindowFill(ByVal window As ETprofile.graphDefinition) As IFillSymbol
+    Private Function createDefinitionFill(ByVal pDef As ETprofile.graphDefinition) As IFillSymbol
         Try
 
             Dim pFillSymbol As ISimpleFillSymbol = New SimpleFillSymbol
             Dim pLineSymbol As ISimpleLineSymbol = New SimpleLineSymbol
             Dim pRGB As IRgbColor = New RgbColor
             Dim pRGB2 As IRgbColor = New RgbColor
-            pRGB.Red = window.pColor.R
-            pRGB.Green = window.pColor.G
-            pRGB.Blue = window.pColor.B
+            pRGB.Red = pDef.pColor.R
+            pRGB.Green = pDef.pColor.G
+            pRGB.Blue = pDef.pColor.B
             pFillSymbol.Color = pRGB
-            pRGB2.Red = window.pColor2.R
-            pRGB2.Green = window.pColor2.G
-            pRGB2.Blue = window.pColor2.B
+            pRGB2.Red = pDef.pColor2.R
+            pRGB2.Green = pDef.pColor2.G
+            pRGB2.Blue = pDef.pColor2.B
             pLineSymbol.Color = pRGB2
             pLineSymbol.Style = ESRI.ArcGIS.Display.esriSimpleLineStyle.esriSLSSolid
             pLineSymbol.Width = 1
             pFillSymbol.Outline = pLineSymbol
             pFillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleFillStyle.esriSFSSolid
-            createWindowFill = pFillSymbol
+            createDefinitionFill = pFillSymbol
         Catch ex As Exception
 
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
@@ -551,7 +551,7 @@ Public Class frmETS_ProfileOnLayout
             Dim ModuleName As String = Me.Name & ":" & "createWindowFill"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createWindowFill = Nothing
+            createDefinitionFill = Nothing
         End Try
     End Function
 
@@ -604,7 +604,7 @@ Public Class frmETS_ProfileOnLayout
     End Function
 
     ' Creates a line symbol based on a graph definition
-    Private Function createWindowLine(ByVal window As ETprofile.graphDefinition) As ILineSymbol
+    Private Function createDefinitionLine(ByVal pDef As ETprofile.graphDefinition) As ILineSymbol
 
         Dim lWidth As Single
         Dim lStyle As System.Drawing.Drawing2D.DashStyle
@@ -612,15 +612,15 @@ Public Class frmETS_ProfileOnLayout
             Dim pLineSymbol As ISimpleLineSymbol = New SimpleLineSymbol
 
             Dim pRGB As IRgbColor = New RgbColor
-            pRGB.Red = window.pColor.R
-            pRGB.Green = window.pColor.G
-            pRGB.Blue = window.pColor.B
+            pRGB.Red = pDef.pColor.R
+            pRGB.Green = pDef.pColor.G
+            pRGB.Blue = pDef.pColor.B
             pLineSymbol.Color = pRGB
-            lWidth = window.pSize
+            lWidth = pDef.pSize
             pLineSymbol.Width = lWidth
             ' In this overload the line type is a string, which StyleParsingModule turns into a
             ' DashStyle before the same mapping is applied.
-            lStyle = StyleParsingModule.getDashStyle(window.lineType)
+            lStyle = StyleParsingModule.getDashStyle(pDef.lineType)
 
             'determine line type
 
@@ -636,14 +636,14 @@ Public Class frmETS_ProfileOnLayout
                 Case System.Drawing.Drawing2D.DashStyle.DashDotDot
                     pLineSymbol.Style = ESRI.ArcGIS.Display.esriSimpleLineStyle.esriSLSDashDotDot
             End Select
-            createWindowLine = pLineSymbol
+            createDefinitionLine = pLineSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
              & GeoHelpers.ET_GetVerString()
             Dim ModuleName As String = Me.Name & ":" & "createWindowLine"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createWindowLine = Nothing
+            createDefinitionLine = Nothing
         End Try
 
     End Function
@@ -652,7 +652,7 @@ Public Class frmETS_ProfileOnLayout
     ''' This builds a marker symbol. The fill color comes from pD.Fill, the 1-point outline from
     ''' pD.Border, and the size is in points. Unknown symbol types become circles.
     ''' </summary>
-    Private Function createLineSymbol(ByVal pD As ETprofile.Symbol) As IMarkerSymbol
+    Private Function createMarkerSymbol(ByVal pD As ETprofile.Symbol) As IMarkerSymbol
         Try
 
             Dim fillSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
@@ -689,14 +689,14 @@ Public Class frmETS_ProfileOnLayout
                     fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
             End Select
-            createLineSymbol = fillSymbol
+            createMarkerSymbol = fillSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
             & GeoHelpers.ET_GetVerString()
             Dim ModuleName As String = Me.Name & ":" & "createLineSymbol"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createLineSymbol = Nothing
+            createMarkerSymbol = Nothing
         End Try
     End Function
 
@@ -704,7 +704,7 @@ Public Class frmETS_ProfileOnLayout
     ''' Same marker for a graph definition: pColor is the fill, pColor2 the outline, and the pSymbol
     ''' text is parsed into a symbol type.
     ''' </summary>
-    Private Function createLineSymbol(ByVal pD As ETprofile.graphDefinition) As IMarkerSymbol
+    Private Function createMarkerSymbol(ByVal pD As ETprofile.graphDefinition) As IMarkerSymbol
         Try
             Dim fillSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
             Dim pRGB As IRgbColor = New RgbColor
@@ -740,14 +740,14 @@ Public Class frmETS_ProfileOnLayout
                     fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
             End Select
-            createLineSymbol = fillSymbol
+            createMarkerSymbol = fillSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
             & GeoHelpers.ET_GetVerString()
             Dim ModuleName As String = Me.Name & ":" & "createLineSymbol"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createLineSymbol = Nothing
+            createMarkerSymbol = Nothing
         End Try
     End Function
 
@@ -1385,7 +1385,7 @@ Public Class frmETS_ProfileOnLayout
             pLine = createChartLine(pD.line)
             psFill = createChartFill(pD.fill)
             pVertical = createChartLine(pD.symbol.Vertical)
-            pMarker = createLineSymbol(pD.symbol)
+            pMarker = createMarkerSymbol(pD.symbol)
             pText = createSymbolFont(pD.symbol)
             pLCBack = createLabelBackground(pD.symbol)
             ' The calls go fill, line, verticals, labels with their boxes, then markers. Keep this
@@ -1573,7 +1573,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim labelBack As Boolean
                 Dim labelWidth As Double
                 Dim labelPos As Integer
-                pMarker = createLineSymbol(pD.symbol)
+                pMarker = createMarkerSymbol(pD.symbol)
                 pLine = createChartLine(pD.line)
                 pText = createSymbolFont(pD.symbol)
                 pLCBack = createLabelBackground(pD.symbol)
@@ -1823,7 +1823,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim cX, cY As Double
                 Dim sLabel As String
                 Dim sCategory As String
-                pMarker = createLineSymbol(pD.symbol)
+                pMarker = createMarkerSymbol(pD.symbol)
                 pText = createSymbolFont(pD.symbol)
                 pLCBack = createLabelBackground(pD.symbol)
 
@@ -1832,7 +1832,7 @@ Public Class frmETS_ProfileOnLayout
                 labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 For Each pPnt As ETprofile.sPoint In pProf.pointList
                     ' Each feature starts from the layer's symbol and size; a matching definition replaces them.
-                    pMarker = createLineSymbol(pD.symbol)
+                    pMarker = createMarkerSymbol(pD.symbol)
                     pointSize = pD.symbol.Size
                     cX = pPnt.Station / tCoef
 
@@ -1860,7 +1860,7 @@ Public Class frmETS_ProfileOnLayout
                                     Else
                                         sLabel = " " & pDef.pLabel & " "
                                     End If
-                                    pMarker = createLineSymbol(pDef)
+                                    pMarker = createMarkerSymbol(pDef)
                                     pointSize = pDef.pSize
                                     Exit For
                                 End If
@@ -1974,7 +1974,7 @@ Public Class frmETS_ProfileOnLayout
                                         Else
                                             sLabel = " " & pDef.pLabel & " "
                                         End If
-                                        pLine = createWindowLine(pDef)
+                                        pLine = createDefinitionLine(pDef)
                                         ' labelWidth takes the size of the definition for this
                                         ' feature.
                                         labelWidth = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
@@ -2085,7 +2085,7 @@ Public Class frmETS_ProfileOnLayout
                                         Else
                                             sLabel = " " & pDef.pLabel & " "
                                         End If
-                                        psFill = createWindowFill(pDef)
+                                        psFill = createDefinitionFill(pDef)
                                         fillSize = pDef.pSize
                                         barWidth = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
                                         Exit For
@@ -2282,14 +2282,14 @@ Public Class frmETS_ProfileOnLayout
         Try
             'unless the drawing was confirmed, remove it from the layout
             If Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then
-                deleteLayoutQGIS()
+                deleteLayoutGraphics()
             End If
         Catch ex As Exception
 
         End Try
     End Sub
 
-    Private Sub deleteLayoutQGIS()
+    Private Sub deleteLayoutGraphics()
         '************************************************************************************************************************************
         '*  Purpose:    Delete the graphic elements of this drawing from the layout window
         '************************************************************************************************************************************
@@ -2356,7 +2356,7 @@ Public Class frmETS_ProfileOnLayout
             dMapScale = pMapFrame.MapScale
             ' dCoef is the map units per meter times the meters per page unit. With a map in
             ' meters and a page in inches that is 1 × 0.0254. At an output scale of 10000,
-            ' getLayoutProperties then gets tCoef = 254, and a station of 1000 m lands 1000 / 254
+            ' drawLayoutChart then gets tCoef = 254, and a station of 1000 m lands 1000 / 254
             ' ≈ 3.94 inches from the left edge of the frame.
             dCoef = (dUnitsPerMeter * dPageUnitsPerData)
             getDataframeScale = dMapScale
