@@ -88,7 +88,7 @@ Public Class frmETS_ProfileOnLayout
             txtScale.Text = dfScale.ToString(ET_Constants.sDblFormat)
             txtZFactor.Text = Me.mainForm.cControl.zScale.ToString(ET_Constants.sDblFormat)
 
-            Dim iel As Integer
+            Dim iSuffix As Integer
             Dim activeView As IActiveView
             Dim pApp As ESRI.ArcGIS.Framework.IApplication = ETHelperFunctions.m_App
             Dim pGraphicsContainer As IGraphicsContainer
@@ -101,7 +101,7 @@ Public Class frmETS_ProfileOnLayout
             pFound = True
             pElementName = ET_Constants.strDefaultGraphicElementName
             strGraphicElementName = pElementName
-            iel = 1
+            iSuffix = 1
             ' This loop picks a group name that no top-level element of the layout uses yet. It
             ' tries the base name first, then the base name followed by 1, 2 and so on. Each pass
             ' rescans the whole container from Reset, and the loop ends on the first pass that
@@ -125,8 +125,8 @@ Public Class frmETS_ProfileOnLayout
                 Loop
                 If pFound = True Then
                     'if name already exists, add a number at the end of pElementName
-                    strGraphicElementName = pElementName & iel.ToString
-                    iel = iel + 1
+                    strGraphicElementName = pElementName & iSuffix.ToString
+                    iSuffix = iSuffix + 1
                 End If
             Loop
 
@@ -655,41 +655,41 @@ Public Class frmETS_ProfileOnLayout
     Private Function createMarkerSymbol(ByVal pD As ETprofile.Symbol) As IMarkerSymbol
         Try
 
-            Dim fillSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
+            Dim markerSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
             Dim pRGB As IRgbColor = New RgbColor
             Dim pRGB2 As IRgbColor = New RgbColor
             pRGB.Red = pD.Fill.pColor.R
             pRGB.Green = pD.Fill.pColor.G
             pRGB.Blue = pD.Fill.pColor.B
-            fillSymbol.Color = pRGB
+            markerSymbol.Color = pRGB
             pRGB2.Red = pD.Border.color.R
             pRGB2.Green = pD.Border.color.G
             pRGB2.Blue = pD.Border.color.B
-            fillSymbol.OutlineColor = pRGB2
-            fillSymbol.Outline = True
-            fillSymbol.OutlineSize = 1
-            fillSymbol.Size = pD.Size
+            markerSymbol.OutlineColor = pRGB2
+            markerSymbol.Outline = True
+            markerSymbol.OutlineSize = 1
+            markerSymbol.Size = pD.Size
             Select Case pD.Type
                 Case ETprofile.symbolType.Circle
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
                 Case ETprofile.symbolType.Square
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
 
                 Case ETprofile.symbolType.Diamond
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
 
                 Case ETprofile.symbolType.Cross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
 
                 Case ETprofile.symbolType.XCross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
 
                 Case Else
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
             End Select
-            createMarkerSymbol = fillSymbol
+            createMarkerSymbol = markerSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
             & GeoHelpers.ET_GetVerString()
@@ -706,41 +706,41 @@ Public Class frmETS_ProfileOnLayout
     ''' </summary>
     Private Function createMarkerSymbol(ByVal pD As ETprofile.graphDefinition) As IMarkerSymbol
         Try
-            Dim fillSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
+            Dim markerSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
             Dim pRGB As IRgbColor = New RgbColor
             Dim pRGB2 As IRgbColor = New RgbColor
             pRGB.Red = pD.pColor.R
             pRGB.Green = pD.pColor.G
             pRGB.Blue = pD.pColor.B
-            fillSymbol.Color = pRGB
+            markerSymbol.Color = pRGB
             pRGB2.Red = pD.pColor2.R
             pRGB2.Green = pD.pColor2.G
             pRGB2.Blue = pD.pColor2.B
-            fillSymbol.OutlineColor = pRGB2
-            fillSymbol.Outline = True
-            fillSymbol.OutlineSize = 1
-            fillSymbol.Size = pD.pSize
+            markerSymbol.OutlineColor = pRGB2
+            markerSymbol.Outline = True
+            markerSymbol.OutlineSize = 1
+            markerSymbol.Size = pD.pSize
             Select Case StyleParsingModule.getSymbolType(pD.pSymbol)
                 Case ETprofile.symbolType.Circle
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
                 Case ETprofile.symbolType.Square
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
 
                 Case ETprofile.symbolType.Diamond
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
 
                 Case ETprofile.symbolType.Cross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
 
                 Case ETprofile.symbolType.XCross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
 
                 Case Else
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
             End Select
-            createMarkerSymbol = fillSymbol
+            createMarkerSymbol = markerSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
             & GeoHelpers.ET_GetVerString()
@@ -918,8 +918,8 @@ Public Class frmETS_ProfileOnLayout
         Dim chartLeft As Single
         Dim chartRight As Single
         Dim pStart As Single
-        Dim pEnd As Double
-        Dim pLabelSize As Double
+        Dim gridValue As Double
+        Dim labelInterval As Double
         Dim labelStep As Single
         Dim subDiv As Integer
         Dim numScales As Single
@@ -938,8 +938,8 @@ Public Class frmETS_ProfileOnLayout
         Dim pPolyline1 As IPolyline
         Dim pPoint As ESRI.ArcGIS.Geometry.IPoint
 
-        Dim Zero As Double
-        Dim inTolerance As ESRI.ArcGIS.Geometry.IEnvelope
+        Dim powerOfTen As Double
+        Dim pLabelEnv As ESRI.ArcGIS.Geometry.IEnvelope
         Try
             'create reference line symbols for the grids
             pPoint = New ESRI.ArcGIS.Geometry.Point
@@ -951,13 +951,13 @@ Public Class frmETS_ProfileOnLayout
             'Define the location for default X axis labels.
             numScales = mainForm.cControl.xAxis.numLabels
             'interval between two labels.
-            pLabelSize = (chartRight - chartLeft) / numScales
+            labelInterval = (chartRight - chartLeft) / numScales
 
             'identify the first digit and round-up to the nearest whole number.
-            preScale = System.Math.Log10(pLabelSize)
+            preScale = System.Math.Log10(labelInterval)
             sPower = Math.Floor(preScale)
-            Zero = 10 ^ sPower
-            majorScale = pLabelSize / Zero
+            powerOfTen = 10 ^ sPower
+            majorScale = labelInterval / powerOfTen
 
             ' A mantissa of exactly 1, 2 or 5 stays as it is. Any value above one of these moves
             ' up to the next step, never down.
@@ -969,7 +969,7 @@ Public Class frmETS_ProfileOnLayout
                 majorScale = 2
             End If
 
-            labelStep = CSng(majorScale * Zero)
+            labelStep = CSng(majorScale * powerOfTen)
             minorScale = mainForm.cControl.xAxis.minorScale
             ' The grid starts one step below the rounded start, so the first line is at or left of
             ' chartLeft and always on a multiple of labelStep. CInt rounds to the nearest value,
@@ -977,7 +977,7 @@ Public Class frmETS_ProfileOnLayout
             ' at −1000.
             subDiv = CInt(chartLeft / labelStep) - 1
             pStart = labelStep * subDiv
-            pEnd = labelStep * subDiv
+            gridValue = labelStep * subDiv
 
             'display grids
             pMajorGrid = createChartLine(mainForm.cControl.xAxis.majorGrid)
@@ -997,16 +997,16 @@ Public Class frmETS_ProfileOnLayout
             ' Lines outside the chart still advance the counter, which keeps the major/minor
             ' pattern aligned. Because the loop condition is strict, a line exactly at chartRight
             ' is never reached.
-            Do While pEnd < chartRight
+            Do While gridValue < chartRight
                 'draw only the lines that fall within the chart
-                If pEnd >= chartLeft And pEnd <= chartRight Then
+                If gridValue >= chartLeft And gridValue <= chartRight Then
                     'create gridlines
                     pPolyline = New ESRI.ArcGIS.Geometry.Polyline
                     pPolyline1 = New ESRI.ArcGIS.Geometry.Polyline
                     Dim pX As Double
                     ' Page x uses the same station / tCoef mapping as the profiles, so the grid
                     ' lines up with them.
-                    pX = pEnd / tCoef
+                    pX = gridValue / tCoef
 
                     pPoint = New ESRI.ArcGIS.Geometry.Point
                     pPoint.PutCoords(pX, 0)
@@ -1017,14 +1017,14 @@ Public Class frmETS_ProfileOnLayout
                     pPolyline.ToPoint = pPoint
 
                     Dim mTickLength As Double
-                    Dim mISTickLength As Double
+                    Dim mMinorTickLength As Double
                     mTickLength = mainForm.cControl.xAxis.majorTickLength
-                    mISTickLength = mainForm.cControl.xAxis.minorTickLength
+                    mMinorTickLength = mainForm.cControl.xAxis.minorTickLength
                     ' Tick lengths are given in points and converted to page units, so printed
                     ' ticks keep their length at any output scale. The ticks run downward from the
                     ' bottom edge.
                     mTickLength = uCon.ConvertUnits(mainForm.cControl.xAxis.majorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
-                    mISTickLength = uCon.ConvertUnits(mainForm.cControl.xAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
+                    mMinorTickLength = uCon.ConvertUnits(mainForm.cControl.xAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
 
                     'create long ticks
                     Select Case lCounter
@@ -1042,13 +1042,13 @@ Public Class frmETS_ProfileOnLayout
 
                             ' The label shows the station value, not the page coordinate.
                             ' Centered, top alignment hangs the text below the end of the tick.
-                            Dim txtString As String = pEnd.ToString(ET_Constants.sDblFormat)
-                            inTolerance = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
+                            Dim txtString As String = gridValue.ToString(ET_Constants.sDblFormat)
+                            pLabelEnv = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
                             GraphicsHelper.ETS_DrawTextInGroup(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
 
                         Case Else
                             pPoint = New ESRI.ArcGIS.Geometry.Point
-                            pPoint.PutCoords(pX, -mISTickLength)
+                            pPoint.PutCoords(pX, -mMinorTickLength)
                             pPolyline1.ToPoint = pPoint
 
                             'if the gridline visible is on, then create grid line
@@ -1069,7 +1069,7 @@ Public Class frmETS_ProfileOnLayout
                 ' never equals lCounter, so after the first line every line is treated as minor.
                 If lCounter = minorScale Then lCounter = 0
 
-                pEnd = pEnd + (labelStep / minorScale) ' go to place a line at another location
+                gridValue = gridValue + (labelStep / minorScale) ' go to place a line at another location
             Loop
 
         Catch ex As Exception
@@ -1090,7 +1090,7 @@ Public Class frmETS_ProfileOnLayout
         Dim lCounter As Integer
         Dim majorScale As Double
         Dim preScale As Double
-        Dim Zero As Double
+        Dim powerOfTen As Double
         Dim minorScale As Single
         Dim subDiv As Integer
 
@@ -1103,8 +1103,8 @@ Public Class frmETS_ProfileOnLayout
         Dim pPoint As ESRI.ArcGIS.Geometry.IPoint
 
         Dim pStart As Single
-        Dim pEnd As Double
-        Dim pLabelSize As Double
+        Dim gridValue As Double
+        Dim labelInterval As Double
         Dim labelStep As Single
 
         Dim pTextSymbol As ITextSymbol
@@ -1121,12 +1121,12 @@ Public Class frmETS_ProfileOnLayout
             'Define the location for default Y axis labels.
             numScales = mainForm.cControl.yAxis.numLabels
             'interval between two labels.
-            pLabelSize = (chartTop - chartBottom) / numScales
+            labelInterval = (chartTop - chartBottom) / numScales
             'identify the first digit and round-up to the nearest whole number.
-            preScale = System.Math.Log10(pLabelSize)
+            preScale = System.Math.Log10(labelInterval)
             sPower = Math.Floor(preScale)
-            Zero = 10 ^ sPower
-            majorScale = pLabelSize / Zero
+            powerOfTen = 10 ^ sPower
+            majorScale = labelInterval / powerOfTen
 
             ' This uses the same rounding as the x axis: a normalized interval above 5 becomes 10,
             ' above 2 becomes 5, and above 1 becomes 2.
@@ -1140,13 +1140,13 @@ Public Class frmETS_ProfileOnLayout
 
             End Select
 
-            labelStep = CSng(majorScale * Zero)
+            labelStep = CSng(majorScale * powerOfTen)
             minorScale = mainForm.cControl.yAxis.minorScale
             ' The grid starts at or below chartBottom on a multiple of labelStep, so major lines
             ' fall on round elevations.
             subDiv = CInt(chartBottom / labelStep) - 1
             pStart = labelStep * subDiv
-            pEnd = labelStep * subDiv
+            gridValue = labelStep * subDiv
 
             'display grids
             pMajorGrid = createChartLine(mainForm.cControl.yAxis.majorGrid)
@@ -1158,9 +1158,9 @@ Public Class frmETS_ProfileOnLayout
             pTextSymbol.HorizontalAlignment = esriTextHorizontalAlignment.esriTHARight
             pTextSymbol.VerticalAlignment = esriTextVerticalAlignment.esriTVACenter
             lCounter = 0
-            Do While pEnd < chartTop
+            Do While gridValue < chartTop
                 'draw only the lines that fall within the chart
-                If pEnd >= chartBottom And pEnd <= chartTop Then
+                If gridValue >= chartBottom And gridValue <= chartTop Then
                     'create gridlines
                     pPolyline = New ESRI.ArcGIS.Geometry.Polyline
                     pPolyline1 = New ESRI.ArcGIS.Geometry.Polyline
@@ -1168,7 +1168,7 @@ Public Class frmETS_ProfileOnLayout
                     ' (200 × 2) / 254 ≈ 1.57 page units above the bottom edge.
                     Dim pY As Double
                     ' Here we intoduce the offset of the zero on the Y axis
-                    pY = (pEnd - dYOffset) * dZ / tCoef
+                    pY = (gridValue - dYOffset) * dZ / tCoef
 
                     pPoint = New ESRI.ArcGIS.Geometry.Point
                     pPoint.PutCoords(0, pY)
@@ -1182,12 +1182,12 @@ Public Class frmETS_ProfileOnLayout
                     pPolyline.ToPoint = pPoint
                     'create ticks
                     Dim mTickLength As Double
-                    Dim mISTickLength As Double
+                    Dim mMinorTickLength As Double
                     mTickLength = mainForm.cControl.yAxis.majorTickLength
-                    mISTickLength = mainForm.cControl.yAxis.minorTickLength
+                    mMinorTickLength = mainForm.cControl.yAxis.minorTickLength
 
                     mTickLength = uCon.ConvertUnits(mainForm.cControl.yAxis.majorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
-                    mISTickLength = uCon.ConvertUnits(mainForm.cControl.yAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
+                    mMinorTickLength = uCon.ConvertUnits(mainForm.cControl.yAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
                     'create long ticks
                     Select Case lCounter
                         Case 0
@@ -1207,12 +1207,12 @@ Public Class frmETS_ProfileOnLayout
                             End If 'end of "if major tick marks are visible then"
 
                             ' The label shows the elevation value itself, not the page y.
-                            Dim txtString As String = pEnd.ToString(ET_Constants.sDblFormat)
-                            Dim inTolerance As ESRI.ArcGIS.Geometry.IEnvelope = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
+                            Dim txtString As String = gridValue.ToString(ET_Constants.sDblFormat)
+                            Dim pLabelEnv As ESRI.ArcGIS.Geometry.IEnvelope = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
                             GraphicsHelper.ETS_DrawTextInGroup(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
                         Case Else
                             pPoint = New ESRI.ArcGIS.Geometry.Point
-                            pPoint.PutCoords(-mISTickLength, pY)
+                            pPoint.PutCoords(-mMinorTickLength, pY)
                             pPolyline1.ToPoint = pPoint
 
                             'if the gridline visible is on, then create grid line
@@ -1229,7 +1229,7 @@ Public Class frmETS_ProfileOnLayout
                 lCounter = lCounter + 1
 
                 If lCounter = minorScale Then lCounter = 0
-                pEnd = pEnd + (labelStep / minorScale) ' go to place a line at another location
+                gridValue = gridValue + (labelStep / minorScale) ' go to place a line at another location
 
             Loop
 
@@ -1358,11 +1358,11 @@ Public Class frmETS_ProfileOnLayout
                             sLabel = pPt.Height.ToString(labelFormat)
                         End If
 
-                        Dim pWin As LabelInfo
-                        pWin = New LabelInfo
-                        pWin.labeltext = sLabel
-                        pWin.labelPoint = pPoint
-                        pPointMarks.Add(pWin)
+                        Dim pLabelInfo As LabelInfo
+                        pLabelInfo = New LabelInfo
+                        pLabelInfo.labeltext = sLabel
+                        pLabelInfo.labelPoint = pPoint
+                        pPointMarks.Add(pLabelInfo)
                     End If
                 End If
                 prevX = x
@@ -1420,29 +1420,29 @@ Public Class frmETS_ProfileOnLayout
                     ' label. Example: an 8-point marker on an inch page gives sSize ≈ 0.111, so
                     ' position 3 starts the text 0.056 to the right of and 0.056 above the point.
                     sSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                    For Each pWin As LabelInfo In pPointMarks
+                    For Each pLabelInfo As LabelInfo In pPointMarks
                         ' The spaces pad the label so its background box has a margin. The size is
                         ' measured on the padded text.
-                        sLabel = " " & pWin.labeltext & " "
-                        pEnv = ETS_GetTextSize(pWin.labelPoint, sLabel, pText)
+                        sLabel = " " & pLabelInfo.labeltext & " "
+                        pEnv = ETS_GetTextSize(pLabelInfo.labelPoint, sLabel, pText)
 
                         ' pX and pY are the lower-left corner of the text, matching the left and
                         ' bottom alignment of pText.
                         If sPos = 1 Or sPos = 4 Or sPos = 7 Then
                             'labels positioned left (to the left from the reference point)
-                            pX = pWin.labelPoint.X - sSize / 2 - pEnv.Width
+                            pX = pLabelInfo.labelPoint.X - sSize / 2 - pEnv.Width
                         ElseIf sPos = 2 Or sPos = 5 Or sPos = 8 Then
-                            pX = pWin.labelPoint.X - pEnv.Width / 2
+                            pX = pLabelInfo.labelPoint.X - pEnv.Width / 2
                         ElseIf sPos = 3 Or sPos = 6 Or sPos = 9 Then
-                            pX = pWin.labelPoint.X + sSize / 2
+                            pX = pLabelInfo.labelPoint.X + sSize / 2
                         End If
                         'the label is shifted vertically according to setting
                         If sPos = 1 Or sPos = 2 Or sPos = 3 Then
-                            pY = pWin.labelPoint.Y + sSize / 2
+                            pY = pLabelInfo.labelPoint.Y + sSize / 2
                         ElseIf sPos = 4 Or sPos = 5 Or sPos = 6 Then
-                            pY = pWin.labelPoint.Y - pEnv.Height / 2
+                            pY = pLabelInfo.labelPoint.Y - pEnv.Height / 2
                         ElseIf sPos = 7 Or sPos = 8 Or sPos = 9 Then
-                            pY = pWin.labelPoint.Y - sSize / 2 - pEnv.Height
+                            pY = pLabelInfo.labelPoint.Y - sSize / 2 - pEnv.Height
                         End If
                         Dim pLabelPoint As IPoint
                         pLabelPoint = New ESRI.ArcGIS.Geometry.Point
@@ -1474,49 +1474,49 @@ Public Class frmETS_ProfileOnLayout
 
             'labels of the points registered for this profile
             If mainForm.cControl.ColLabelPoints.Contains(ckey) Then
-                Dim pPintList As List(Of ETprofile.profPoint)
-                pPintList = mainForm.cControl.ColLabelPoints(pPI.Name)
+                Dim pLabelPointList As List(Of ETprofile.profPoint)
+                pLabelPointList = mainForm.cControl.ColLabelPoints(pPI.Name)
                 ' These labels are drawn even when symbol.visible is off, and without padding
                 ' spaces. Each one gets its own marker after its text.
-                If pPintList.Count > 0 Then
+                If pLabelPointList.Count > 0 Then
                     Dim labelBack As Boolean
-                    Dim labelWidth As Double
+                    Dim symbolSize As Double
                     Dim labelPos As Integer
                     Dim cX, cY As Double
                     labelPos = pD.symbol.labelPosition
                     labelBack = pD.symbol.labelBackDisplay
-                    labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                    For Each pPintInfo As ETprofile.profPoint In pPintList
-                        cX = pPintInfo.Station / tCoef
+                    symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                    For Each pLabelPointInfo As ETprofile.profPoint In pLabelPointList
+                        cX = pLabelPointInfo.Station / tCoef
 
-                        If pPintInfo.Height = -1000000000.0# Then
+                        If pLabelPointInfo.Height = -1000000000.0# Then
                             cY = 0
                         Else
-                            cY = (pPintInfo.Height - dYOffset) * dZ / tCoef
+                            cY = (pLabelPointInfo.Height - dYOffset) * dZ / tCoef
                         End If
                         pPoint = New ESRI.ArcGIS.Geometry.Point
                         pPoint.PutCoords(cX, cY)
 
-                        sLabel = pPintInfo.Height.ToString(labelFormat)
+                        sLabel = pLabelPointInfo.Height.ToString(labelFormat)
                         Dim pEnv As IEnvelope
                         pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
 
                         If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
                             'labels positioned left (to the left from the reference point)
-                            cLabelX = pPoint.X - labelWidth / 2 - pEnv.Width
+                            cLabelX = pPoint.X - symbolSize / 2 - pEnv.Width
                         ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                             cLabelX = pPoint.X - pEnv.Width / 2
                         ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                            cLabelX = pPoint.X + labelWidth / 2
+                            cLabelX = pPoint.X + symbolSize / 2
                         End If
 
                         'the label is shifted vertically according to setting
                         If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
-                            cLabelY = pPoint.Y + labelWidth / 2
+                            cLabelY = pPoint.Y + symbolSize / 2
                         ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                             cLabelY = pPoint.Y - pEnv.Height / 2
                         ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                            cLabelY = pPoint.Y - labelWidth / 2 - pEnv.Height
+                            cLabelY = pPoint.Y - symbolSize / 2 - pEnv.Height
                         End If
 
                         Dim pLabelPoint As IPoint
@@ -1571,7 +1571,7 @@ Public Class frmETS_ProfileOnLayout
         Try
             If pProf.Type = "Puntos" Then
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 pMarker = createMarkerSymbol(pD.symbol)
                 pLine = createChartLine(pD.line)
@@ -1580,9 +1580,9 @@ Public Class frmETS_ProfileOnLayout
 
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                For Each sPoint As ETprofile.sInter In pProf.pointList
-                    pGrPath = sPoint.grPath
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                For Each pIntersection As ETprofile.sInter In pProf.pointList
+                    pGrPath = pIntersection.grPath
                     pPoints = pGrPath.PathPoints
                     ' Only the first point of the path locates a point intersection.
                     cX = pPoints(0).X / tCoef
@@ -1601,7 +1601,7 @@ Public Class frmETS_ProfileOnLayout
                     If pD.layerSymbol Then
                         Dim pRGB As IRgbColor = New RgbColor
                         Dim color1 As System.Drawing.Color
-                        color1 = System.Drawing.Color.FromArgb(sPoint.Color)
+                        color1 = System.Drawing.Color.FromArgb(pIntersection.Color)
                         pRGB.Red = color1.R
                         pRGB.Green = color1.G
                         pRGB.Blue = color1.B
@@ -1611,27 +1611,27 @@ Public Class frmETS_ProfileOnLayout
                     ' Here labelVisible is used only as on/off, not as a bit mask as in
                     ' ETS_DrawContour.
                     If pD.symbol.labelVisible > 0 Then
-                        sLabel = " " & sPoint.Description & " "
+                        sLabel = " " & pIntersection.Description & " "
 
                         Dim pEnv As IEnvelope
                         pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
 
                         If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
                             'labels positioned left (to the left from the reference point)
-                            pX = pPoint.X - labelWidth / 2 - pEnv.Width
+                            pX = pPoint.X - symbolSize / 2 - pEnv.Width
                         ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                             pX = pPoint.X - pEnv.Width / 2
                         ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                            pX = pPoint.X + labelWidth / 2
+                            pX = pPoint.X + symbolSize / 2
                         End If
 
                         'the label is shifted vertically according to setting
                         If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
-                            pY = pPoint.Y + labelWidth / 2
+                            pY = pPoint.Y + symbolSize / 2
                         ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                             pY = pPoint.Y - pEnv.Height / 2
                         ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                            pY = pPoint.Y - labelWidth / 2 - pEnv.Height
+                            pY = pPoint.Y - symbolSize / 2 - pEnv.Height
                         End If
 
                         Dim pLabelPoint As IPoint
@@ -1659,7 +1659,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim hPosition As Integer
                 Dim vPosition As Integer
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim noHData As Boolean
                 Dim j As Integer
@@ -1676,10 +1676,10 @@ Public Class frmETS_ProfileOnLayout
                 hPosition = labelPos \ 10
                 vPosition = labelPos Mod 10
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                For Each sPoint As ETprofile.sInter In pProf.pointList
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                For Each pIntersection As ETprofile.sInter In pProf.pointList
                     pPPline = New ESRI.ArcGIS.Geometry.Polyline
-                    pGrPath = sPoint.grPath
+                    pGrPath = pIntersection.grPath
                     pPoints = pGrPath.PathPoints
 
                     noHData = False
@@ -1718,7 +1718,7 @@ Public Class frmETS_ProfileOnLayout
                     If pD.layerSymbol Then
                         Dim pRGB As IRgbColor = New RgbColor
                         Dim color1 As System.Drawing.Color
-                        color1 = System.Drawing.Color.FromArgb(sPoint.Color)
+                        color1 = System.Drawing.Color.FromArgb(pIntersection.Color)
                         pRGB.Red = color1.R
                         pRGB.Green = color1.G
                         pRGB.Blue = color1.B
@@ -1742,7 +1742,7 @@ Public Class frmETS_ProfileOnLayout
                             pPoint = pPPline.Point(pPPline.PointCount - 1)
                         End If
 
-                        sLabel = " " & sPoint.Description & " "
+                        sLabel = " " & pIntersection.Description & " "
 
                         Dim pEnv As IEnvelope
                         pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
@@ -1818,7 +1818,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim pLCBack As IFillSymbol
                 Dim pPoint As IPoint
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim cX, cY As Double
                 Dim sLabel As String
@@ -1829,7 +1829,7 @@ Public Class frmETS_ProfileOnLayout
 
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 For Each pPnt As ETprofile.sPoint In pProf.pointList
                     ' Each feature starts from the layer's symbol and size; a matching definition replaces them.
                     pMarker = createMarkerSymbol(pD.symbol)
@@ -1875,20 +1875,20 @@ Public Class frmETS_ProfileOnLayout
 
                             If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
                                 'labels positioned left (to the left from the reference point)
-                                pX = pPoint.X - labelWidth / 2 - pEnv.Width
+                                pX = pPoint.X - symbolSize / 2 - pEnv.Width
                             ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                                 pX = pPoint.X - pEnv.Width / 2
                             ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                                pX = pPoint.X + labelWidth / 2
+                                pX = pPoint.X + symbolSize / 2
                             End If
 
                             'the label is shifted vertically according to setting
                             If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
-                                pY = pPoint.Y + labelWidth / 2
+                                pY = pPoint.Y + symbolSize / 2
                             ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                                 pY = pPoint.Y - pEnv.Height / 2
                             ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                                pY = pPoint.Y - labelWidth / 2 - pEnv.Height
+                                pY = pPoint.Y - symbolSize / 2 - pEnv.Height
                             End If
 
                             Dim pLabelPoint As IPoint
@@ -1919,7 +1919,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim pLCBack As IFillSymbol
                 Dim pPoint As IPoint
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim i As Integer
                 pLine = createChartLine(pD.line)
@@ -1927,12 +1927,12 @@ Public Class frmETS_ProfileOnLayout
                 pLCBack = createLabelBackground(pD.symbol)
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 ' Features are handled from last to first.
                 For i = pProf.pointList.Count - 1 To 0 Step -1
                     Dim pPnt As ETprofile.sPoint = pProf.pointList(i)
                     pLine = createChartLine(pD.line)
-                    labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                    symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                     lineSize = pD.line.width
                     ' Features of the category given by resource 59356 are skipped.
                     If pPnt.pCategory <> ResourceStrings.GetString(59356) Then
@@ -1975,9 +1975,9 @@ Public Class frmETS_ProfileOnLayout
                                             sLabel = " " & pDef.pLabel & " "
                                         End If
                                         pLine = createDefinitionLine(pDef)
-                                        ' labelWidth takes the size of the definition for this
+                                        ' symbolSize takes the size of the definition for this
                                         ' feature.
-                                        labelWidth = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
+                                        symbolSize = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
                                         lineSize = pDef.pSize
                                         Exit For
                                     End If
@@ -1991,22 +1991,22 @@ Public Class frmETS_ProfileOnLayout
                                 Dim pEnv As IEnvelope
                                 pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
                                 If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
-                                    pX = pPoint.X - labelWidth / 2 - pEnv.Width
+                                    pX = pPoint.X - symbolSize / 2 - pEnv.Width
                                 ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                                     pX = pPoint.X - pEnv.Width / 2
                                 ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                                    pX = pPoint.X + labelWidth / 2
+                                    pX = pPoint.X + symbolSize / 2
                                 End If
 
                                 If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
                                     ' Top-row labels sit above the upper end of the line and
                                     ' bottom-row labels below its lower end. Centered labels sit
                                     ' at the middle of the line.
-                                    pY = pTop.Y + labelWidth / 2
+                                    pY = pTop.Y + symbolSize / 2
                                 ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                                     pY = pPoint.Y - pEnv.Height / 2
                                 ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                                    pY = pBottom.Y - labelWidth / 2 - pEnv.Height
+                                    pY = pBottom.Y - symbolSize / 2 - pEnv.Height
                                 End If
 
                                 Dim pLabelPoint As IPoint
@@ -2037,7 +2037,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim pLCBack As IFillSymbol
                 Dim pPoint As IPoint
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim i As Integer
                 psFill = createChartFill(pD.fill)
@@ -2045,7 +2045,7 @@ Public Class frmETS_ProfileOnLayout
                 pLCBack = createLabelBackground(pD.symbol)
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 For i = pProf.pointList.Count - 1 To 0 Step -1
                     Dim pPnt As ETprofile.sPoint = pProf.pointList(i)
                     psFill = createChartFill(pD.fill)
