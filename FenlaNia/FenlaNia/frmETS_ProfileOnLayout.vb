@@ -881,7 +881,7 @@ Public Class frmETS_ProfileOnLayout
             ' StartDrawing and FinishDrawing bracket the measurement, because GetTextSize works on
             ' the device context of the display.
             pScreenDisplay.StartDrawing(pScreenDisplay.hDC, pScreenDisplay.ActiveCache)
-            pTextSymbol.GetTextSize(pScreenDisplay.hDC, CType(pScreenDisplay.DisplayTransformation, ESRI.ArcGIS.Geometry.ITransformation), sText, dWidth, dHeight)
+            pTextSymbol.GetTextSize(pScreenDisplay.hDC, pScreenDisplay.DisplayTransformation, sText, dWidth, dHeight)
             pScreenDisplay.FinishDrawing()
             ' GetTextSize returns the size in points. Converting it with pUnitOfMeasure gives page
             ' units, independent of the output scale.
