@@ -1290,7 +1290,7 @@ Public Class frmETS_ProfileOnLayout
                 x = pPt.Station / tCoef
                 ' A height of −1,000,000,000 marks a station without height. Such a point is
                 ' placed on the baseline at y = 0.
-                If pPt.Height = -1000000000.0# Then
+                If pPt.Height = ProfileGeometry.NO_DATA Then
                     y = 0
                     ' Example with stations before the division by tCoef: heights 120, none, none,
                     ' 130 at stations 0, 10, 20, 30 give the vertices (0,h120), (0,0), (10,0),
@@ -1345,7 +1345,7 @@ Public Class frmETS_ProfileOnLayout
                     End If
 
                     If (pPt.Type And pD.symbol.labelVisible) = pPt.Type Then
-                        If pPt.Height = -1000000000.0# Then
+                        If pPt.Height = ProfileGeometry.NO_DATA Then
                             'a point without Z value gets no height label
                             sLabel = "No Data"
                         ElseIf (pPt.Type And 2) = 2 Then
@@ -1489,7 +1489,7 @@ Public Class frmETS_ProfileOnLayout
                     For Each pLabelPointInfo As ETprofile.profPoint In pLabelPointList
                         cX = pLabelPointInfo.Station / tCoef
 
-                        If pLabelPointInfo.Height = -1000000000.0# Then
+                        If pLabelPointInfo.Height = ProfileGeometry.NO_DATA Then
                             cY = 0
                         Else
                             cY = (pLabelPointInfo.Height - dYOffset) * dZ / tCoef
@@ -1588,7 +1588,7 @@ Public Class frmETS_ProfileOnLayout
                     cX = pPoints(0).X / tCoef
                     ' −1e9 is exactly representable as a Single, so comparing PointF.Y with the
                     ' Double marker value is exact.
-                    If pPoints(0).Y = -1000000000.0# Then
+                    If pPoints(0).Y = ProfileGeometry.NO_DATA Then
                         cY = 0
                     Else
                         cY = (pPoints(0).Y - dYOffset) * dZ / tCoef
@@ -1687,7 +1687,7 @@ Public Class frmETS_ProfileOnLayout
                     For j = 0 To pPoints.Length - 1
                         pPoint1 = pPoints(j)
                         cX = pPoint1.X / tCoef
-                        If pPoint1.Y = -1000000000.0# Then
+                        If pPoint1.Y = ProfileGeometry.NO_DATA Then
                             ' Gaps are handled as in ETS_DrawContour: the line drops to the
                             ' baseline at the last valid station and rises at the next valid one.
                             ' prevX is never read at j = 0, so its value from an earlier feature
@@ -1836,7 +1836,7 @@ Public Class frmETS_ProfileOnLayout
                     pointSize = pD.symbol.Size
                     cX = pPnt.Station / tCoef
 
-                    If pPnt.pHeight = -1000000000.0# Then
+                    If pPnt.pHeight = ProfileGeometry.NO_DATA Then
                         cY = 0
                     Else
                         cY = (pPnt.pHeight - dYOffset) * dZ / tCoef
@@ -1939,12 +1939,12 @@ Public Class frmETS_ProfileOnLayout
                         Dim cX As Double = pPnt.Station / tCoef
                         Dim cTop As Double
                         Dim cBottom As Double
-                        If pPnt.pHeight = -1000000000.0# Then
+                        If pPnt.pHeight = ProfileGeometry.NO_DATA Then
                             cTop = 0
                         Else
                             cTop = (pPnt.pHeight - dYOffset) * dZ / tCoef
                         End If
-                        If pPnt.bHeight = -1000000000.0# Then
+                        If pPnt.bHeight = ProfileGeometry.NO_DATA Then
                             cBottom = 0
                         Else
                             cBottom = (pPnt.bHeight - dYOffset) * dZ / tCoef
@@ -2054,12 +2054,12 @@ Public Class frmETS_ProfileOnLayout
                         Dim cX As Double = pPnt.Station / tCoef
                         Dim cTop As Double
                         Dim cBottom As Double
-                        If pPnt.pHeight = -1000000000.0# Then
+                        If pPnt.pHeight = ProfileGeometry.NO_DATA Then
                             cTop = 0
                         Else
                             cTop = (pPnt.pHeight - dYOffset) * dZ / tCoef
                         End If
-                        If pPnt.bHeight = -1000000000.0# Then
+                        If pPnt.bHeight = ProfileGeometry.NO_DATA Then
                             cBottom = 0
                         Else
                             cBottom = (pPnt.bHeight - dYOffset) * dZ / tCoef
@@ -2215,7 +2215,7 @@ Public Class frmETS_ProfileOnLayout
                 For Each pPoint1 As System.Drawing.PointF In pList
                     cX = pPoint1.X / tCoef
                     ' Heights equal to the no-height marker go to the baseline.
-                    If pPoint1.Y = -1000000000.0# Then
+                    If pPoint1.Y = ProfileGeometry.NO_DATA Then
                         cY = 0
                     Else
                         cY = (pPoint1.Y - dYOffset) * dZ / tCoef

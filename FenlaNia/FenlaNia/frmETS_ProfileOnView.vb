@@ -308,7 +308,7 @@ Public Class frmETS_ProfileOnView
                     tPoint = pPointColl.Point(1)
                     ' This height marks a station with no data. The point stays on the alignment,
                     ' gets no cross, and the profile segment takes the zero-offset point.
-                    If pPoint.Height = -1000000000.0 Then
+                    If pPoint.Height = ProfileGeometry.NO_DATA Then
                         np.AddPoint(dPoint)
                         pPointColl2 = New Polyline
                         pPointColl2.AddPoint(dPoint)
@@ -328,7 +328,7 @@ Public Class frmETS_ProfileOnView
                     ' From here on, the reference direction runs from the current station back to
                     ' the previous one held in dPoint.
                     tPoint.PutCoords(sPoint.X, sPoint.Y)
-                    If pPoint.Height = -1000000000.0 Then
+                    If pPoint.Height = ProfileGeometry.NO_DATA Then
                         If (pPoint.Type And 1) = 1 Then
                             np.AddPoint(tPoint)
                             pPointColl2.AddPoint(tPoint)
