@@ -22,7 +22,7 @@ Public Class frmETS_ProfileOnView
     Private pForm As frmETS_Profile
     Private pBase As Double = 0
     Private pSide As String
-    Private pLine2 As IPolyline
+    Private pBaseLine As IPolyline
     Private pLines As List(Of IPolyline)
     Private pRightAngleCrosses As List(Of IPolyline)
     Private pDataAngleCrosses As List(Of IPolyline)
@@ -253,7 +253,7 @@ Public Class frmETS_ProfileOnView
 
         Dim [eNum] As esriSegmentExtension = esriSegmentExtension.esriNoExtension
         Dim vDistance As Double
-        Dim pPointColl, pPointColl2 As IPointCollection
+        Dim pPointColl, pProfileSegment As IPointCollection
         Dim i, j As Integer
         Dim profileName As String
         Dim sPoint, tPoint, dPoint As IPoint
@@ -265,7 +265,7 @@ Public Class frmETS_ProfileOnView
             sPoint = New Point
             dPoint = New Point
             tPoint = New Point
-            pPointColl2 = Nothing
+            pProfileSegment = Nothing
             vScale = 10
 
             ' The alignment is read both by station through QueryPoint and by vertex index through
@@ -295,7 +295,7 @@ Public Class frmETS_ProfileOnView
             Me.pBase = CDbl(Me.txtBase.Text)
 
 
-            Dim np As New PolylineClass
+            Dim pStationLine As New PolylineClass
             For Each pPoint In thisProfile.pointList
                 ' Station is taken as a distance along the alignment (asRatio False), with no
                 ' extension past its ends.
@@ -309,9 +309,9 @@ Public Class frmETS_ProfileOnView
                     ' This height marks a station with no data. The point stays on the alignment,
                     ' gets no cross, and the profile segment takes the zero-offset point.
                     If pPoint.Height = ProfileGeometry.NO_DATA Then
-                        np.AddPoint(dPoint)
-                        pPointColl2 = New Polyline
-                        pPointColl2.AddPoint(dPoint)
+                        pStationLine.AddPoint(dPoint)
+                        pProfileSegment = New Polyline
+                        pProfileSegment.AddPoint(dPoint)
                     Else
                         ' Offset from the alignment is the height above the base times the Z
                         ' scale. Height 120, base 100 and scale 10 give 200 map units. Heights
@@ -319,9 +319,9 @@ Public Class frmETS_ProfileOnView
                         vDistance = (pPoint.Height - Me.pBase) * vScale
                         pLine = GeometryTools.ET_PerpLine(dPoint, tPoint, Me.pSide, vDistance, True)
                         Me.pRightAngleCrosses.Add(pLine)
-                        np.AddPoint(dPoint)
-                        pPointColl2 = New Polyline
-                        pPointColl2.AddPoint(pLine.ToPoint)
+                        pStationLine.AddPoint(dPoint)
+                        pProfileSegment = New Polyline
+                        pProfileSegment.AddPoint(pLine.ToPoint)
                     End If
                     j = 0
                 Else
@@ -330,8 +330,8 @@ Public Class frmETS_ProfileOnView
                     tPoint.PutCoords(sPoint.X, sPoint.Y)
                     If pPoint.Height = ProfileGeometry.NO_DATA Then
                         If (pPoint.Type And 1) = 1 Then
-                            np.AddPoint(tPoint)
-                            pPointColl2.AddPoint(tPoint)
+                            pStationLine.AddPoint(tPoint)
+                            pProfileSegment.AddPoint(tPoint)
                             dPoint.PutCoords(tPoint.X, tPoint.Y)
                             ' j counts alignment segments already passed, and the guard keeps
                             ' Point(j + 2) inside the collection. With three vertices, the first
@@ -340,11 +340,11 @@ Public Class frmETS_ProfileOnView
                             If j + 2 < pPointColl.PointCount Then
                                 j = j + 1
                             Else
-                                Me.pLines.Add(pPointColl2)
+                                Me.pLines.Add(pProfileSegment)
                             End If
                         Else
-                            np.AddPoint(tPoint)
-                            pPointColl2.AddPoint(tPoint)
+                            pStationLine.AddPoint(tPoint)
+                            pProfileSegment.AddPoint(tPoint)
                         End If
                     Else
                         vDistance = (pPoint.Height - Me.pBase) * vScale
@@ -362,18 +362,18 @@ Public Class frmETS_ProfileOnView
                         ' two crosses.
                         If (pPoint.Type And 1) = 1 Then 'Vertices
                             Me.pRightAngleCrosses.Add(pLine)
-                            np.AddPoint(tPoint)
-                            pPointColl2.AddPoint(pLine.ToPoint)
+                            pStationLine.AddPoint(tPoint)
+                            pProfileSegment.AddPoint(pLine.ToPoint)
                             dPoint.PutCoords(tPoint.X, tPoint.Y)
-                            Me.pLines.Add(pPointColl2)
+                            Me.pLines.Add(pProfileSegment)
                             If j + 2 < pPointColl.PointCount Then
                                 ' Point(j + 2) is the far end of the segment after this vertex.
                                 ' The same vDistance is reused, so the new segment starts at this
                                 ' vertex's height measured off the next segment.
                                 tPoint = pPointColl.Point(j + 2)
                                 pLine = GeometryTools.ET_PerpLine(dPoint, tPoint, Me.pSide, vDistance, True)
-                                pPointColl2 = New Polyline
-                                pPointColl2.AddPoint(pLine.ToPoint)
+                                pProfileSegment = New Polyline
+                                pProfileSegment.AddPoint(pLine.ToPoint)
                                 Me.pRightAngleCrosses.Add(pLine)
                                 j = j + 1
                             End If
@@ -382,8 +382,8 @@ Public Class frmETS_ProfileOnView
                             ' Ordinary data points get one cross, taken against the chord from the
                             ' previous station.
                             Me.pDataAngleCrosses.Add(pLine)
-                            np.AddPoint(tPoint)
-                            pPointColl2.AddPoint(pLine.ToPoint)
+                            pStationLine.AddPoint(tPoint)
+                            pProfileSegment.AddPoint(pLine.ToPoint)
                             ' dPoint advances on every sample, so each perpendicular is taken from
                             ' the chord between neighbouring stations rather than from the
                             ' alignment segment.
@@ -395,9 +395,9 @@ Public Class frmETS_ProfileOnView
 
                 i = i + 1
             Next pPoint
-            ' np holds every station on the alignment itself, in profile order; it is drawn and
+            ' pStationLine holds every station on the alignment itself, in profile order; it is drawn and
             ' saved as the PROFILE_BASE graphic.
-            Me.pLine2 = np
+            Me.pBaseLine = pStationLine
 
         Catch ex As Exception
             Dim eMsg As String = ex.Message & GeoHelpers.ET_GetVerString()
@@ -427,7 +427,7 @@ Public Class frmETS_ProfileOnView
             End If
 
             If cmbCrossStyle.Text <> "None" Then
-                GraphicsHelper.ETS_DrawPolyline(Me.pLine2, True, PROFILE_BASE, cmdCrossColor.BackColor.ToArgb, CInt(Me.cmbCrossWidth.Text), Me.cmbCrossStyle.SelectedIndex)
+                GraphicsHelper.ETS_DrawPolyline(Me.pBaseLine, True, PROFILE_BASE, cmdCrossColor.BackColor.ToArgb, CInt(Me.cmbCrossWidth.Text), Me.cmbCrossStyle.SelectedIndex)
             End If
             ' Paint the graphics layout
             If Me.cmbLineStyle.Text <> "None" Then
@@ -483,7 +483,7 @@ Public Class frmETS_ProfileOnView
 
             ' Draw the baseline crosses
             If Me.pAddCrosses = True Then
-                currentPolyline = Me.pLine2
+                currentPolyline = Me.pBaseLine
                 currentPolyline.SpatialReference = pMap.SpatialReference
                 pFBuff.Shape = currentPolyline
 
