@@ -147,14 +147,12 @@ Public Class frmETS_ProfileOnLayout
 
     Private Sub txtZFactor_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtZFactor.KeyPress
         Try
-            Dim KeyAscii As Char
             Dim txtBox As System.Windows.Forms.TextBox
 
             txtBox = CType(eventSender, System.Windows.Forms.TextBox)
-            KeyAscii = eventArgs.KeyChar
             ' The result of ValidateNumericKey becomes Handled, so True drops the keystroke. Text
             ' pasted into the box never passes through this handler.
-            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, KeyAscii, False)
+            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, eventArgs.KeyChar, False)
         Catch ex As Exception
 
         End Try
@@ -172,12 +170,10 @@ Public Class frmETS_ProfileOnLayout
 
     Private Sub txtScale_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtScale.KeyPress
         Try
-            Dim KeyAscii As Char
             Dim txtBox As System.Windows.Forms.TextBox
 
             txtBox = CType(eventSender, System.Windows.Forms.TextBox)
-            KeyAscii = eventArgs.KeyChar
-            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, KeyAscii, False)
+            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, eventArgs.KeyChar, False)
         Catch ex As Exception
 
         End Try

@@ -77,10 +77,8 @@ Public Class frmETS_ProfileOnView
     ''' </summary>
     Private Sub txtZScale_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtZScale.KeyPress
         Try
-            Dim keyChar As Char
             Dim txt As TextBox = CType(sender, TextBox)
-            keyChar = e.KeyChar
-            e.Handled = GeoHelpers.ET_CheckDouble(txt, keyChar, False)
+            e.Handled = GeoHelpers.ET_CheckDouble(txt, e.KeyChar, False)
         Catch ex As Exception
 
         End Try
@@ -96,10 +94,8 @@ Public Class frmETS_ProfileOnView
 
     Private Sub txtBase_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtBase.KeyPress
         Try
-            Dim keyChar As Char
             Dim txt As TextBox = CType(sender, TextBox)
-            keyChar = e.KeyChar
-            e.Handled = GeoHelpers.ET_CheckDouble(txt, keyChar, False)
+            e.Handled = GeoHelpers.ET_CheckDouble(txt, e.KeyChar, False)
         Catch ex As Exception
 
         End Try
@@ -251,7 +247,6 @@ Public Class frmETS_ProfileOnView
     ' Build the profile geometry along the alignment for the selected surface profile
     Private Sub makeLayoutGraphics()
 
-        Dim [eNum] As esriSegmentExtension = esriSegmentExtension.esriNoExtension
         Dim vDistance As Double
         Dim pPointColl, pProfileSegment As IPointCollection
         Dim i, j As Integer
@@ -299,7 +294,7 @@ Public Class frmETS_ProfileOnView
             For Each pPoint In thisProfile.pointList
                 ' Station is taken as a distance along the alignment (asRatio False), with no
                 ' extension past its ends.
-                Me.pPolyline.QueryPoint([eNum], pPoint.Station, False, sPoint)
+                Me.pPolyline.QueryPoint(esriSegmentExtension.esriNoExtension, pPoint.Station, False, sPoint)
 
                 If i = 0 Then
                     dPoint.PutCoords(sPoint.X, sPoint.Y)
@@ -490,7 +485,7 @@ Public Class frmETS_ProfileOnView
                 If graphicTypeFieldIndex <> -1 Then
                     pFBuff.Value(graphicTypeFieldIndex) = PROFILE_BASE
                 End If
-                Dim newOID As Object = pCursor.InsertFeature(pFBuff)
+                pCursor.InsertFeature(pFBuff)
             End If
 
             ' Draw the vertex intermediary lines
