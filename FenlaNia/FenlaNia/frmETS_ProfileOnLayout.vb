@@ -150,7 +150,7 @@ Public Class frmETS_ProfileOnLayout
             Dim txtBox As System.Windows.Forms.TextBox
 
             txtBox = CType(eventSender, System.Windows.Forms.TextBox)
-            ' The result of ValidateNumericKey becomes Handled, so True drops the keystroke. Text
+            ' The result of ET_CheckDouble becomes Handled, so True drops the keystroke. Text
             ' pasted into the box never passes through this handler.
             eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, eventArgs.KeyChar, False)
         Catch ex As Exception
