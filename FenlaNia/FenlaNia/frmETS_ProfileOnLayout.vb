@@ -88,7 +88,7 @@ Public Class frmETS_ProfileOnLayout
             txtScale.Text = dfScale.ToString(ET_Constants.sDblFormat)
             txtZFactor.Text = Me.mainForm.cControl.zScale.ToString(ET_Constants.sDblFormat)
 
-            Dim iel As Integer
+            Dim iSuffix As Integer
             Dim activeView As IActiveView
             Dim pApp As ESRI.ArcGIS.Framework.IApplication = ETHelperFunctions.m_App
             Dim pGraphicsContainer As IGraphicsContainer
@@ -101,7 +101,7 @@ Public Class frmETS_ProfileOnLayout
             pFound = True
             pElementName = ET_Constants.strDefaultGraphicElementName
             strGraphicElementName = pElementName
-            iel = 1
+            iSuffix = 1
             ' This loop picks a group name that no top-level element of the layout uses yet. It
             ' tries the base name first, then the base name followed by 1, 2 and so on. Each pass
             ' rescans the whole container from Reset, and the loop ends on the first pass that
@@ -125,8 +125,8 @@ Public Class frmETS_ProfileOnLayout
                 Loop
                 If pFound = True Then
                     'if name already exists, add a number at the end of pElementName
-                    strGraphicElementName = pElementName & iel.ToString
-                    iel = iel + 1
+                    strGraphicElementName = pElementName & iSuffix.ToString
+                    iSuffix = iSuffix + 1
                 End If
             Loop
 
@@ -147,14 +147,12 @@ Public Class frmETS_ProfileOnLayout
 
     Private Sub txtZFactor_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtZFactor.KeyPress
         Try
-            Dim KeyAscii As Char
             Dim txtBox As System.Windows.Forms.TextBox
 
             txtBox = CType(eventSender, System.Windows.Forms.TextBox)
-            KeyAscii = eventArgs.KeyChar
-            ' The result of ValidateNumericKey becomes Handled, so True drops the keystroke. Text
+            ' The result of ET_CheckDouble becomes Handled, so True drops the keystroke. Text
             ' pasted into the box never passes through this handler.
-            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, KeyAscii, False)
+            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, eventArgs.KeyChar, False)
         Catch ex As Exception
 
         End Try
@@ -164,7 +162,7 @@ Public Class frmETS_ProfileOnLayout
         Try
             ' Changing the text only switches the buttons on or off. The layout shows new values
             ' only after another Preview.
-            LayoutOptionPreview()
+            checkInputs()
         Catch ex As Exception
 
         End Try
@@ -172,12 +170,10 @@ Public Class frmETS_ProfileOnLayout
 
     Private Sub txtScale_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtScale.KeyPress
         Try
-            Dim KeyAscii As Char
             Dim txtBox As System.Windows.Forms.TextBox
 
             txtBox = CType(eventSender, System.Windows.Forms.TextBox)
-            KeyAscii = eventArgs.KeyChar
-            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, KeyAscii, False)
+            eventArgs.Handled = GeoHelpers.ET_CheckDouble(txtBox, eventArgs.KeyChar, False)
         Catch ex As Exception
 
         End Try
@@ -185,7 +181,7 @@ Public Class frmETS_ProfileOnLayout
 
     Private Sub txtZFactor_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtZFactor.TextChanged
         Try
-            LayoutOptionPreview()
+            checkInputs()
         Catch ex As Exception
 
         End Try
@@ -206,16 +202,16 @@ Public Class frmETS_ProfileOnLayout
             pEnvelope = activeView.Extent
             ' The previous preview is removed by its group name before a new one is built, so
             ' repeated previews replace each other instead of stacking.
-            deleteLayoutQGIS() 'delete old graphics
+            deleteLayoutGraphics() 'delete old graphics
             pgElement = New GroupElement
             Dim pElementProp As IElementProperties = pgElement
-            ' deleteLayoutQGIS looks for this name later. The elements created by the drawing
+            ' deleteLayoutGraphics looks for this name later. The elements created by the drawing
             ' helpers carry the default name instead.
             pElementProp.Name = strGraphicElementName
 
             ' This call fills pgElement with every part of the chart. It logs its own errors, so
             ' the group is still added below with whatever was drawn before a failure.
-            getLayoutProperties()
+            drawLayoutChart()
             'refresh the Layout view
             pGraphicsContainer.AddElement(pgElement, 0)
             activeView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
@@ -258,7 +254,7 @@ Public Class frmETS_ProfileOnLayout
     ''' Z-factor, and draws every chart part into pgElement. pgElement must already exist;
     ''' cmdPreview creates it.
     ''' </summary>
-    Private Sub getLayoutProperties()
+    Private Sub drawLayoutChart()
         Dim chartRight As Double
         Dim chartHeight As Double
         Dim chartWidth As Double
@@ -340,7 +336,7 @@ Public Class frmETS_ProfileOnLayout
             pPolygon.AddGeometry(pRing)
 
             ' The frame is passed to the group before any other part.
-            GraphicsHelper.ETS_DrawPolygon1(pPolygon, False, ET_Constants.strDefaultGraphicElementName, fillSymbol, pgElement)
+            GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon, False, ET_Constants.strDefaultGraphicElementName, fillSymbol, pgElement)
 
             'Display the grids and scales
             ETS_DisplayResizableGrids()
@@ -398,12 +394,12 @@ Public Class frmETS_ProfileOnLayout
     End Sub
 
     ' Enables drawing only when both the Z-factor and the output scale are given
-    Private Sub LayoutOptionPreview()
+    Private Sub checkInputs()
         Try
             cmdPreview.Enabled = False
             cmdOK.Enabled = False
             ' This only tests for non-empty text. Whether the text parses as a number is first
-            ' found out by CDbl in getLayoutProperties.
+            ' found out by CDbl in drawLayoutChart.
             If txtZFactor.Text <> "" AndAlso txtScale.Text <> "" Then
                 cmdPreview.Enabled = True
                 cmdOK.Enabled = True
@@ -524,26 +520,26 @@ Public Class frmETS_ProfileOnLayout
     End Function
 
     ' Creates a solid fill symbol with an outline from a graph definition
-    Private Function createWindowFill(ByVal window As ETprofile.graphDefinition) As IFillSymbol
+    Private Function createDefinitionFill(ByVal pDef As ETprofile.graphDefinition) As IFillSymbol
         Try
 
             Dim pFillSymbol As ISimpleFillSymbol = New SimpleFillSymbol
             Dim pLineSymbol As ISimpleLineSymbol = New SimpleLineSymbol
             Dim pRGB As IRgbColor = New RgbColor
             Dim pRGB2 As IRgbColor = New RgbColor
-            pRGB.Red = window.pColor.R
-            pRGB.Green = window.pColor.G
-            pRGB.Blue = window.pColor.B
+            pRGB.Red = pDef.pColor.R
+            pRGB.Green = pDef.pColor.G
+            pRGB.Blue = pDef.pColor.B
             pFillSymbol.Color = pRGB
-            pRGB2.Red = window.pColor2.R
-            pRGB2.Green = window.pColor2.G
-            pRGB2.Blue = window.pColor2.B
+            pRGB2.Red = pDef.pColor2.R
+            pRGB2.Green = pDef.pColor2.G
+            pRGB2.Blue = pDef.pColor2.B
             pLineSymbol.Color = pRGB2
             pLineSymbol.Style = ESRI.ArcGIS.Display.esriSimpleLineStyle.esriSLSSolid
             pLineSymbol.Width = 1
             pFillSymbol.Outline = pLineSymbol
             pFillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleFillStyle.esriSFSSolid
-            createWindowFill = pFillSymbol
+            createDefinitionFill = pFillSymbol
         Catch ex As Exception
 
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
@@ -551,7 +547,7 @@ Public Class frmETS_ProfileOnLayout
             Dim ModuleName As String = Me.Name & ":" & "createWindowFill"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createWindowFill = Nothing
+            createDefinitionFill = Nothing
         End Try
     End Function
 
@@ -604,7 +600,7 @@ Public Class frmETS_ProfileOnLayout
     End Function
 
     ' Creates a line symbol based on a graph definition
-    Private Function createWindowLine(ByVal window As ETprofile.graphDefinition) As ILineSymbol
+    Private Function createDefinitionLine(ByVal pDef As ETprofile.graphDefinition) As ILineSymbol
 
         Dim lWidth As Single
         Dim lStyle As System.Drawing.Drawing2D.DashStyle
@@ -612,15 +608,15 @@ Public Class frmETS_ProfileOnLayout
             Dim pLineSymbol As ISimpleLineSymbol = New SimpleLineSymbol
 
             Dim pRGB As IRgbColor = New RgbColor
-            pRGB.Red = window.pColor.R
-            pRGB.Green = window.pColor.G
-            pRGB.Blue = window.pColor.B
+            pRGB.Red = pDef.pColor.R
+            pRGB.Green = pDef.pColor.G
+            pRGB.Blue = pDef.pColor.B
             pLineSymbol.Color = pRGB
-            lWidth = window.pSize
+            lWidth = pDef.pSize
             pLineSymbol.Width = lWidth
             ' In this overload the line type is a string, which StyleParsingModule turns into a
             ' DashStyle before the same mapping is applied.
-            lStyle = StyleParsingModule.getDashStyle(window.lineType)
+            lStyle = StyleParsingModule.getDashStyle(pDef.lineType)
 
             'determine line type
 
@@ -636,14 +632,14 @@ Public Class frmETS_ProfileOnLayout
                 Case System.Drawing.Drawing2D.DashStyle.DashDotDot
                     pLineSymbol.Style = ESRI.ArcGIS.Display.esriSimpleLineStyle.esriSLSDashDotDot
             End Select
-            createWindowLine = pLineSymbol
+            createDefinitionLine = pLineSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
              & GeoHelpers.ET_GetVerString()
             Dim ModuleName As String = Me.Name & ":" & "createWindowLine"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createWindowLine = Nothing
+            createDefinitionLine = Nothing
         End Try
 
     End Function
@@ -652,51 +648,51 @@ Public Class frmETS_ProfileOnLayout
     ''' This builds a marker symbol. The fill color comes from pD.Fill, the 1-point outline from
     ''' pD.Border, and the size is in points. Unknown symbol types become circles.
     ''' </summary>
-    Private Function createLineSymbol(ByVal pD As ETprofile.Symbol) As IMarkerSymbol
+    Private Function createMarkerSymbol(ByVal pD As ETprofile.Symbol) As IMarkerSymbol
         Try
 
-            Dim fillSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
+            Dim markerSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
             Dim pRGB As IRgbColor = New RgbColor
             Dim pRGB2 As IRgbColor = New RgbColor
             pRGB.Red = pD.Fill.pColor.R
             pRGB.Green = pD.Fill.pColor.G
             pRGB.Blue = pD.Fill.pColor.B
-            fillSymbol.Color = pRGB
+            markerSymbol.Color = pRGB
             pRGB2.Red = pD.Border.color.R
             pRGB2.Green = pD.Border.color.G
             pRGB2.Blue = pD.Border.color.B
-            fillSymbol.OutlineColor = pRGB2
-            fillSymbol.Outline = True
-            fillSymbol.OutlineSize = 1
-            fillSymbol.Size = pD.Size
+            markerSymbol.OutlineColor = pRGB2
+            markerSymbol.Outline = True
+            markerSymbol.OutlineSize = 1
+            markerSymbol.Size = pD.Size
             Select Case pD.Type
                 Case ETprofile.symbolType.Circle
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
                 Case ETprofile.symbolType.Square
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
 
                 Case ETprofile.symbolType.Diamond
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
 
                 Case ETprofile.symbolType.Cross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
 
                 Case ETprofile.symbolType.XCross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
 
                 Case Else
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
             End Select
-            createLineSymbol = fillSymbol
+            createMarkerSymbol = markerSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
             & GeoHelpers.ET_GetVerString()
             Dim ModuleName As String = Me.Name & ":" & "createLineSymbol"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createLineSymbol = Nothing
+            createMarkerSymbol = Nothing
         End Try
     End Function
 
@@ -704,50 +700,50 @@ Public Class frmETS_ProfileOnLayout
     ''' Same marker for a graph definition: pColor is the fill, pColor2 the outline, and the pSymbol
     ''' text is parsed into a symbol type.
     ''' </summary>
-    Private Function createLineSymbol(ByVal pD As ETprofile.graphDefinition) As IMarkerSymbol
+    Private Function createMarkerSymbol(ByVal pD As ETprofile.graphDefinition) As IMarkerSymbol
         Try
-            Dim fillSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
+            Dim markerSymbol As ISimpleMarkerSymbol = New SimpleMarkerSymbol
             Dim pRGB As IRgbColor = New RgbColor
             Dim pRGB2 As IRgbColor = New RgbColor
             pRGB.Red = pD.pColor.R
             pRGB.Green = pD.pColor.G
             pRGB.Blue = pD.pColor.B
-            fillSymbol.Color = pRGB
+            markerSymbol.Color = pRGB
             pRGB2.Red = pD.pColor2.R
             pRGB2.Green = pD.pColor2.G
             pRGB2.Blue = pD.pColor2.B
-            fillSymbol.OutlineColor = pRGB2
-            fillSymbol.Outline = True
-            fillSymbol.OutlineSize = 1
-            fillSymbol.Size = pD.pSize
+            markerSymbol.OutlineColor = pRGB2
+            markerSymbol.Outline = True
+            markerSymbol.OutlineSize = 1
+            markerSymbol.Size = pD.pSize
             Select Case StyleParsingModule.getSymbolType(pD.pSymbol)
                 Case ETprofile.symbolType.Circle
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
                 Case ETprofile.symbolType.Square
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare
 
                 Case ETprofile.symbolType.Diamond
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSDiamond
 
                 Case ETprofile.symbolType.Cross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCross
 
                 Case ETprofile.symbolType.XCross
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSX
 
                 Case Else
-                    fillSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
+                    markerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
 
             End Select
-            createLineSymbol = fillSymbol
+            createMarkerSymbol = markerSymbol
         Catch ex As Exception
             Dim Message As String = "An error occurred. The error is: " & ex.Message _
             & GeoHelpers.ET_GetVerString()
             Dim ModuleName As String = Me.Name & ":" & "createLineSymbol"
             Dim bDebug As Boolean = False
             LogWriter.ET_WriteLogEntry(Message, ModuleName, bDebug)
-            createLineSymbol = Nothing
+            createMarkerSymbol = Nothing
         End Try
     End Function
 
@@ -881,7 +877,7 @@ Public Class frmETS_ProfileOnLayout
             ' StartDrawing and FinishDrawing bracket the measurement, because GetTextSize works on
             ' the device context of the display.
             pScreenDisplay.StartDrawing(pScreenDisplay.hDC, pScreenDisplay.ActiveCache)
-            pTextSymbol.GetTextSize(pScreenDisplay.hDC, CType(pScreenDisplay.DisplayTransformation, ESRI.ArcGIS.Geometry.ITransformation), sText, dWidth, dHeight)
+            pTextSymbol.GetTextSize(pScreenDisplay.hDC, pScreenDisplay.DisplayTransformation, sText, dWidth, dHeight)
             pScreenDisplay.FinishDrawing()
             ' GetTextSize returns the size in points. Converting it with pUnitOfMeasure gives page
             ' units, independent of the output scale.
@@ -918,8 +914,8 @@ Public Class frmETS_ProfileOnLayout
         Dim chartLeft As Single
         Dim chartRight As Single
         Dim pStart As Single
-        Dim pEnd As Double
-        Dim pLabelSize As Double
+        Dim gridValue As Double
+        Dim labelInterval As Double
         Dim labelStep As Single
         Dim subDiv As Integer
         Dim numScales As Single
@@ -938,8 +934,8 @@ Public Class frmETS_ProfileOnLayout
         Dim pPolyline1 As IPolyline
         Dim pPoint As ESRI.ArcGIS.Geometry.IPoint
 
-        Dim Zero As Double
-        Dim inTolerance As ESRI.ArcGIS.Geometry.IEnvelope
+        Dim powerOfTen As Double
+        Dim pLabelEnv As ESRI.ArcGIS.Geometry.IEnvelope
         Try
             'create reference line symbols for the grids
             pPoint = New ESRI.ArcGIS.Geometry.Point
@@ -951,13 +947,13 @@ Public Class frmETS_ProfileOnLayout
             'Define the location for default X axis labels.
             numScales = mainForm.cControl.xAxis.numLabels
             'interval between two labels.
-            pLabelSize = (chartRight - chartLeft) / numScales
+            labelInterval = (chartRight - chartLeft) / numScales
 
             'identify the first digit and round-up to the nearest whole number.
-            preScale = System.Math.Log10(pLabelSize)
+            preScale = System.Math.Log10(labelInterval)
             sPower = Math.Floor(preScale)
-            Zero = 10 ^ sPower
-            majorScale = pLabelSize / Zero
+            powerOfTen = 10 ^ sPower
+            majorScale = labelInterval / powerOfTen
 
             ' A mantissa of exactly 1, 2 or 5 stays as it is. Any value above one of these moves
             ' up to the next step, never down.
@@ -969,7 +965,7 @@ Public Class frmETS_ProfileOnLayout
                 majorScale = 2
             End If
 
-            labelStep = CSng(majorScale * Zero)
+            labelStep = CSng(majorScale * powerOfTen)
             minorScale = mainForm.cControl.xAxis.minorScale
             ' The grid starts one step below the rounded start, so the first line is at or left of
             ' chartLeft and always on a multiple of labelStep. CInt rounds to the nearest value,
@@ -977,7 +973,7 @@ Public Class frmETS_ProfileOnLayout
             ' at −1000.
             subDiv = CInt(chartLeft / labelStep) - 1
             pStart = labelStep * subDiv
-            pEnd = labelStep * subDiv
+            gridValue = labelStep * subDiv
 
             'display grids
             pMajorGrid = createChartLine(mainForm.cControl.xAxis.majorGrid)
@@ -997,16 +993,16 @@ Public Class frmETS_ProfileOnLayout
             ' Lines outside the chart still advance the counter, which keeps the major/minor
             ' pattern aligned. Because the loop condition is strict, a line exactly at chartRight
             ' is never reached.
-            Do While pEnd < chartRight
+            Do While gridValue < chartRight
                 'draw only the lines that fall within the chart
-                If pEnd >= chartLeft And pEnd <= chartRight Then
+                If gridValue >= chartLeft And gridValue <= chartRight Then
                     'create gridlines
                     pPolyline = New ESRI.ArcGIS.Geometry.Polyline
                     pPolyline1 = New ESRI.ArcGIS.Geometry.Polyline
                     Dim pX As Double
                     ' Page x uses the same station / tCoef mapping as the profiles, so the grid
                     ' lines up with them.
-                    pX = pEnd / tCoef
+                    pX = gridValue / tCoef
 
                     pPoint = New ESRI.ArcGIS.Geometry.Point
                     pPoint.PutCoords(pX, 0)
@@ -1017,14 +1013,14 @@ Public Class frmETS_ProfileOnLayout
                     pPolyline.ToPoint = pPoint
 
                     Dim mTickLength As Double
-                    Dim mISTickLength As Double
+                    Dim mMinorTickLength As Double
                     mTickLength = mainForm.cControl.xAxis.majorTickLength
-                    mISTickLength = mainForm.cControl.xAxis.minorTickLength
+                    mMinorTickLength = mainForm.cControl.xAxis.minorTickLength
                     ' Tick lengths are given in points and converted to page units, so printed
                     ' ticks keep their length at any output scale. The ticks run downward from the
                     ' bottom edge.
                     mTickLength = uCon.ConvertUnits(mainForm.cControl.xAxis.majorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
-                    mISTickLength = uCon.ConvertUnits(mainForm.cControl.xAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
+                    mMinorTickLength = uCon.ConvertUnits(mainForm.cControl.xAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
 
                     'create long ticks
                     Select Case lCounter
@@ -1033,32 +1029,32 @@ Public Class frmETS_ProfileOnLayout
                             pPoint.PutCoords(pX, -mTickLength)
                             pPolyline1.ToPoint = pPoint
                             If mainForm.cControl.xAxis.majorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
                             End If 'end of "if major greed lines visible then"
 
                             If mainForm.cControl.xAxis.majorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
                             End If 'end of "if major tick marks are visible then"
 
                             ' The label shows the station value, not the page coordinate.
                             ' Centered, top alignment hangs the text below the end of the tick.
-                            Dim txtString As String = pEnd.ToString(ET_Constants.sDblFormat)
-                            inTolerance = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
-                            GraphicsHelper.ETS_DrawText1(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
+                            Dim txtString As String = gridValue.ToString(ET_Constants.sDblFormat)
+                            pLabelEnv = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
+                            GraphicsHelper.ETS_DrawTextInGroup(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
 
                         Case Else
                             pPoint = New ESRI.ArcGIS.Geometry.Point
-                            pPoint.PutCoords(pX, -mISTickLength)
+                            pPoint.PutCoords(pX, -mMinorTickLength)
                             pPolyline1.ToPoint = pPoint
 
                             'if the gridline visible is on, then create grid line
                             If mainForm.cControl.xAxis.minorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
                             End If 'end of "if minor gridlines are visible, then"
 
                             'if the ticks visible is on, then create tick marks
                             If mainForm.cControl.xAxis.minorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
                             End If 'end of "if minor tick marks are visible, then"
                     End Select
                 End If 'end of "if the gridlines fit within the chart, then"
@@ -1069,7 +1065,7 @@ Public Class frmETS_ProfileOnLayout
                 ' never equals lCounter, so after the first line every line is treated as minor.
                 If lCounter = minorScale Then lCounter = 0
 
-                pEnd = pEnd + (labelStep / minorScale) ' go to place a line at another location
+                gridValue = gridValue + (labelStep / minorScale) ' go to place a line at another location
             Loop
 
         Catch ex As Exception
@@ -1090,7 +1086,7 @@ Public Class frmETS_ProfileOnLayout
         Dim lCounter As Integer
         Dim majorScale As Double
         Dim preScale As Double
-        Dim Zero As Double
+        Dim powerOfTen As Double
         Dim minorScale As Single
         Dim subDiv As Integer
 
@@ -1103,8 +1099,8 @@ Public Class frmETS_ProfileOnLayout
         Dim pPoint As ESRI.ArcGIS.Geometry.IPoint
 
         Dim pStart As Single
-        Dim pEnd As Double
-        Dim pLabelSize As Double
+        Dim gridValue As Double
+        Dim labelInterval As Double
         Dim labelStep As Single
 
         Dim pTextSymbol As ITextSymbol
@@ -1121,12 +1117,12 @@ Public Class frmETS_ProfileOnLayout
             'Define the location for default Y axis labels.
             numScales = mainForm.cControl.yAxis.numLabels
             'interval between two labels.
-            pLabelSize = (chartTop - chartBottom) / numScales
+            labelInterval = (chartTop - chartBottom) / numScales
             'identify the first digit and round-up to the nearest whole number.
-            preScale = System.Math.Log10(pLabelSize)
+            preScale = System.Math.Log10(labelInterval)
             sPower = Math.Floor(preScale)
-            Zero = 10 ^ sPower
-            majorScale = pLabelSize / Zero
+            powerOfTen = 10 ^ sPower
+            majorScale = labelInterval / powerOfTen
 
             ' This uses the same rounding as the x axis: a normalized interval above 5 becomes 10,
             ' above 2 becomes 5, and above 1 becomes 2.
@@ -1140,13 +1136,13 @@ Public Class frmETS_ProfileOnLayout
 
             End Select
 
-            labelStep = CSng(majorScale * Zero)
+            labelStep = CSng(majorScale * powerOfTen)
             minorScale = mainForm.cControl.yAxis.minorScale
             ' The grid starts at or below chartBottom on a multiple of labelStep, so major lines
             ' fall on round elevations.
             subDiv = CInt(chartBottom / labelStep) - 1
             pStart = labelStep * subDiv
-            pEnd = labelStep * subDiv
+            gridValue = labelStep * subDiv
 
             'display grids
             pMajorGrid = createChartLine(mainForm.cControl.yAxis.majorGrid)
@@ -1158,9 +1154,9 @@ Public Class frmETS_ProfileOnLayout
             pTextSymbol.HorizontalAlignment = esriTextHorizontalAlignment.esriTHARight
             pTextSymbol.VerticalAlignment = esriTextVerticalAlignment.esriTVACenter
             lCounter = 0
-            Do While pEnd < chartTop
+            Do While gridValue < chartTop
                 'draw only the lines that fall within the chart
-                If pEnd >= chartBottom And pEnd <= chartTop Then
+                If gridValue >= chartBottom And gridValue <= chartTop Then
                     'create gridlines
                     pPolyline = New ESRI.ArcGIS.Geometry.Polyline
                     pPolyline1 = New ESRI.ArcGIS.Geometry.Polyline
@@ -1168,7 +1164,7 @@ Public Class frmETS_ProfileOnLayout
                     ' (200 × 2) / 254 ≈ 1.57 page units above the bottom edge.
                     Dim pY As Double
                     ' Here we intoduce the offset of the zero on the Y axis
-                    pY = (pEnd - dYOffset) * dZ / tCoef
+                    pY = (gridValue - dYOffset) * dZ / tCoef
 
                     pPoint = New ESRI.ArcGIS.Geometry.Point
                     pPoint.PutCoords(0, pY)
@@ -1182,12 +1178,12 @@ Public Class frmETS_ProfileOnLayout
                     pPolyline.ToPoint = pPoint
                     'create ticks
                     Dim mTickLength As Double
-                    Dim mISTickLength As Double
+                    Dim mMinorTickLength As Double
                     mTickLength = mainForm.cControl.yAxis.majorTickLength
-                    mISTickLength = mainForm.cControl.yAxis.minorTickLength
+                    mMinorTickLength = mainForm.cControl.yAxis.minorTickLength
 
                     mTickLength = uCon.ConvertUnits(mainForm.cControl.yAxis.majorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
-                    mISTickLength = uCon.ConvertUnits(mainForm.cControl.yAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
+                    mMinorTickLength = uCon.ConvertUnits(mainForm.cControl.yAxis.minorTickLength, esriUnits.esriPoints, pUnitOfMeasure)
                     'create long ticks
                     Select Case lCounter
                         Case 0
@@ -1198,38 +1194,38 @@ Public Class frmETS_ProfileOnLayout
                             pPolyline1.ToPoint = pPoint
                             'if the gridline visible is on, then create grid line
                             If mainForm.cControl.yAxis.majorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMajorGrid, pgElement)
                             End If 'end of "if major gridlines are visible, then"
 
                             'if the ticks visible is on, then create tick marks
                             If mainForm.cControl.yAxis.majorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMajorTick, pgElement)
                             End If 'end of "if major tick marks are visible then"
 
                             ' The label shows the elevation value itself, not the page y.
-                            Dim txtString As String = pEnd.ToString(ET_Constants.sDblFormat)
-                            Dim inTolerance As ESRI.ArcGIS.Geometry.IEnvelope = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
-                            GraphicsHelper.ETS_DrawText1(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
+                            Dim txtString As String = gridValue.ToString(ET_Constants.sDblFormat)
+                            Dim pLabelEnv As ESRI.ArcGIS.Geometry.IEnvelope = ETS_GetTextSize(pPoint, txtString, pTextSymbol)
+                            GraphicsHelper.ETS_DrawTextInGroup(pPoint, txtString, False, ET_Constants.strDefaultGraphicElementName, pTextSymbol, pgElement)
                         Case Else
                             pPoint = New ESRI.ArcGIS.Geometry.Point
-                            pPoint.PutCoords(-mISTickLength, pY)
+                            pPoint.PutCoords(-mMinorTickLength, pY)
                             pPolyline1.ToPoint = pPoint
 
                             'if the gridline visible is on, then create grid line
                             If mainForm.cControl.yAxis.minorGrid.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMinorGrid, pgElement)
                             End If 'end of "if minor gridlines are visible, then"
 
                             'if the ticks visible is on, then create tick marks
                             If mainForm.cControl.yAxis.minorTick.visible Then
-                                GraphicsHelper.ETS_DrawPolyline1(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
+                                GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline1, False, ET_Constants.strDefaultGraphicElementName, pMinorTick, pgElement)
                             End If 'end of "if minor tick marks are visible, then"
                     End Select
                 End If 'end of "if the gridlines fit within the chart, then"
                 lCounter = lCounter + 1
 
                 If lCounter = minorScale Then lCounter = 0
-                pEnd = pEnd + (labelStep / minorScale) ' go to place a line at another location
+                gridValue = gridValue + (labelStep / minorScale) ' go to place a line at another location
 
             Loop
 
@@ -1290,7 +1286,7 @@ Public Class frmETS_ProfileOnLayout
                 x = pPt.Station / tCoef
                 ' A height of −1,000,000,000 marks a station without height. Such a point is
                 ' placed on the baseline at y = 0.
-                If pPt.Height = -1000000000.0# Then
+                If pPt.Height = ProfileGeometry.NO_DATA Then
                     y = 0
                     ' Example with stations before the division by tCoef: heights 120, none, none,
                     ' 130 at stations 0, 10, 20, 30 give the vertices (0,h120), (0,0), (10,0),
@@ -1345,7 +1341,7 @@ Public Class frmETS_ProfileOnLayout
                     End If
 
                     If (pPt.Type And pD.symbol.labelVisible) = pPt.Type Then
-                        If pPt.Height = -1000000000.0# Then
+                        If pPt.Height = ProfileGeometry.NO_DATA Then
                             'a point without Z value gets no height label
                             sLabel = "No Data"
                         ElseIf (pPt.Type And 2) = 2 Then
@@ -1358,11 +1354,11 @@ Public Class frmETS_ProfileOnLayout
                             sLabel = pPt.Height.ToString(labelFormat)
                         End If
 
-                        Dim pWin As LabelInfo
-                        pWin = New LabelInfo
-                        pWin.labeltext = sLabel
-                        pWin.labelPoint = pPoint
-                        pPointMarks.Add(pWin)
+                        Dim pLabelInfo As LabelInfo
+                        pLabelInfo = New LabelInfo
+                        pLabelInfo.labeltext = sLabel
+                        pLabelInfo.labelPoint = pPoint
+                        pPointMarks.Add(pLabelInfo)
                     End If
                 End If
                 prevX = x
@@ -1385,22 +1381,22 @@ Public Class frmETS_ProfileOnLayout
             pLine = createChartLine(pD.line)
             psFill = createChartFill(pD.fill)
             pVertical = createChartLine(pD.symbol.Vertical)
-            pMarker = createLineSymbol(pD.symbol)
+            pMarker = createMarkerSymbol(pD.symbol)
             pText = createSymbolFont(pD.symbol)
             pLCBack = createLabelBackground(pD.symbol)
             ' The calls go fill, line, verticals, labels with their boxes, then markers. Keep this
             ' order where later parts must lie over earlier ones.
             If Not psFill Is Nothing Then
-                GraphicsHelper.ETS_DrawPolygon1(pPolygon, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
+                GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
             End If
-            GraphicsHelper.ETS_DrawPolyline1(pPLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
+            GraphicsHelper.ETS_DrawPolylineInGroup(pPLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
 
             ' symbol.visible controls only the verticals, labels and markers collected above. The
             ' line and the fill are drawn regardless.
             If pD.symbol.visible = True Then
                 If pLineList.Count > 0 Then
                     For Each pPolyline As IPolyline In pLineList
-                        GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pVertical, pgElement)
+                        GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pVertical, pgElement)
                     Next
                 End If
 
@@ -1420,29 +1416,29 @@ Public Class frmETS_ProfileOnLayout
                     ' label. Example: an 8-point marker on an inch page gives sSize ≈ 0.111, so
                     ' position 3 starts the text 0.056 to the right of and 0.056 above the point.
                     sSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                    For Each pWin As LabelInfo In pPointMarks
+                    For Each pLabelInfo As LabelInfo In pPointMarks
                         ' The spaces pad the label so its background box has a margin. The size is
                         ' measured on the padded text.
-                        sLabel = " " & pWin.labeltext & " "
-                        pEnv = ETS_GetTextSize(pWin.labelPoint, sLabel, pText)
+                        sLabel = " " & pLabelInfo.labeltext & " "
+                        pEnv = ETS_GetTextSize(pLabelInfo.labelPoint, sLabel, pText)
 
                         ' pX and pY are the lower-left corner of the text, matching the left and
                         ' bottom alignment of pText.
                         If sPos = 1 Or sPos = 4 Or sPos = 7 Then
                             'labels positioned left (to the left from the reference point)
-                            pX = pWin.labelPoint.X - sSize / 2 - pEnv.Width
+                            pX = pLabelInfo.labelPoint.X - sSize / 2 - pEnv.Width
                         ElseIf sPos = 2 Or sPos = 5 Or sPos = 8 Then
-                            pX = pWin.labelPoint.X - pEnv.Width / 2
+                            pX = pLabelInfo.labelPoint.X - pEnv.Width / 2
                         ElseIf sPos = 3 Or sPos = 6 Or sPos = 9 Then
-                            pX = pWin.labelPoint.X + sSize / 2
+                            pX = pLabelInfo.labelPoint.X + sSize / 2
                         End If
                         'the label is shifted vertically according to setting
                         If sPos = 1 Or sPos = 2 Or sPos = 3 Then
-                            pY = pWin.labelPoint.Y + sSize / 2
+                            pY = pLabelInfo.labelPoint.Y + sSize / 2
                         ElseIf sPos = 4 Or sPos = 5 Or sPos = 6 Then
-                            pY = pWin.labelPoint.Y - pEnv.Height / 2
+                            pY = pLabelInfo.labelPoint.Y - pEnv.Height / 2
                         ElseIf sPos = 7 Or sPos = 8 Or sPos = 9 Then
-                            pY = pWin.labelPoint.Y - sSize / 2 - pEnv.Height
+                            pY = pLabelInfo.labelPoint.Y - sSize / 2 - pEnv.Height
                         End If
                         Dim pLabelPoint As IPoint
                         pLabelPoint = New ESRI.ArcGIS.Geometry.Point
@@ -1459,64 +1455,64 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If
-                        GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                     Next
                 End If
 
                 If pPointList.Count > 0 Then
                     For Each pPnt As IPoint In pPointList
-                        GraphicsHelper.ETS_DrawPoint1(pPnt, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                        GraphicsHelper.ETS_DrawPointInGroup(pPnt, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                     Next
                 End If
             End If
 
             'labels of the points registered for this profile
             If mainForm.cControl.ColLabelPoints.Contains(ckey) Then
-                Dim pPintList As List(Of ETprofile.profPoint)
-                pPintList = mainForm.cControl.ColLabelPoints(pPI.Name)
+                Dim pLabelPointList As List(Of ETprofile.profPoint)
+                pLabelPointList = mainForm.cControl.ColLabelPoints(pPI.Name)
                 ' These labels are drawn even when symbol.visible is off, and without padding
                 ' spaces. Each one gets its own marker after its text.
-                If pPintList.Count > 0 Then
+                If pLabelPointList.Count > 0 Then
                     Dim labelBack As Boolean
-                    Dim labelWidth As Double
+                    Dim symbolSize As Double
                     Dim labelPos As Integer
                     Dim cX, cY As Double
                     labelPos = pD.symbol.labelPosition
                     labelBack = pD.symbol.labelBackDisplay
-                    labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                    For Each pPintInfo As ETprofile.profPoint In pPintList
-                        cX = pPintInfo.Station / tCoef
+                    symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                    For Each pLabelPointInfo As ETprofile.profPoint In pLabelPointList
+                        cX = pLabelPointInfo.Station / tCoef
 
-                        If pPintInfo.Height = -1000000000.0# Then
+                        If pLabelPointInfo.Height = ProfileGeometry.NO_DATA Then
                             cY = 0
                         Else
-                            cY = (pPintInfo.Height - dYOffset) * dZ / tCoef
+                            cY = (pLabelPointInfo.Height - dYOffset) * dZ / tCoef
                         End If
                         pPoint = New ESRI.ArcGIS.Geometry.Point
                         pPoint.PutCoords(cX, cY)
 
-                        sLabel = pPintInfo.Height.ToString(labelFormat)
+                        sLabel = pLabelPointInfo.Height.ToString(labelFormat)
                         Dim pEnv As IEnvelope
                         pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
 
                         If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
                             'labels positioned left (to the left from the reference point)
-                            cLabelX = pPoint.X - labelWidth / 2 - pEnv.Width
+                            cLabelX = pPoint.X - symbolSize / 2 - pEnv.Width
                         ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                             cLabelX = pPoint.X - pEnv.Width / 2
                         ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                            cLabelX = pPoint.X + labelWidth / 2
+                            cLabelX = pPoint.X + symbolSize / 2
                         End If
 
                         'the label is shifted vertically according to setting
                         If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
-                            cLabelY = pPoint.Y + labelWidth / 2
+                            cLabelY = pPoint.Y + symbolSize / 2
                         ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                             cLabelY = pPoint.Y - pEnv.Height / 2
                         ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                            cLabelY = pPoint.Y - labelWidth / 2 - pEnv.Height
+                            cLabelY = pPoint.Y - symbolSize / 2 - pEnv.Height
                         End If
 
                         Dim pLabelPoint As IPoint
@@ -1532,10 +1528,10 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If 'end of "if label background is displayed, the display it"
-                        GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
-                        GraphicsHelper.ETS_DrawPoint1(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                        GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        GraphicsHelper.ETS_DrawPointInGroup(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                     Next
                 End If
             End If
@@ -1571,24 +1567,24 @@ Public Class frmETS_ProfileOnLayout
         Try
             If pProf.Type = "Puntos" Then
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
-                pMarker = createLineSymbol(pD.symbol)
+                pMarker = createMarkerSymbol(pD.symbol)
                 pLine = createChartLine(pD.line)
                 pText = createSymbolFont(pD.symbol)
                 pLCBack = createLabelBackground(pD.symbol)
 
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                For Each sPoint As ETprofile.sInter In pProf.pointList
-                    pGrPath = sPoint.grPath
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                For Each pIntersection As ETprofile.sInter In pProf.pointList
+                    pGrPath = pIntersection.grPath
                     pPoints = pGrPath.PathPoints
                     ' Only the first point of the path locates a point intersection.
                     cX = pPoints(0).X / tCoef
                     ' −1e9 is exactly representable as a Single, so comparing PointF.Y with the
                     ' Double marker value is exact.
-                    If pPoints(0).Y = -1000000000.0# Then
+                    If pPoints(0).Y = ProfileGeometry.NO_DATA Then
                         cY = 0
                     Else
                         cY = (pPoints(0).Y - dYOffset) * dZ / tCoef
@@ -1601,7 +1597,7 @@ Public Class frmETS_ProfileOnLayout
                     If pD.layerSymbol Then
                         Dim pRGB As IRgbColor = New RgbColor
                         Dim color1 As System.Drawing.Color
-                        color1 = System.Drawing.Color.FromArgb(sPoint.Color)
+                        color1 = System.Drawing.Color.FromArgb(pIntersection.Color)
                         pRGB.Red = color1.R
                         pRGB.Green = color1.G
                         pRGB.Blue = color1.B
@@ -1611,27 +1607,27 @@ Public Class frmETS_ProfileOnLayout
                     ' Here labelVisible is used only as on/off, not as a bit mask as in
                     ' ETS_DrawContour.
                     If pD.symbol.labelVisible > 0 Then
-                        sLabel = " " & sPoint.Description & " "
+                        sLabel = " " & pIntersection.Description & " "
 
                         Dim pEnv As IEnvelope
                         pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
 
                         If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
                             'labels positioned left (to the left from the reference point)
-                            pX = pPoint.X - labelWidth / 2 - pEnv.Width
+                            pX = pPoint.X - symbolSize / 2 - pEnv.Width
                         ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                             pX = pPoint.X - pEnv.Width / 2
                         ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                            pX = pPoint.X + labelWidth / 2
+                            pX = pPoint.X + symbolSize / 2
                         End If
 
                         'the label is shifted vertically according to setting
                         If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
-                            pY = pPoint.Y + labelWidth / 2
+                            pY = pPoint.Y + symbolSize / 2
                         ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                             pY = pPoint.Y - pEnv.Height / 2
                         ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                            pY = pPoint.Y - labelWidth / 2 - pEnv.Height
+                            pY = pPoint.Y - symbolSize / 2 - pEnv.Height
                         End If
 
                         Dim pLabelPoint As IPoint
@@ -1647,19 +1643,19 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            Call GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If
-                        Call GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        Call GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
 
                     End If
-                    Call GraphicsHelper.ETS_DrawPoint1(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                    Call GraphicsHelper.ETS_DrawPointInGroup(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                 Next
 
             ElseIf pProf.Type = "Línea" Then
                 Dim hPosition As Integer
                 Dim vPosition As Integer
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim noHData As Boolean
                 Dim j As Integer
@@ -1676,10 +1672,10 @@ Public Class frmETS_ProfileOnLayout
                 hPosition = labelPos \ 10
                 vPosition = labelPos Mod 10
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
-                For Each sPoint As ETprofile.sInter In pProf.pointList
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                For Each pIntersection As ETprofile.sInter In pProf.pointList
                     pPPline = New ESRI.ArcGIS.Geometry.Polyline
-                    pGrPath = sPoint.grPath
+                    pGrPath = pIntersection.grPath
                     pPoints = pGrPath.PathPoints
 
                     noHData = False
@@ -1687,7 +1683,7 @@ Public Class frmETS_ProfileOnLayout
                     For j = 0 To pPoints.Length - 1
                         pPoint1 = pPoints(j)
                         cX = pPoint1.X / tCoef
-                        If pPoint1.Y = -1000000000.0# Then
+                        If pPoint1.Y = ProfileGeometry.NO_DATA Then
                             ' Gaps are handled as in ETS_DrawContour: the line drops to the
                             ' baseline at the last valid station and rises at the next valid one.
                             ' prevX is never read at j = 0, so its value from an earlier feature
@@ -1718,7 +1714,7 @@ Public Class frmETS_ProfileOnLayout
                     If pD.layerSymbol Then
                         Dim pRGB As IRgbColor = New RgbColor
                         Dim color1 As System.Drawing.Color
-                        color1 = System.Drawing.Color.FromArgb(sPoint.Color)
+                        color1 = System.Drawing.Color.FromArgb(pIntersection.Color)
                         pRGB.Red = color1.R
                         pRGB.Green = color1.G
                         pRGB.Blue = color1.B
@@ -1727,7 +1723,7 @@ Public Class frmETS_ProfileOnLayout
                         pLine.Color = pRGB
                     End If
 
-                    Call GraphicsHelper.ETS_DrawPolyline1(pPPline, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
+                    Call GraphicsHelper.ETS_DrawPolylineInGroup(pPPline, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
                     If pD.symbol.labelVisible > 0 Then
                         'the label is attached to the start, middle or end of the line
                         pPoint = New ESRI.ArcGIS.Geometry.Point
@@ -1742,7 +1738,7 @@ Public Class frmETS_ProfileOnLayout
                             pPoint = pPPline.Point(pPPline.PointCount - 1)
                         End If
 
-                        sLabel = " " & sPoint.Description & " "
+                        sLabel = " " & pIntersection.Description & " "
 
                         Dim pEnv As IEnvelope
                         pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
@@ -1778,10 +1774,10 @@ Public Class frmETS_ProfileOnLayout
                             Dim pPolygon1 As ISegmentCollection
                             pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                             pPolygon1.SetRectangle(pEnv1)
-                            Call GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                         End If 'end of "if label background is displayed, the display it"
 
-                        Call GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                        Call GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
 
                     End If
 
@@ -1818,25 +1814,25 @@ Public Class frmETS_ProfileOnLayout
                 Dim pLCBack As IFillSymbol
                 Dim pPoint As IPoint
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim cX, cY As Double
                 Dim sLabel As String
                 Dim sCategory As String
-                pMarker = createLineSymbol(pD.symbol)
+                pMarker = createMarkerSymbol(pD.symbol)
                 pText = createSymbolFont(pD.symbol)
                 pLCBack = createLabelBackground(pD.symbol)
 
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 For Each pPnt As ETprofile.sPoint In pProf.pointList
                     ' Each feature starts from the layer's symbol and size; a matching definition replaces them.
-                    pMarker = createLineSymbol(pD.symbol)
+                    pMarker = createMarkerSymbol(pD.symbol)
                     pointSize = pD.symbol.Size
                     cX = pPnt.Station / tCoef
 
-                    If pPnt.pHeight = -1000000000.0# Then
+                    If pPnt.pHeight = ProfileGeometry.NO_DATA Then
                         cY = 0
                     Else
                         cY = (pPnt.pHeight - dYOffset) * dZ / tCoef
@@ -1860,7 +1856,7 @@ Public Class frmETS_ProfileOnLayout
                                     Else
                                         sLabel = " " & pDef.pLabel & " "
                                     End If
-                                    pMarker = createLineSymbol(pDef)
+                                    pMarker = createMarkerSymbol(pDef)
                                     pointSize = pDef.pSize
                                     Exit For
                                 End If
@@ -1875,20 +1871,20 @@ Public Class frmETS_ProfileOnLayout
 
                             If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
                                 'labels positioned left (to the left from the reference point)
-                                pX = pPoint.X - labelWidth / 2 - pEnv.Width
+                                pX = pPoint.X - symbolSize / 2 - pEnv.Width
                             ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                                 pX = pPoint.X - pEnv.Width / 2
                             ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                                pX = pPoint.X + labelWidth / 2
+                                pX = pPoint.X + symbolSize / 2
                             End If
 
                             'the label is shifted vertically according to setting
                             If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
-                                pY = pPoint.Y + labelWidth / 2
+                                pY = pPoint.Y + symbolSize / 2
                             ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                                 pY = pPoint.Y - pEnv.Height / 2
                             ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                                pY = pPoint.Y - labelWidth / 2 - pEnv.Height
+                                pY = pPoint.Y - symbolSize / 2 - pEnv.Height
                             End If
 
                             Dim pLabelPoint As IPoint
@@ -1904,11 +1900,11 @@ Public Class frmETS_ProfileOnLayout
                                 Dim pPolygon1 As ISegmentCollection
                                 pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                                 pPolygon1.SetRectangle(pEnv1)
-                                Call GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                                Call GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                             End If 'end of "if label background is displayed, the display it"
-                            Call GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                            Call GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                         End If
-                        Call GraphicsHelper.ETS_DrawPoint1(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
+                        Call GraphicsHelper.ETS_DrawPointInGroup(pPoint, False, ET_Constants.strDefaultGraphicElementName, pMarker, pgElement)
                     End If
                 Next
 
@@ -1919,7 +1915,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim pLCBack As IFillSymbol
                 Dim pPoint As IPoint
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim i As Integer
                 pLine = createChartLine(pD.line)
@@ -1927,24 +1923,24 @@ Public Class frmETS_ProfileOnLayout
                 pLCBack = createLabelBackground(pD.symbol)
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 ' Features are handled from last to first.
                 For i = pProf.pointList.Count - 1 To 0 Step -1
                     Dim pPnt As ETprofile.sPoint = pProf.pointList(i)
                     pLine = createChartLine(pD.line)
-                    labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                    symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                     lineSize = pD.line.width
                     ' Features of the category given by resource 59356 are skipped.
                     If pPnt.pCategory <> ResourceStrings.GetString(59356) Then
                         Dim cX As Double = pPnt.Station / tCoef
                         Dim cTop As Double
                         Dim cBottom As Double
-                        If pPnt.pHeight = -1000000000.0# Then
+                        If pPnt.pHeight = ProfileGeometry.NO_DATA Then
                             cTop = 0
                         Else
                             cTop = (pPnt.pHeight - dYOffset) * dZ / tCoef
                         End If
-                        If pPnt.bHeight = -1000000000.0# Then
+                        If pPnt.bHeight = ProfileGeometry.NO_DATA Then
                             cBottom = 0
                         Else
                             cBottom = (pPnt.bHeight - dYOffset) * dZ / tCoef
@@ -1974,10 +1970,10 @@ Public Class frmETS_ProfileOnLayout
                                         Else
                                             sLabel = " " & pDef.pLabel & " "
                                         End If
-                                        pLine = createWindowLine(pDef)
-                                        ' labelWidth takes the size of the definition for this
+                                        pLine = createDefinitionLine(pDef)
+                                        ' symbolSize takes the size of the definition for this
                                         ' feature.
-                                        labelWidth = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
+                                        symbolSize = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
                                         lineSize = pDef.pSize
                                         Exit For
                                     End If
@@ -1986,27 +1982,27 @@ Public Class frmETS_ProfileOnLayout
                         End If
 
                         If lineSize > 0 Then
-                            GraphicsHelper.ETS_DrawPolyline1(pVLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
+                            GraphicsHelper.ETS_DrawPolylineInGroup(pVLine, False, ET_Constants.strDefaultGraphicElementName, pLine, pgElement)
                             If pD.symbol.labelVisible > 0 Then
                                 Dim pEnv As IEnvelope
                                 pEnv = ETS_GetTextSize(pPoint, sLabel, pText)
                                 If labelPos = 1 Or labelPos = 4 Or labelPos = 7 Then
-                                    pX = pPoint.X - labelWidth / 2 - pEnv.Width
+                                    pX = pPoint.X - symbolSize / 2 - pEnv.Width
                                 ElseIf labelPos = 2 Or labelPos = 5 Or labelPos = 8 Then
                                     pX = pPoint.X - pEnv.Width / 2
                                 ElseIf labelPos = 3 Or labelPos = 6 Or labelPos = 9 Then
-                                    pX = pPoint.X + labelWidth / 2
+                                    pX = pPoint.X + symbolSize / 2
                                 End If
 
                                 If labelPos = 1 Or labelPos = 2 Or labelPos = 3 Then
                                     ' Top-row labels sit above the upper end of the line and
                                     ' bottom-row labels below its lower end. Centered labels sit
                                     ' at the middle of the line.
-                                    pY = pTop.Y + labelWidth / 2
+                                    pY = pTop.Y + symbolSize / 2
                                 ElseIf labelPos = 4 Or labelPos = 5 Or labelPos = 6 Then
                                     pY = pPoint.Y - pEnv.Height / 2
                                 ElseIf labelPos = 7 Or labelPos = 8 Or labelPos = 9 Then
-                                    pY = pBottom.Y - labelWidth / 2 - pEnv.Height
+                                    pY = pBottom.Y - symbolSize / 2 - pEnv.Height
                                 End If
 
                                 Dim pLabelPoint As IPoint
@@ -2022,9 +2018,9 @@ Public Class frmETS_ProfileOnLayout
                                     Dim pPolygon1 As ISegmentCollection
                                     pPolygon1 = New ESRI.ArcGIS.Geometry.Polygon
                                     pPolygon1.SetRectangle(pEnv1)
-                                    GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                                    GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                                 End If
-                                GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                                GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                             End If
                         End If
                     End If
@@ -2037,7 +2033,7 @@ Public Class frmETS_ProfileOnLayout
                 Dim pLCBack As IFillSymbol
                 Dim pPoint As IPoint
                 Dim labelBack As Boolean
-                Dim labelWidth As Double
+                Dim symbolSize As Double
                 Dim labelPos As Integer
                 Dim i As Integer
                 psFill = createChartFill(pD.fill)
@@ -2045,7 +2041,7 @@ Public Class frmETS_ProfileOnLayout
                 pLCBack = createLabelBackground(pD.symbol)
                 labelPos = pD.symbol.labelPosition
                 labelBack = pD.symbol.labelBackDisplay
-                labelWidth = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
+                symbolSize = uCon.ConvertUnits(pD.symbol.Size, esriUnits.esriPoints, pUnitOfMeasure)
                 For i = pProf.pointList.Count - 1 To 0 Step -1
                     Dim pPnt As ETprofile.sPoint = pProf.pointList(i)
                     psFill = createChartFill(pD.fill)
@@ -2054,12 +2050,12 @@ Public Class frmETS_ProfileOnLayout
                         Dim cX As Double = pPnt.Station / tCoef
                         Dim cTop As Double
                         Dim cBottom As Double
-                        If pPnt.pHeight = -1000000000.0# Then
+                        If pPnt.pHeight = ProfileGeometry.NO_DATA Then
                             cTop = 0
                         Else
                             cTop = (pPnt.pHeight - dYOffset) * dZ / tCoef
                         End If
-                        If pPnt.bHeight = -1000000000.0# Then
+                        If pPnt.bHeight = ProfileGeometry.NO_DATA Then
                             cBottom = 0
                         Else
                             cBottom = (pPnt.bHeight - dYOffset) * dZ / tCoef
@@ -2085,7 +2081,7 @@ Public Class frmETS_ProfileOnLayout
                                         Else
                                             sLabel = " " & pDef.pLabel & " "
                                         End If
-                                        psFill = createWindowFill(pDef)
+                                        psFill = createDefinitionFill(pDef)
                                         fillSize = pDef.pSize
                                         barWidth = uCon.ConvertUnits(pDef.pSize, esriUnits.esriPoints, pUnitOfMeasure)
                                         Exit For
@@ -2105,7 +2101,7 @@ Public Class frmETS_ProfileOnLayout
                             pBarEnv.Height = Math.Abs(cTop - cBottom)
                             Dim pBar As ISegmentCollection = New ESRI.ArcGIS.Geometry.Polygon
                             pBar.SetRectangle(pBarEnv)
-                            GraphicsHelper.ETS_DrawPolygon1(pBar, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
+                            GraphicsHelper.ETS_DrawPolygonInGroup(pBar, False, ET_Constants.strDefaultGraphicElementName, psFill, pgElement)
                             pPoint = New ESRI.ArcGIS.Geometry.Point
                             ' This point only serves as the anchor for measuring the text. The
                             ' label position is computed from cX, cTop and cBottom.
@@ -2142,9 +2138,9 @@ Public Class frmETS_ProfileOnLayout
                                 If labelBack Then
                                     Dim pPolygon1 As ISegmentCollection = New ESRI.ArcGIS.Geometry.Polygon
                                     pPolygon1.SetRectangle(pEnv1)
-                                    GraphicsHelper.ETS_DrawPolygon1(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
+                                    GraphicsHelper.ETS_DrawPolygonInGroup(pPolygon1, False, ET_Constants.strDefaultGraphicElementName, pLCBack, pgElement)
                                 End If
-                                GraphicsHelper.ETS_DrawText1(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
+                                GraphicsHelper.ETS_DrawTextInGroup(pLabelPoint, sLabel, False, ET_Constants.strDefaultGraphicElementName, pText, pgElement)
                             End If
                         End If
                     End If
@@ -2215,7 +2211,7 @@ Public Class frmETS_ProfileOnLayout
                 For Each pPoint1 As System.Drawing.PointF In pList
                     cX = pPoint1.X / tCoef
                     ' Heights equal to the no-height marker go to the baseline.
-                    If pPoint1.Y = -1000000000.0# Then
+                    If pPoint1.Y = ProfileGeometry.NO_DATA Then
                         cY = 0
                     Else
                         cY = (pPoint1.Y - dYOffset) * dZ / tCoef
@@ -2233,9 +2229,9 @@ Public Class frmETS_ProfileOnLayout
                 ' ES_LINESIGHT gets the visible color and ES_LINEOBSTRUCT the invisible color. Any
                 ' other description draws no main line.
                 If vProf.Description = ETprofile.ES_LINESIGHT Then
-                    Call GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
+                    Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
                 ElseIf vProf.Description = ETprofile.ES_LINEOBSTRUCT Then
-                    Call GraphicsHelper.ETS_DrawPolyline1(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
+                    Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
                 ElseIf vProf.Description = ETprofile.ES_DEPRESSION Then
                 End If
 
@@ -2260,9 +2256,9 @@ Public Class frmETS_ProfileOnLayout
                         pMainLine.Width = 1
                         pBackLine.Width = 1
                         If vProf.Description = ETprofile.ES_LINESIGHT Then
-                            Call GraphicsHelper.ETS_DrawPolyline1(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pMainLine, pgElement)
                         ElseIf vProf.Description = ETprofile.ES_LINEOBSTRUCT Then
-                            Call GraphicsHelper.ETS_DrawPolyline1(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
+                            Call GraphicsHelper.ETS_DrawPolylineInGroup(pPolyline2, False, ET_Constants.strDefaultGraphicElementName, pBackLine, pgElement)
                         End If
                     End If
                 End If
@@ -2282,14 +2278,14 @@ Public Class frmETS_ProfileOnLayout
         Try
             'unless the drawing was confirmed, remove it from the layout
             If Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then
-                deleteLayoutQGIS()
+                deleteLayoutGraphics()
             End If
         Catch ex As Exception
 
         End Try
     End Sub
 
-    Private Sub deleteLayoutQGIS()
+    Private Sub deleteLayoutGraphics()
         '************************************************************************************************************************************
         '*  Purpose:    Delete the graphic elements of this drawing from the layout window
         '************************************************************************************************************************************
@@ -2356,7 +2352,7 @@ Public Class frmETS_ProfileOnLayout
             dMapScale = pMapFrame.MapScale
             ' dCoef is the map units per meter times the meters per page unit. With a map in
             ' meters and a page in inches that is 1 × 0.0254. At an output scale of 10000,
-            ' getLayoutProperties then gets tCoef = 254, and a station of 1000 m lands 1000 / 254
+            ' drawLayoutChart then gets tCoef = 254, and a station of 1000 m lands 1000 / 254
             ' ≈ 3.94 inches from the left edge of the frame.
             dCoef = (dUnitsPerMeter * dPageUnitsPerData)
             getDataframeScale = dMapScale
