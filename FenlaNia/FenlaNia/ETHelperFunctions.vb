@@ -182,8 +182,8 @@ Module ETHelperFunctions
             pMxDoc = CType(pMxApp.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
             Dim pMap As ESRI.ArcGIS.Carto.IMap = pMxDoc.FocusMap
 
-            Dim pLayerFilter As ESRI.ArcGIS.Carto.IEnumLayer
-            Dim pTableFilter As ESRI.ArcGIS.Carto.IStandaloneTableCollection
+            Dim pEnumLayer As ESRI.ArcGIS.Carto.IEnumLayer
+            Dim pTableColl As ESRI.ArcGIS.Carto.IStandaloneTableCollection
             Dim pFLayer As ESRI.ArcGIS.Carto.IFeatureLayer
             Dim pDS As ESRI.ArcGIS.Geodatabase.IDataset
             Dim pWS As ESRI.ArcGIS.Geodatabase.IWorkspace
@@ -199,12 +199,12 @@ Module ETHelperFunctions
             pUid.Value = "{40A9E885-5533-11D0-98BE-00805F7CED21}" 'IFeatureLayer
 
             ' Recursive so that feature layers nested in group layers are also found.
-            pLayerFilter = pMap.Layers(pUid, True) 'recursive is true
+            pEnumLayer = pMap.Layers(pUid, True) 'recursive is true
 
 
             'get layers based on the supplied filter based on the implemented interface (IFeatureLayer) and types of layers.
-            pLayerFilter.Reset()
-            pFLayer = pLayerFilter.Next
+            pEnumLayer.Reset()
+            pFLayer = pEnumLayer.Next
 
             While Not pFLayer Is Nothing
 
@@ -221,14 +221,14 @@ Module ETHelperFunctions
                     End If
                 End If
 
-                pFLayer = pLayerFilter.Next
+                pFLayer = pEnumLayer.Next
             End While
 
             ' Standalone tables are checked too, so a class loaded as a table also blocks reuse of
             ' the name.
-            pTableFilter = pMap
-            For iCount = 0 To pTableFilter.StandaloneTableCount - 1
-                pSTable = pTableFilter.StandaloneTable(iCount)
+            pTableColl = pMap
+            For iCount = 0 To pTableColl.StandaloneTableCount - 1
+                pSTable = pTableColl.StandaloneTable(iCount)
 
                 ' Get the output layer. Make it a bit more efficient by using a TABLE object
                 pDS = CType(pSTable, ESRI.ArcGIS.Geodatabase.IDataset)
@@ -571,7 +571,7 @@ Module ETHelperFunctions
         Dim bResult As Boolean
 
         Dim pGxDlg As ESRI.ArcGIS.CatalogUI.IGxDialog = Nothing
-        Dim pGxWorkspaceFilter As ESRI.ArcGIS.Catalog.IGxObjectFilter = Nothing
+        Dim pGxTinFilter As ESRI.ArcGIS.Catalog.IGxObjectFilter = Nothing
         Dim pGxBasicFilter As ESRI.ArcGIS.Catalog.IGxObjectFilter = Nothing
         Dim pGxFilterColl As ESRI.ArcGIS.Catalog.IGxObjectFilterCollection = Nothing
 
@@ -583,7 +583,7 @@ Module ETHelperFunctions
             pMxApp = CType(m_App, ESRI.ArcGIS.Framework.IApplication)
 
             pGxDlg = New ESRI.ArcGIS.CatalogUI.GxDialogClass
-            pGxWorkspaceFilter = New ESRI.ArcGIS.Catalog.GxFilterTINDatasetsClass
+            pGxTinFilter = New ESRI.ArcGIS.Catalog.GxFilterTINDatasetsClass
             pGxBasicFilter = New ESRI.ArcGIS.Catalog.GxFilterBasicTypesClass
 
             pGxDlg = New ESRI.ArcGIS.CatalogUI.GxDialogClass
@@ -593,7 +593,7 @@ Module ETHelperFunctions
             '                               GxFilterBasicTypes, GxFilterDatasets, GxFilterFeatureClasses, GxFilterRasterDatasets,
             '                               IGxFilterRasterCatalogs
 
-            pGxFilterColl.AddFilter(pGxWorkspaceFilter, True) ' allows for the selection of the named Dataset
+            pGxFilterColl.AddFilter(pGxTinFilter, True) ' allows for the selection of the named Dataset
                                                               ' note: input filter types are either-or. Only one TRUE; all other FALSE
 
             pGxDlg.Title = strTitle
@@ -710,7 +710,7 @@ Module ETHelperFunctions
             ET_DeleteFC = False
 
             Dim pPropSet As ESRI.ArcGIS.esriSystem.IPropertySet
-            Dim pPersGeoDBWorkspaceFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
+            Dim pWorkspaceFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
             Dim pDSName As ESRI.ArcGIS.Geodatabase.IDatasetName
             Dim pEnumDSName As ESRI.ArcGIS.Geodatabase.IEnumDatasetName
             Dim pFeatureWSManage As ESRI.ArcGIS.Geodatabase.IFeatureWorkspaceManage
@@ -738,8 +738,8 @@ Module ETHelperFunctions
             End Select
 
 
-            pPersGeoDBWorkspaceFactory = pWSName.WorkspaceFactory
-            pWorkspace = pPersGeoDBWorkspaceFactory.Open(pPropSet, 0)
+            pWorkspaceFactory = pWSName.WorkspaceFactory
+            pWorkspace = pWorkspaceFactory.Open(pPropSet, 0)
 
 
             'Datasets in the workspace
@@ -973,7 +973,7 @@ Module ETHelperFunctions
     ''' Follows the same flow as PickFeatureClassOutput but for a .dbf table, and only in a folder;
     ''' geodatabases are rejected. It does not check whether the table is loaded in the map.
     ''' </summary>
-    Friend Function PickBaseFileSaveLocation(ByRef strTitle As String, ByRef WS As FCdetails, _
+    Friend Function PickBaseFileSaveLocation(ByRef strTitle As String, ByRef TosaveInfo As FCdetails, _
           Optional ByRef pForm As Windows.Forms.Form = Nothing) As Boolean
 
         Dim bResult As Boolean
@@ -987,7 +987,7 @@ Module ETHelperFunctions
         Dim pMxApp As ESRI.ArcGIS.Framework.IApplication = CType(m_App, ESRI.ArcGIS.Framework.IApplication)
 
         Dim pGxDlg As ESRI.ArcGIS.CatalogUI.IGxDialog = New ESRI.ArcGIS.CatalogUI.GxDialogClass()
-        Dim pGxWorkspaceFilter As ESRI.ArcGIS.Catalog.IGxObjectFilter = New ESRI.ArcGIS.Catalog.GxFilterdBASEFilesClass
+        Dim pGxDbfFilter As ESRI.ArcGIS.Catalog.IGxObjectFilter = New ESRI.ArcGIS.Catalog.GxFilterdBASEFilesClass
         Dim pGxObject As ESRI.ArcGIS.Catalog.IGxObject = Nothing
 
         Dim pWorkspaceFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory = Nothing
@@ -997,7 +997,7 @@ Module ETHelperFunctions
 
         Try
 
-            pGxDlg.ObjectFilter = pGxWorkspaceFilter
+            pGxDlg.ObjectFilter = pGxDbfFilter
             pGxDlg.Title = strTitle
 
 
@@ -1014,93 +1014,93 @@ Module ETHelperFunctions
 
                 pGxObject = pGxDlg.FinalLocation
 
-                WS.locationPath = pGxObject.FullName
+                TosaveInfo.locationPath = pGxObject.FullName
 
-                If Microsoft.VisualBasic.Right(WS.locationPath, 1) = "\" Then
-                    WS.locationPath = Microsoft.VisualBasic.Left(WS.locationPath, Microsoft.VisualBasic.Len(WS.locationPath) - 1)
+                If Microsoft.VisualBasic.Right(TosaveInfo.locationPath, 1) = "\" Then
+                    TosaveInfo.locationPath = Microsoft.VisualBasic.Left(TosaveInfo.locationPath, Microsoft.VisualBasic.Len(TosaveInfo.locationPath) - 1)
                 End If
 
-                WS.className = pGxDlg.Name
+                TosaveInfo.className = pGxDlg.Name
 
-                WS.locationCategory = ET_GetWorkspaceCategory(WS.locationPath)
+                TosaveInfo.locationCategory = ET_GetWorkspaceCategory(TosaveInfo.locationPath)
 
-                Select Case WS.locationCategory
+                Select Case TosaveInfo.locationCategory
                     Case Is = "Folder"
                         Dim pObj As Object = CreateObject("esriDataSourcesFile.ShapefileWorkspaceFactory")
                         pWorkspaceFactory = DirectCast(pObj, ESRI.ArcGIS.Geodatabase.IWorkspaceFactory)
 
-                        pWorkspace = pWorkspaceFactory.OpenFromFile(WS.locationPath, 0)
+                        pWorkspace = pWorkspaceFactory.OpenFromFile(TosaveInfo.locationPath, 0)
                         pFeatureWorkspace = CType(pWorkspace, ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
 
                         ' Removes every lower-case ".dbf" in the name. The suffix is added back
                         ' after ET_ValidateFCName, so className always ends in ".dbf".
-                        If InStr(1, WS.className, ".dbf") > 0 Then
-                            WS.baseName = Replace(WS.className, ".dbf", "", 1, -1, CompareMethod.Binary)
+                        If InStr(1, TosaveInfo.className, ".dbf") > 0 Then
+                            TosaveInfo.baseName = Replace(TosaveInfo.className, ".dbf", "", 1, -1, CompareMethod.Binary)
                         Else
-                            WS.baseName = WS.className
+                            TosaveInfo.baseName = TosaveInfo.className
                         End If
 
-                        If My.Computer.FileSystem.FileExists(WS.locationPath & "\" & WS.baseName & ".shp") Then
+                        If My.Computer.FileSystem.FileExists(TosaveInfo.locationPath & "\" & TosaveInfo.baseName & ".shp") Then
                             Dim pressedButton As MsgBoxResult = MsgBox("A shapefile of the same name exists in the selected folder. " & _
                                             "Please specify a different name.", MsgBoxStyle.OkOnly, "Attention")
                             Return False
                         End If
 
-                        WS.baseName = ET_ValidateFCName(WS.baseName, pFeatureWorkspace)
-                        WS.className = WS.baseName + ".dbf"
-                        WS.fullName = WS.locationPath & "\" & WS.className
+                        TosaveInfo.baseName = ET_ValidateFCName(TosaveInfo.baseName, pFeatureWorkspace)
+                        TosaveInfo.className = TosaveInfo.baseName + ".dbf"
+                        TosaveInfo.fullName = TosaveInfo.locationPath & "\" & TosaveInfo.className
                         ' Existence here is the .dbf file alone, unlike ET_DoesShapeFileExist,
                         ' which also counts .shp and .shx.
-                        WS.classExists = My.Computer.FileSystem.FileExists(WS.fullName)
-                        WS.locationWritable = ET_IsFolderWriteble(WS.fullName)
+                        TosaveInfo.classExists = My.Computer.FileSystem.FileExists(TosaveInfo.fullName)
+                        TosaveInfo.locationWritable = ET_IsFolderWriteble(TosaveInfo.fullName)
 
 
                     Case Else
 
                         Dim pressedButton As MsgBoxResult = MsgBox(visibleMessage_BadWorkspace, MsgBoxStyle.Critical, "Attention")
-                        WS.className = String.Empty
-                        WS.classValid = False
+                        TosaveInfo.className = String.Empty
+                        TosaveInfo.classValid = False
                         Return False
 
                 End Select
 
                 ' where the folder is writable 
-                If WS.locationWritable Then
+                If TosaveInfo.locationWritable Then
                     ' Proceed to check if the file name is clean
-                    If WS.classExists Then
+                    If TosaveInfo.classExists Then
 
-                        If WS.locationWritable = False Then
+                        If TosaveInfo.locationWritable = False Then
 
                             MsgBox(visibleText_FileGDB_ReadOnly, MsgBoxStyle.Critical, "Attention")
-                            WS.classValid = False
+                            TosaveInfo.classValid = False
                         Else
                             Dim pressedButton As MsgBoxResult = MsgBox(sWarningMessageText, iMessageButtonStyle, sMessageCaption)
 
                             If pressedButton = vbYes Then
-                                WS.classReplace = True
-                                WS.classValid = True
+                                TosaveInfo.classReplace = True
+                                TosaveInfo.classValid = True
                             Else
-                                WS.className = String.Empty
-                                WS.classValid = False
+                                TosaveInfo.className = String.Empty
+                                TosaveInfo.classValid = False
                             End If
                         End If
 
-                    Else : WS.classValid = True
+                    Else : TosaveInfo.classValid = True
                     End If
 
                 Else ' .locationWriteable = false
                     Dim pressedButton As MsgBoxResult = MsgBox(visibleText_FileGDB_ReadOnly, MsgBoxStyle.Critical, "Attention")
-                    WS.classValid = False
+                    TosaveInfo.classValid = False
 
                 End If
 
 
             Else
-                WS.classValid = False
+                TosaveInfo.classValid = False
 
             End If
 
-            Return WS.classValid
+            Return TosaveInfo.classValid
 
         Catch ex As Exception
             Dim sErrMsg As String = visibleMessage_UnanticipatedError & Err.Description & ET_GetVerString()
