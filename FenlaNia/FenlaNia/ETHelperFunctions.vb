@@ -208,9 +208,7 @@ Module ETHelperFunctions
 
             While Not pFLayer Is Nothing
 
-                Dim pODL As ESRI.ArcGIS.Carto.IFeatureLayer = TryCast(pFLayer, ESRI.ArcGIS.Carto.IFeatureLayer)
-
-                If Not pODL Is Nothing Then
+                If Not pFLayer Is Nothing Then
                     pDS = pFLayer
                     pWS = pDS.Workspace
                     ' PathName is compared as it stands, so locationPath must be passed without a
@@ -312,7 +310,7 @@ Module ETHelperFunctions
             If pForm Is Nothing OrElse IsNothing(pForm.Controls) Then
                 bResult = pGxDlg.DoModalSave(pMxApp.hWnd)
             Else
-                bResult = pGxDlg.DoModalSave(CType(pForm.Handle().ToInt32, Integer))
+                bResult = pGxDlg.DoModalSave(pForm.Handle().ToInt32)
             End If
 
             ' If the user OK's the save dialog, set the output values from the save dialog
@@ -884,8 +882,7 @@ Module ETHelperFunctions
                 pEnumGxObjects.Reset()
                 pGxObject = pEnumGxObjects.Next
                 Dim pName As ESRI.ArcGIS.esriSystem.IName = pGxObject.InternalObjectName
-                Dim pFileName As String = pGxObject.FullName()
-                Return pFileName
+                Return pGxObject.FullName()
             Else
                 Return String.Empty
             End If
