@@ -263,9 +263,9 @@ Namespace FenlaNia
 
             Try
 
-                Dim m_polyline As IPolyline
+                Dim pFeedbackLine As IPolyline
                 m_pLineFeedback.MoveTo(m_pDisplayTransformation.ToMapPoint(X, Y))
-                m_polyline = m_pLineFeedback.Stop()
+                pFeedbackLine = m_pLineFeedback.Stop()
                 m_pLineFeedback = Nothing
 
                 ' A result of -1000000000.0 marks a failed resolution lookup at the start point.
@@ -284,14 +284,14 @@ Namespace FenlaNia
                 m_endpoint.SpatialReference = m_map.SpatialReference
                 ' The profile line always has two vertices, the press point and the release point,
                 ' whatever path the feedback traced.
-                Dim m_newPolyline As IPolyline
-                m_newPolyline = New Polyline
-                m_newPolyline.FromPoint = m_StartPoint
-                m_newPolyline.ToPoint = m_endpoint
-                If Not m_newPolyline Is Nothing Then
+                Dim pProfileLine As IPolyline
+                pProfileLine = New Polyline
+                pProfileLine.FromPoint = m_StartPoint
+                pProfileLine.ToPoint = m_endpoint
+                If Not pProfileLine Is Nothing Then
                     ' A click without a drag gives a zero-length line. In that case the tool exits
                     ' and leaves the old markers and CoreHolder points untouched.
-                    If m_newPolyline.Length > 0 Then
+                    If pProfileLine.Length > 0 Then
                         ' Old markers are deleted first so at most one start marker and one end
                         ' marker carry these tags. The update handler redraws for any element that
                         ' has one.
@@ -316,7 +316,7 @@ Namespace FenlaNia
 
                 ' The profile is drawn in the 3D display type, the same type Enabled requires of
                 ' an open profile form.
-                ProfileGeometry.ET_DrawProfile(m_newPolyline, GlobalStrings.g_fprofile_strDisplayType_3D)
+                ProfileGeometry.ET_DrawProfile(pProfileLine, GlobalStrings.g_fprofile_strDisplayType_3D)
 
             Catch ex As Exception
                 Dim UserResponse As MsgBoxResult = MsgBox(GlobalStrings.msg_error & ex.Message)
@@ -333,7 +333,7 @@ Namespace FenlaNia
         ''' observer tool stop using its old position. Elements without a custom property are
         ''' ignored.
         ''' </summary>
-        Private Sub ET_deleted_ofm_pGraphicsContainerEvents(ByVal element As ESRI.ArcGIS.Carto.IElement) Handles m_pGraphicsContainerEvents.ElementDeleted
+        Private Sub m_pGraphicsContainerEvents_ElementDeleted(ByVal element As ESRI.ArcGIS.Carto.IElement) Handles m_pGraphicsContainerEvents.ElementDeleted
             Try
 
                 Dim eProperties As ESRI.ArcGIS.Carto.IElementProperties2 = CType(element, ESRI.ArcGIS.Carto.IElementProperties2)
@@ -368,7 +368,7 @@ Namespace FenlaNia
         ''' Moving a marker rereads its geometry and redraws the profile. The geometry must be a
         ''' point, or the cast throws and the error is only logged.
         ''' </summary>
-        Private Sub ET_changed_ofm_pGraphicsContainerEvents(ByVal element As ESRI.ArcGIS.Carto.IElement) Handles m_pGraphicsContainerEvents.ElementUpdated
+        Private Sub m_pGraphicsContainerEvents_ElementUpdated(ByVal element As ESRI.ArcGIS.Carto.IElement) Handles m_pGraphicsContainerEvents.ElementUpdated
             Try
                 Dim eProperties As ESRI.ArcGIS.Carto.IElementProperties2 = CType(element, ESRI.ArcGIS.Carto.IElementProperties2)
                 Dim tagName As String
@@ -406,15 +406,15 @@ Namespace FenlaNia
         Private Sub ET_DrawProfile()
             Try
                 If Not (CoreHolder.RasterStartPoint Is Nothing) And Not (CoreHolder.RasterEndPoint Is Nothing) Then
-                    Dim pMultipoint As IPolyline
-                    pMultipoint = New Polyline
-                    pMultipoint.FromPoint = CoreHolder.RasterStartPoint
-                    pMultipoint.ToPoint = CoreHolder.RasterEndPoint
-                    If Not (pMultipoint Is Nothing) Then
-                        If pMultipoint.Length > 0 Then
+                    Dim pProfileLine As IPolyline
+                    pProfileLine = New Polyline
+                    pProfileLine.FromPoint = CoreHolder.RasterStartPoint
+                    pProfileLine.ToPoint = CoreHolder.RasterEndPoint
+                    If Not (pProfileLine Is Nothing) Then
+                        If pProfileLine.Length > 0 Then
                             If CoreHolder.g_frmParent.IsDisposed Then
                             Else
-                                CoreHolder.g_frmParent.newVisibilityProfile(CType(pMultipoint, IPolyline))
+                                CoreHolder.g_frmParent.newVisibilityProfile(CType(pProfileLine, IPolyline))
                             End If
                         End If
                     End If

@@ -207,8 +207,8 @@ Namespace FenlaNia
                 pPointObserver = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
                 ' A result of -1000000000.0 marks a failed lookup at the clicked point. The tool
                 ' exits before the old observer marker is deleted.
-                Dim observerHeight As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_strActiveLayer, pPointObserver)
-                If observerHeight = -1000000000.0 Then
+                Dim resolution As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_strActiveLayer, pPointObserver)
+                If resolution = -1000000000.0 Then
                     Dim UserResponse As MsgBoxResult = MsgBox(GlobalStrings.ET_InvalidResolutionString, MsgBoxStyle.Critical)
                     Exit Sub
                 End If
@@ -224,16 +224,16 @@ Namespace FenlaNia
                 ' With no end point, only the marker is placed. If the observer lands exactly on
                 ' the end point, the line length is zero and no profile is drawn.
                 If Not (CoreHolder.RasterEndPoint Is Nothing) Then
-                    Dim pMultipoint As IPolyline
-                    pMultipoint = New Polyline
-                    pMultipoint.FromPoint = CoreHolder.RasterStartPoint
-                    pMultipoint.ToPoint = CoreHolder.RasterEndPoint
+                    Dim pProfileLine As IPolyline
+                    pProfileLine = New Polyline
+                    pProfileLine.FromPoint = CoreHolder.RasterStartPoint
+                    pProfileLine.ToPoint = CoreHolder.RasterEndPoint
 
-                    If pMultipoint Is Nothing Then
+                    If pProfileLine Is Nothing Then
                         Exit Sub
                     Else
-                        If pMultipoint.Length > 0 Then
-                            ProfileGeometry.ET_DrawProfile(pMultipoint, GlobalStrings.g_fprofile_strDisplayType_3D)
+                        If pProfileLine.Length > 0 Then
+                            ProfileGeometry.ET_DrawProfile(pProfileLine, GlobalStrings.g_fprofile_strDisplayType_3D)
                         End If
                     End If
 
