@@ -63,9 +63,7 @@ Namespace FenlaNia
 
             Try
 
-                Dim m_memCursor As IO.MemoryStream
-                m_memCursor = New IO.MemoryStream(EmbeddedResources.cursorProfile)
-                Me.m_cursor = New Cursor(m_memCursor)
+                Me.m_cursor = New Cursor(New IO.MemoryStream(EmbeddedResources.cursorProfile))
 
             Catch ex As Exception
                 Dim msg As String = ex.Message & GeoHelpers.ET_GetVerString()
@@ -414,7 +412,7 @@ Namespace FenlaNia
                         If pProfileLine.Length > 0 Then
                             If CoreHolder.g_frmParent.IsDisposed Then
                             Else
-                                CoreHolder.g_frmParent.newVisibilityProfile(CType(pProfileLine, IPolyline))
+                                CoreHolder.g_frmParent.newVisibilityProfile(pProfileLine)
                             End If
                         End If
                     End If

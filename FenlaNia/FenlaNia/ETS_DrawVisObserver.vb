@@ -55,11 +55,9 @@ Namespace FenlaNia
 
             Try
 
-                Dim m_memCursor As IO.MemoryStream
-                m_memCursor = New IO.MemoryStream(EmbeddedResources.cursorObserver)
                 ' If the cursor resource fails to load, the error is logged and the tool keeps
                 ' working without its custom cursor.
-                Me.m_cursor = New Cursor(m_memCursor)
+                Me.m_cursor = New Cursor(New IO.MemoryStream(EmbeddedResources.cursorObserver))
 
             Catch ex As Exception
                 Dim msg As String = ex.Message & GeoHelpers.ET_GetVerString()
@@ -215,7 +213,7 @@ Namespace FenlaNia
                 'delete all observer points from maps
                 GraphicsHelper.ETS_DeleteGraphicElements(GlobalStrings.embStartPointCustomProperty, True, False)
                 'get the observer point
-                CoreHolder.RasterStartPoint = CType(m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y), IPoint)
+                CoreHolder.RasterStartPoint = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
                 ' The map's spatial reference is set so the marker and the profile line share the
                 ' map's coordinate system.
                 CoreHolder.RasterStartPoint.SpatialReference = m_map.SpatialReference
