@@ -270,7 +270,7 @@ Namespace FenlaNia
                 ' The tool exits before any marker is deleted, so the previous markers and profile
                 ' stay as they were.
                 Dim resolution As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_strActiveLayer, m_StartPoint)
-                If resolution = -1000000000.0 Then
+                If resolution = ProfileGeometry.NO_DATA Then
                     Dim UserResponse As MsgBoxResult = MsgBox(GlobalStrings.ET_InvalidResolutionString, MsgBoxStyle.Critical)
                     Exit Sub
                 End If

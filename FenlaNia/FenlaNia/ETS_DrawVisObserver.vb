@@ -206,7 +206,7 @@ Namespace FenlaNia
                 ' A result of -1000000000.0 marks a failed lookup at the clicked point. The tool
                 ' exits before the old observer marker is deleted.
                 Dim resolution As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_strActiveLayer, pPointObserver)
-                If resolution = -1000000000.0 Then
+                If resolution = ProfileGeometry.NO_DATA Then
                     Dim UserResponse As MsgBoxResult = MsgBox(GlobalStrings.ET_InvalidResolutionString, MsgBoxStyle.Critical)
                     Exit Sub
                 End If
