@@ -1,7 +1,7 @@
 Namespace FenlaNia
 ''' <summary>
 ''' The result box each wizard shows, modal, after its work: one result text and OK. The wizards
-''' write the text under different names (labelComplete, txtResult, ehr, txtMessage,
+''' write the text under different names (labelComplete, txtResult, lblResult, txtMessage,
 ''' lblResultName); all of them are this one label.
 ''' </summary>
 Public Class ProgressDialog
@@ -27,7 +27,7 @@ Public Class ProgressDialog
         End Get
     End Property
 
-    Public ReadOnly Property ehr() As Label
+    Public ReadOnly Property lblResult() As Label
         Get
             Return labelComplete
         End Get

@@ -152,16 +152,16 @@ Partial Public Class frmPolygonZToESRITINWizard
             ' layer.
             pLayer.Name = FCname
             m_pMap.AddLayer(m_pLayer)
-            f.ehr.Text = "Features scaffolded to TIN."
+            f.lblResult.Text = "Features scaffolded to TIN."
             LogWriter.ET_WriteLogEntry("TIN creation done", FTitle, True)
             LogWriter.ET_WriteLogEntry("Exit INtoTIN Wizard", "", False)
         Else
             ' An empty ETSErr means hr returned Nothing without giving a reason, so a generic
             ' message is shown instead.
             If ETSErr = String.Empty Then
-                f.ehr.Text = "UNEXPECTED ERROR!"
+                f.lblResult.Text = "UNEXPECTED ERROR!"
             Else
-                f.ehr.Text = ETSErr
+                f.lblResult.Text = ETSErr
             End If
             LogWriter.ET_WriteLogEntry(GeoHelpers.ET_GetETSVersion("") & " " & ETSErr, FTitle, True)
             LogWriter.ET_WriteLogEntry("Exit INtoTIN Wizard", "", False)
