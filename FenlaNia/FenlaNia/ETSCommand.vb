@@ -110,12 +110,12 @@ Namespace FenlaNia
         Public ReadOnly Property hWnd() As Integer Implements IToolControl.hWnd
             Get
 
-                Dim lrv As Integer = ETHelperFunctions.formCommand.Handle.ToInt32
+                Dim lHwnd As Integer = ETHelperFunctions.formCommand.Handle.ToInt32
                 ' ArcMap places the window whose handle this property returns on the toolbar; the
                 ' value returned is that of formCommand.frl.
-                lrv = ETHelperFunctions.formCommand.frl.Handle.ToInt32
+                lHwnd = ETHelperFunctions.formCommand.frl.Handle.ToInt32
 
-                Return lrv
+                Return lHwnd
 
             End Get
         End Property

@@ -55,7 +55,7 @@ Namespace FenlaNia
             ' commands and menu to the ArcMap categories.
             Dim isOK As Boolean = objRegistrationServices.RegisterAssembly(Me.GetType().Assembly, AssemblyRegistrationFlags.SetCodeBase)
 
-            Dim s As String = GeoHelpers.ET_App_Version()
+            Dim sVersion As String = GeoHelpers.ET_App_Version()
 
             Dim sBase As String
             Dim sTarget As String
@@ -67,12 +67,12 @@ Namespace FenlaNia
 
             ' The Mac version string has its own address; any other version is prefixed onto the
             ' common one.
-            If s = MAC_APP_VERSION Then
+            If sVersion = MAC_APP_VERSION Then
                 sXML = ET_CHECKVERSION_XML_URL_MAC
 
             Else
 
-                sXML = s + ET_CHECKVERSION_XML_URL
+                sXML = sVersion + ET_CHECKVERSION_XML_URL
 
             End If
 
@@ -87,12 +87,12 @@ Namespace FenlaNia
         Public Overrides Sub Uninstall(ByVal savedState As System.Collections.IDictionary)
             MyBase.Uninstall(savedState)
 
-            Dim obj As New RegistrationServices
+            Dim objRegistrationServices As New RegistrationServices
             ' UnregisterAssembly calls each ComUnregisterFunction, which removes the commands and
             ' menu from the ArcMap categories.
-            Dim isOK As Boolean = obj.UnregisterAssembly(Me.GetType().Assembly)
+            Dim isOK As Boolean = objRegistrationServices.UnregisterAssembly(Me.GetType().Assembly)
 
-            Dim sProva As String = GeoHelpers.ET_App_Version()
+            Dim sVersion As String = GeoHelpers.ET_App_Version()
 
             Dim sBase As String
             Dim sTarget As String
@@ -100,12 +100,12 @@ Namespace FenlaNia
 
             Dim sLang As String = Left(GeoHelpers.getLang(), 4)
 
-            If sProva = MAC_APP_VERSION Then
+            If sVersion = MAC_APP_VERSION Then
                 sXML = ET_CHECKVERSION_XML_URL_MAC
 
             Else
 
-                sXML = sProva + ET_CHECKVERSION_XML_URL
+                sXML = sVersion + ET_CHECKVERSION_XML_URL
 
             End If
 
