@@ -293,7 +293,7 @@ Module ETHelperFunctions
         Dim pMxApp As ESRI.ArcGIS.Framework.IApplication = CType(m_App, ESRI.ArcGIS.Framework.IApplication)
 
         Dim pGxDlg As ESRI.ArcGIS.CatalogUI.IGxDialog = New ESRI.ArcGIS.CatalogUI.GxDialogClass()
-        Dim pGxFeatureLayerFilter As ESRI.ArcGIS.Catalog.IGxObjectFilter = New ESRI.ArcGIS.Catalog.GxFilterFeatureClassesClass
+        Dim pGxFeatureClassFilter As ESRI.ArcGIS.Catalog.IGxObjectFilter = New ESRI.ArcGIS.Catalog.GxFilterFeatureClassesClass
 
         Dim pWorkspaceFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory = Nothing
         Dim pGxObject As ESRI.ArcGIS.Catalog.IGxObject = Nothing
@@ -303,7 +303,7 @@ Module ETHelperFunctions
 
         Try
 
-            pGxDlg.ObjectFilter = pGxFeatureLayerFilter
+            pGxDlg.ObjectFilter = pGxFeatureClassFilter
             pGxDlg.Title = strTitle
 
 
