@@ -55,11 +55,9 @@ Namespace FenlaNia
 
             Try
 
-                Dim m_memCursor As IO.MemoryStream
-                m_memCursor = New IO.MemoryStream(EmbeddedResources.cursorObserver)
                 ' If the cursor resource fails to load, the error is logged and the tool keeps
                 ' working without its custom cursor.
-                Me.m_cursor = New Cursor(m_memCursor)
+                Me.m_cursor = New Cursor(New IO.MemoryStream(EmbeddedResources.cursorObserver))
 
             Catch ex As Exception
                 Dim msg As String = ex.Message & GeoHelpers.ET_GetVerString()
@@ -207,15 +205,15 @@ Namespace FenlaNia
                 pPointObserver = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
                 ' A result of -1000000000.0 marks a failed lookup at the clicked point. The tool
                 ' exits before the old observer marker is deleted.
-                Dim observerHeight As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_strActiveLayer, pPointObserver)
-                If observerHeight = -1000000000.0 Then
+                Dim resolution As Double = ProfileGeometry.ET_GfenlaNiaHorizontalResolution(CoreHolder.g_strActiveLayer, pPointObserver)
+                If resolution = ProfileGeometry.NO_DATA Then
                     Dim UserResponse As MsgBoxResult = MsgBox(GlobalStrings.ET_InvalidResolutionString, MsgBoxStyle.Critical)
                     Exit Sub
                 End If
                 'delete all observer points from maps
                 GraphicsHelper.ETS_DeleteGraphicElements(GlobalStrings.embStartPointCustomProperty, True, False)
                 'get the observer point
-                CoreHolder.RasterStartPoint = CType(m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y), IPoint)
+                CoreHolder.RasterStartPoint = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
                 ' The map's spatial reference is set so the marker and the profile line share the
                 ' map's coordinate system.
                 CoreHolder.RasterStartPoint.SpatialReference = m_map.SpatialReference
@@ -224,16 +222,16 @@ Namespace FenlaNia
                 ' With no end point, only the marker is placed. If the observer lands exactly on
                 ' the end point, the line length is zero and no profile is drawn.
                 If Not (CoreHolder.RasterEndPoint Is Nothing) Then
-                    Dim pMultipoint As IPolyline
-                    pMultipoint = New Polyline
-                    pMultipoint.FromPoint = CoreHolder.RasterStartPoint
-                    pMultipoint.ToPoint = CoreHolder.RasterEndPoint
+                    Dim pProfileLine As IPolyline
+                    pProfileLine = New Polyline
+                    pProfileLine.FromPoint = CoreHolder.RasterStartPoint
+                    pProfileLine.ToPoint = CoreHolder.RasterEndPoint
 
-                    If pMultipoint Is Nothing Then
+                    If pProfileLine Is Nothing Then
                         Exit Sub
                     Else
-                        If pMultipoint.Length > 0 Then
-                            ProfileGeometry.ET_DrawProfile(pMultipoint, GlobalStrings.g_fprofile_strDisplayType_3D)
+                        If pProfileLine.Length > 0 Then
+                            ProfileGeometry.ET_DrawProfile(pProfileLine, GlobalStrings.g_fprofile_strDisplayType_3D)
                         End If
                     End If
 
