@@ -97,11 +97,11 @@ Public Class frmETG_RasterCalc
     ''' <summary>True when every raster given lies on A's grid: cell size, lower-left corner and size.</summary>
     Private Shared Function OnGridOf(ByVal pRA As IRaster, ByVal pRasters() As IRaster) As Boolean
         Dim pSR As ISpatialReference2 = Nothing, t As rstPixelType, dNoData, dCell, dX, dY As Double, nC, nR As Integer, pEnv As IEnvelope = Nothing
-        RasterHelpers2.ETG_GetGridParamsFromRaster(pRA, pSR, t, dNoData, dCell, dX, dY, nC, nR, pEnv)
+        RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSR, t, dNoData, dCell, dX, dY, nC, nR, pEnv)
         For Each pR In pRasters
             Dim dCell2, dX2, dY2 As Double, nC2, nR2 As Integer
             If pR Is Nothing Then Continue For
-            RasterHelpers2.ETG_GetGridParamsFromRaster(pR, pSR, t, dNoData, dCell2, dX2, dY2, nC2, nR2, pEnv)
+            RasterHelpers.ETG_GetGridParamsFromRaster(pR, pSR, t, dNoData, dCell2, dX2, dY2, nC2, nR2, pEnv)
             If dCell2 <> dCell Or dX2 <> dX Or dY2 <> dY Or nC2 <> nC Or nR2 <> nR Then Return False
         Next
         Return True
@@ -126,7 +126,7 @@ Public Class frmETG_RasterCalc
         If OnGridOf(pR(0), pR) And InStr(LCase(txtExpression.Text), ResourceStrings.uj(87095)) = 0 Then
             ' Every input on A's grid: the output is made over A's grid and filled in place.
             Dim pSR As ISpatialReference2 = Nothing, t As rstPixelType, dNoData, dCell, dX, dY As Double, nC, nR As Integer, pEnv As IEnvelope = Nothing
-            RasterHelpers2.ETG_GetGridParamsFromRaster(pR(0), pSR, t, dNoData, dCell, dX, dY, nC, nR, pEnv)
+            RasterHelpers.ETG_GetGridParamsFromRaster(pR(0), pSR, t, dNoData, dCell, dX, dY, nC, nR, pEnv)
             Dim pOrigin As IPoint = New PointClass
             pOrigin.PutCoords(dX, dY)
             pRDS = RasterHelpers.ETG_CreateRasterDataset(txtDir.Text, Trim(txtName.Text), CStr(cboFormat.SelectedItem), pOrigin, nC, nR, dCell, rstPixelType.PT_FLOAT, pSR, chkPerm.Checked, 1)

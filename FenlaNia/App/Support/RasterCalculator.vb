@@ -100,7 +100,7 @@ Namespace App.Support
                 'pseudo-variables are defined here.
 
                 ' Get the grid parameters (raster dimensions, cell size, SR etc.
-                bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
+                bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
                     dNoDataA, dCellSizeA, dXA, dYA, lPblockXA, lPblockYA, pEnvA, 0)
                 If bResult = False Then Return False
                 ' A's variable is always bound; B, C and D are bound only when their rasters are
@@ -108,7 +108,7 @@ Namespace App.Support
                 pParsr.DefineVar(ResourceStrings.uj(86659), ActVarA) : ActVarA.Value = 1.0#
 
                 If Not pRB Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                         dNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     ' The spatial reference is checked before the grid geometry; a mismatch logs
                     ' and ends the run, and the same rule applies to C and D.
@@ -131,7 +131,7 @@ Namespace App.Support
                 End If
 
                 If Not pRC Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
                         dNoDataC, dCellSizeC, dXC, dYC, lPblockXC, lPblockYC, pEnvC, 0)
                     If GeoHelpers.ET_CompareSrefs(pSRA, pSRC) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -148,7 +148,7 @@ Namespace App.Support
                     bRasterCHasData = False
                 End If
                 If Not pRD Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
                         dNoDataD, dCellSizeD, dXD, dYD, lPblockXD, lPblockYD, pEnvD, 0)
                     If GeoHelpers.ET_CompareSrefs(pSRA, pSRD) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -331,7 +331,7 @@ Namespace App.Support
                                 ' checked in the order A, B, C, D. Later inputs are then not read
                                 ' and the expression is not evaluated for that cell. The parser
                                 ' variables keep the values of the last evaluated cell.
-                                If RasterHelpers2.isNodata(dValA, dNoDataA) Then ' If no data value
+                                If RasterHelpers.isNodata(dValA, dNoDataA) Then ' If no data value
                                     ' Set the value of the output to the NoDataOutput
                                     If bInt Then
                                         vaA.SetValue(CLng(varSValue), lcolc, lrowc)
@@ -355,7 +355,7 @@ Namespace App.Support
                                     ' Get cell value from Raster B
                                     If bRasterBHasData Then
                                         dValB = RasterHelpers.ETG_GetPBVal(dNoDataB, pPixelBlockB, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValB, dNoDataB) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValB, dNoDataB) Then ' If no data value
                                             If bInt Then
                                                 vaA.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
@@ -372,7 +372,7 @@ Namespace App.Support
                                     ' Get cell value from Raster C
                                     If bRasterCHasData Then
                                         dValC = RasterHelpers.ETG_GetPBVal(dNoDataC, pPixelBlockC, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValC, dNoDataC) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValC, dNoDataC) Then ' If no data value
                                             If bInt Then
                                                 vaA.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
@@ -389,7 +389,7 @@ Namespace App.Support
                                     ' Get cell value from Raster D
                                     If bRasterDHasData Then
                                         dValD = RasterHelpers.ETG_GetPBVal(dNoDataD, pPixelBlockD, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValD, dNoDataD) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValD, dNoDataD) Then ' If no data value
                                             If bInt Then
                                                 vaA.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
@@ -599,7 +599,7 @@ Namespace App.Support
                 'pseudo-variables are defined here.
 
                 ' Get the grid parameters (Raster dimensions, cell size, SR etc.
-                bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRA, pSR, rstPixelTypA, _
+                bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSR, rstPixelTypA, _
                     dNoDataA, dCellSizeA, dXA, dYA, lPblockXA, lPblockYA, pEnvA, 0)
                 If bResult = False Then Return Nothing
                 pParsr.DefineVar(ResourceStrings.uj(86659), ActVarA)
@@ -614,7 +614,7 @@ Namespace App.Support
                 envelopeENew = pEnvA
 
                 If Not pRB Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                         dNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     If GeoHelpers.ET_CompareSrefs(pSR, pSRB) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -636,7 +636,7 @@ Namespace App.Support
                         ' size and NoData used for offsets and reads belong to it and not to the
                         ' original B. pRB is passed ByVal, so the caller's raster variable still
                         ' refers to the original.
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                            dNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     End If
                     ' Raster B now has the cell size of raster A
@@ -655,7 +655,7 @@ Namespace App.Support
                     bRasterBHasData = False
                 End If
                 If Not pRC Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
                         dNoDataC, dCellSizeC, dXC, dYC, lPblockXC, lPblockYC, pEnvC, 0)
                     If GeoHelpers.ET_CompareSrefs(pSR, pSRC) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -669,7 +669,7 @@ Namespace App.Support
                             Return Nothing
                         End If
                         pRC = pRDSRes.CreateFullRaster
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
                            dNoDataC, dCellSizeC, dXC, dYC, lPblockXC, lPblockYC, pEnvC, 0)
                     End If
                     ' Raster C now has the cell size of raster A
@@ -684,7 +684,7 @@ Namespace App.Support
                     bRasterCHasData = False
                 End If
                 If Not pRD Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
                         dNoDataD, dCellSizeD, dXD, dYD, lPblockXD, lPblockYD, pEnvD, 0)
                     If GeoHelpers.ET_CompareSrefs(pSR, pSRD) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -698,7 +698,7 @@ Namespace App.Support
                         End If
                         pRD = pRDSRes.CreateFullRaster
                         ' Raster D now has the cell size of raster A
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
                            dNoDataD, dCellSizeD, dXD, dYD, lPblockXD, lPblockYD, pEnvD, 0)
                     End If
                     bRasterDHasTDData = True
@@ -719,24 +719,24 @@ Namespace App.Support
                 dEnvelopeBottom = envelopeENew.LowerLeft.Y
                 ' Every offset is divided by A's cell size. That holds for B, C and D only because
                 ' any input with another cell size was resampled to A's above.
-                lXoffsetA = RasterHelpers2.ETG_GetOffset(dXA - dEnvelopeRight, dCellSizeA)
-                lYoffsetA = RasterHelpers2.ETG_GetOffset(dYA - dEnvelopeBottom, dCellSizeA)
+                lXoffsetA = RasterHelpers.ETG_GetOffset(dXA - dEnvelopeRight, dCellSizeA)
+                lYoffsetA = RasterHelpers.ETG_GetOffset(dYA - dEnvelopeBottom, dCellSizeA)
                 If bRasterBHasData Then
-                    lXoffsetB = RasterHelpers2.ETG_GetOffset(dXB - dEnvelopeRight, dCellSizeA)
-                    lYoffsetB = RasterHelpers2.ETG_GetOffset(dYB - dEnvelopeBottom, dCellSizeA)
+                    lXoffsetB = RasterHelpers.ETG_GetOffset(dXB - dEnvelopeRight, dCellSizeA)
+                    lYoffsetB = RasterHelpers.ETG_GetOffset(dYB - dEnvelopeBottom, dCellSizeA)
                 End If
                 If bRasterCHasData Then
-                    lXoffsetC = RasterHelpers2.ETG_GetOffset(dXC - dEnvelopeRight, dCellSizeA)
-                    lYoffsetC = RasterHelpers2.ETG_GetOffset(dYC - dEnvelopeBottom, dCellSizeA)
+                    lXoffsetC = RasterHelpers.ETG_GetOffset(dXC - dEnvelopeRight, dCellSizeA)
+                    lYoffsetC = RasterHelpers.ETG_GetOffset(dYC - dEnvelopeBottom, dCellSizeA)
                 End If
                 If bRasterDHasTDData = True Then
-                    lXoffsetD = RasterHelpers2.ETG_GetOffset(dXD - dEnvelopeRight, dCellSizeA)
-                    lYoffsetD = RasterHelpers2.ETG_GetOffset(dYD - dEnvelopeBottom, dCellSizeA)
+                    lXoffsetD = RasterHelpers.ETG_GetOffset(dXD - dEnvelopeRight, dCellSizeA)
+                    lYoffsetD = RasterHelpers.ETG_GetOffset(dYD - dEnvelopeBottom, dCellSizeA)
                 End If
 
                 ' Get the output raster dimensions
                 ' ---------------------------------------------------------------------
-                bResult = RasterHelpers2.ETG_GetGridParamsFromEnvelope(envelopeENew, dCellSizeA, dOutY, dOutX, ncols, nrows)
+                bResult = RasterHelpers.ETG_GetGridParamsFromEnvelope(envelopeENew, dCellSizeA, dOutY, dOutX, ncols, nrows)
                 ' Offsets from ETG_GetOffset are measured between lower-left corners, but
                 ' pixel-block reads take a column and row counted from the top-left. This turns
                 ' each row offset into the top row of the shared extent within that input. For
@@ -927,7 +927,7 @@ Namespace App.Support
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoDataA, pPixelBlockA, 0, lcolc, lrowc)
                                 iz = 52
-                                If RasterHelpers2.isNodata(dValA, dNoDataA) Then ' If no data value
+                                If RasterHelpers.isNodata(dValA, dNoDataA) Then ' If no data value
                                     ' Set the value of the output to the NoDataOutput
                                     If bInt Then
                                         vaA.SetValue(CLng(varSValue), lcolc, lrowc)
@@ -946,7 +946,7 @@ Namespace App.Support
                                     ' Get cell value from Raster B
                                     If bRasterBHasData Then
                                         dValB = RasterHelpers.ETG_GetPBVal(dNoDataB, pPixelBlockB, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValB, dNoDataB) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValB, dNoDataB) Then ' If no data value
                                             If bInt Then
                                                 vaA.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
@@ -963,7 +963,7 @@ Namespace App.Support
                                     ' Get cell value from Raster C
                                     If bRasterCHasData Then
                                         dValC = RasterHelpers.ETG_GetPBVal(dNoDataC, pPixelBlockC, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValC, dNoDataC) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValC, dNoDataC) Then ' If no data value
                                             If bInt Then
                                                 vaA.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
@@ -980,7 +980,7 @@ Namespace App.Support
                                     ' Get cell value from Raster D
                                     If bRasterDHasTDData Then
                                         dValD = RasterHelpers.ETG_GetPBVal(dNoDataD, pPixelBlockD, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValD, dNoDataD) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValD, dNoDataD) Then ' If no data value
                                             If bInt Then
                                                 vaA.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
@@ -1003,7 +1003,7 @@ Namespace App.Support
                                     iz = 72
                                     ' A result that isNodata matches against A's NoData is written
                                     ' as the output NoData value instead of being stored as data.
-                                    If RasterHelpers2.isNodata(ETgResult, dNoDataA) Then
+                                    If RasterHelpers.isNodata(ETgResult, dNoDataA) Then
                                         If bInt Then
                                             vaA.SetValue(CLng(varSValue), lcolc, lrowc)
                                         Else
@@ -1165,7 +1165,7 @@ Namespace App.Support
 
                 SSep = GeoHelpers.ET_GetDecimalSign()
                 ' Get the grid parameters (Raster dimensions, cell size, SR etc.
-                bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
+                bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
                     dNoData, dCellSizeA, dXA, dYA, lPblockXA, lPblockYA, pEnvA, 0)
                 If bResult = False Then Return Nothing
 
@@ -1175,7 +1175,7 @@ Namespace App.Support
                 ' Get the grid parameters from input raster B -- check whether spatial references agree.
                 If Not pRB Is Nothing Then
 
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                         vNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     If GeoHelpers.ET_CompareSrefs(pSRA, pSRB) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(87389), False)
@@ -1189,7 +1189,7 @@ Namespace App.Support
                         End If
                         pRB = pRDS.CreateFullRaster
                         ' Now, read the resampled raster B into the processing pipe
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                             vNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     End If
 
@@ -1213,17 +1213,17 @@ Namespace App.Support
 
                 ' The offsets locate the shared lower-left corner within A and B in cells of A's
                 ' size; B has that cell size after any resampling above.
-                lXoffsetA = RasterHelpers2.ETG_GetOffset(dXA - dX, dCellSizeA)
-                lYoffsetA = RasterHelpers2.ETG_GetOffset(dYA - dY, dCellSizeA)
+                lXoffsetA = RasterHelpers.ETG_GetOffset(dXA - dX, dCellSizeA)
+                lYoffsetA = RasterHelpers.ETG_GetOffset(dYA - dY, dCellSizeA)
                 If bRasterBHasData Then
-                    lXoffsetB = RasterHelpers2.ETG_GetOffset(dXB - dX, dCellSizeA)
-                    lYoffsetB = RasterHelpers2.ETG_GetOffset(dYB - dY, dCellSizeA)
+                    lXoffsetB = RasterHelpers.ETG_GetOffset(dXB - dX, dCellSizeA)
+                    lYoffsetB = RasterHelpers.ETG_GetOffset(dYB - dY, dCellSizeA)
                 End If
 
                 ' Get the output raster dimensions
                 ' ---------------------------------------------------------------------
 
-                bResult = RasterHelpers2.ETG_GetGridParamsFromEnvelope(pOutptExtnt, dCellSizeA, dOutY, dOutX, lOutptCols, lOutptRows)
+                bResult = RasterHelpers.ETG_GetGridParamsFromEnvelope(pOutptExtnt, dCellSizeA, dOutY, dOutX, lOutptCols, lOutptRows)
                 ' As in ETG_CalcRastersA, the bottom-based row offsets become top-based row
                 ' indices for the reads. Example: with 500 rows in A, 300 output rows and an
                 ' offset of 50, reading starts at row 500 - 50 - 300 = 150.
@@ -1370,7 +1370,7 @@ Namespace App.Support
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoData, pPixelBlockA, 0, lcolc, lrowc)
                                 iz = 52
-                                If RasterHelpers2.isNodata(dValA, dNoData) Then ' If nodata in A take the value from B
+                                If RasterHelpers.isNodata(dValA, dNoData) Then ' If nodata in A take the value from B
                                     If bRasterBHasData Then
                                         dValB = RasterHelpers.ETG_GetPBVal(vNoDataB, pPixelBlockB, 0, lcolc, lrowc)
                                         ' Check the value of B against the range of the output type
@@ -1399,7 +1399,7 @@ Namespace App.Support
                                         ' B's own NoData value, not A's, decides whether B has
                                         ' data there; if it has none, A's NoData in the output
                                         ' type is written.
-                                        If RasterHelpers2.isNodata(dValB, vNoDataB) Then ' If no data value in 2nd variable
+                                        If RasterHelpers.isNodata(dValB, vNoDataB) Then ' If no data value in 2nd variable
                                             vaA.SetValue(varNoDataOutput, lcolc, lrowc)
                                         Else
                                             vaA.SetValue(varSValue, lcolc, lrowc)

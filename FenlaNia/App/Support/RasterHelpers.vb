@@ -14,7 +14,7 @@ Imports ESRI.ArcGIS.GeoAnalyst
 Imports ESRI.ArcGIS.Carto
 
 Namespace App.Support
-Module RasterHelpers
+Partial Module RasterHelpers
 	'------------------------------------------------------------------------------------
     ' dir = full path of raster dataset
 	' Name = name of Raster dataset

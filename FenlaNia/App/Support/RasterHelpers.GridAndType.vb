@@ -1,7 +1,7 @@
 Imports ESRI.ArcGIS.Geodatabase
 
 Namespace App.Support
-Module RasterHelpers2
+Partial Module RasterHelpers
     ''' <summary>
     ''' Picks a default cell size from the extent area so that the grid holds roughly 100,000 cells.
     ''' Example: a 100,000 by 50,000 extent has area 5e9, and Sqrt(5e9 / 1e7) = 22.36 rounds to 22,
