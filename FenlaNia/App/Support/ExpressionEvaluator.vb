@@ -9,7 +9,7 @@ Namespace App.Support
 
         ''' <summary>A parser reading numbers with decimalSeparator; a comma separator moves the
         ''' argument separator to ";", as the parser requires.</summary>
-        Public Function fy(ByVal decimalSeparator As String) As Parser
+        Public Function CreateParser(ByVal decimalSeparator As String) As Parser
             Dim p As New Parser
             If Len(decimalSeparator) = 1 AndAlso decimalSeparator <> "." Then
                 p.SetDecSep(CChar(decimalSeparator))
@@ -20,7 +20,7 @@ Namespace App.Support
 
         ''' <summary>The expression's value for the variables' current values, or noData where
         ''' the evaluation fails or gives no finite Single. s1 to s4 are not read.</summary>
-        Public Function gb(ByVal p As Parser, ByVal noData As Single, ByVal s1 As String, ByVal s2 As String, _
+        Public Function EvaluateCell(ByVal p As Parser, ByVal noData As Single, ByVal s1 As String, ByVal s2 As String, _
                            ByVal s3 As String, ByVal s4 As String) As Single
             Dim r As Single
             Try

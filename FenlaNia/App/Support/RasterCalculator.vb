@@ -90,7 +90,7 @@ Namespace App.Support
                 'Define Parser object class
                 SSep = GeoHelpers.ET_GetDecimalSign()
 
-                pParsr = ExpressionEvaluator.fy(SSep)
+                pParsr = ExpressionEvaluator.CreateParser(SSep)
 
                 ' Establishing pseudo-variables with the single pixel values
                 ' ----------------------------------------------------------
@@ -408,7 +408,7 @@ Namespace App.Support
                                 If bSuccess Then
 
                                     iz = 71
-                                    ETgResult = ExpressionEvaluator.gb(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
+                                    ETgResult = ExpressionEvaluator.EvaluateCell(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
 
                                     iz = 72
                                     If bInt Then
@@ -589,7 +589,7 @@ Namespace App.Support
                 'Define Parser object class
                 SSep = GeoHelpers.ET_GetDecimalSign()
 
-                pParsr = ExpressionEvaluator.fy(SSep)
+                pParsr = ExpressionEvaluator.CreateParser(SSep)
 
                 ' Establishing pseudo-variables with the single pixel values
                 ' ----------------------------------------------------------
@@ -999,7 +999,7 @@ Namespace App.Support
                                 If bContinue Then
 
                                     iz = 71
-                                    ETgResult = ExpressionEvaluator.gb(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
+                                    ETgResult = ExpressionEvaluator.EvaluateCell(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
                                     iz = 72
                                     ' A result that isNodata matches against A's NoData is written
                                     ' as the output NoData value instead of being stored as data.
