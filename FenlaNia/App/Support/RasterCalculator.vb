@@ -53,12 +53,12 @@ Namespace App.Support
             Dim rows, cols As Integer   ' Number of rows and columns of a pixel block
             Dim lResC, lResR As Integer ' Number of columns and rows used in the current pixel block
             Dim dValA, dValB, dValC, dValD As Double    ' Value of variables A, B,C,D
-            Dim pPntL As IPnt, p As IPnt
-            Dim bRead3 As Boolean
-            Dim pPixelBlockA3 As IPixelBlock3, bSuccess As Boolean
-            Dim vaA As System.Array
+            Dim pPntL As IPnt, pPntOut As IPnt
+            Dim bResized As Boolean
+            Dim pPixelBlockOut As IPixelBlock3, bSuccess As Boolean
+            Dim vaOut As System.Array
             Dim pEnvA As IEnvelope, pEnvB As IEnvelope, pEnvC As IEnvelope, pEnvD As IEnvelope
-            Dim pPntr As IPnt
+            Dim pBlockSize As IPnt
             Dim pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
             Dim pPixelBlockC As IPixelBlock = Nothing, pPixelBlockD As IPixelBlock = Nothing
             Dim pParsr As Parser
@@ -68,12 +68,12 @@ Namespace App.Support
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
             Dim SSep As String, sEvalTest As String
             Dim pRasterPropsOut As IRasterProps
-            Dim ESRIjunk As stdole.IUnknown, pRawPixelsOut As IRawPixels
+            Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
             Dim varSValue As Object, Ph1 As Double
             Dim pProgDialog2 As IProgressDialog2, pProgressdialogFact As IProgressDialogFactory
             Dim ETgResult As Single, pStepProg As IStepProgressor, pTrackCancel As ITrackCancel
             Dim bOK As Boolean
-            Dim iz As Long = 1
+            Dim iStep As Long = 1
 
             pEnvA = Nothing : pEnvB = Nothing : pEnvC = Nothing : pEnvD = Nothing
             pProgDialog2 = Nothing : pStepProg = Nothing : pTrackCancel = Nothing
@@ -188,7 +188,7 @@ Namespace App.Support
                 End If
                 ' AcquireCache and ReturnCache enclose all writes. Blocks are written into the
                 ' cache, and the cache is flushed by ReturnCache after the loops.
-                ESRIjunk = pRawPixelsOut.AcquireCache
+                pCache = pRawPixelsOut.AcquireCache
 
                 ' Prepare RasterProperties interface
                 pRasterPropsOut = pRawPixelsOut        ' Cast the RasterProps from the PixelBlock object
@@ -196,7 +196,7 @@ Namespace App.Support
                 ' Set the NoData Value
                 ' -------------------
                 ' Set NoData property of output raster dataset raster to NoData.
-                iz = 2
+                iStep = 2
                 ' When the pixel types differ, A's NoData as Single becomes the output NoData.
                 If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasData And rstPixelTypA <> rstPixelTypD) Then
                     varSValue = CSng(dNoDataA)
@@ -217,23 +217,23 @@ Namespace App.Support
                         End Select
                     End If
                 End If
-                iz = 3
+                iStep = 3
                 ' The NoData value is set before any block is written; the missing cells below are
                 ' filled with this same value.
                 pRasterPropsOut.NoDataValue = varSValue
 
                 ' Set up output dimensions
                 '-------------------------
-                iz = 31
-                p = New PntClass
-                ' Blocks are 1024 by 1024 cells. Here pPntr keeps that size for every block,
+                iStep = 31
+                pPntOut = New PntClass
+                ' Blocks are 1024 by 1024 cells. Here pBlockSize keeps that size for every block,
                 ' including those at the right and bottom edges, while only the lResC by lResR
                 ' cells inside A are computed.
                 cols = 1024 : rows = 1024
-                iz = 32
-                pPntr = New PntClass
-                pPntr.X = cols : pPntr.Y = rows
-                iz = 33
+                iStep = 32
+                pBlockSize = New PntClass
+                pBlockSize.X = cols : pBlockSize.Y = rows
+                iStep = 33
                 ' Calculate the number of passes of the next do loop
                 actblocknum = Math.Round(Math.Round(lPblockXA / cols + 0.49) * _
                     Math.Round(lPblockYA / rows + 0.49))
@@ -275,7 +275,7 @@ Namespace App.Support
                 ' Process raster or rasters pixel block by pixel block
                 ' ------------------------------------------------
 
-                iz = 4
+                iStep = 4
                 noOfBlocks = 0
                 ' jTot is the top row and j the left column of the current block, both in A's
                 ' cells.
@@ -296,37 +296,37 @@ Namespace App.Support
                         Else : lResR = rows
                         End If
 
-                        iz = 41
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelData(0) ' Output PixelBlock
+                        iStep = 41
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelData(0) ' Output PixelBlock
                         pPntL = New PntClass
                         pPntL.SetCoords(j, jTot)
                         ' Create new PixelBlock and read data for input raster A
-                        pPixelBlockA = pRA.CreatePixelBlock(pPntr)
+                        pPixelBlockA = pRA.CreatePixelBlock(pBlockSize)
                         ' pPntL is the top-left column and row of the block in A. B, C and D are
                         ' read at the same position because their grids were checked to match A
                         ' exactly.
                         pRA.Read(pPntL, pPixelBlockA)    'bring raster in memory
                         If bRasterBHasData Then ' If exists: raster B
-                            pPixelBlockB = pRB.CreatePixelBlock(pPntr)
+                            pPixelBlockB = pRB.CreatePixelBlock(pBlockSize)
                             pRB.Read(pPntL, pPixelBlockB)
                         End If
                         If bRasterCHasData Then ' If exists: raster C
-                            pPixelBlockC = pRC.CreatePixelBlock(pPntr)
+                            pPixelBlockC = pRC.CreatePixelBlock(pBlockSize)
                             pRC.Read(pPntL, pPixelBlockC)
                         End If
                         If bRasterDHasData Then ' If exists: raster D
-                            pPixelBlockD = pRD.CreatePixelBlock(pPntr)
+                            pPixelBlockD = pRD.CreatePixelBlock(pBlockSize)
                             pRD.Read(pPntL, pPixelBlockD)
                         End If
                         ' Variable blocks are opened here which have to be read in per block and per pixel
-                        iz = 5
+                        iStep = 5
                         For lrowc = 0 To lResR - 1
                             For lcolc = 0 To lResC - 1
-                                iz = 51
+                                iStep = 51
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoDataA, pPixelBlockA, 0, lcolc, lrowc)
-                                iz = 52
+                                iStep = 52
                                 ' A cell gets the output NoData as soon as one input is NoData,
                                 ' checked in the order A, B, C, D. Later inputs are then not read
                                 ' and the expression is not evaluated for that cell. The parser
@@ -334,20 +334,20 @@ Namespace App.Support
                                 If RasterHelpers.isNodata(dValA, dNoDataA) Then ' If no data value
                                     ' Set the value of the output to the NoDataOutput
                                     If bInt Then
-                                        vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                     Else
-                                        vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                     End If
                                     bSuccess = False
                                 Else
                                     bSuccess = True
-                                    iz = 53
+                                    iStep = 53
                                     ' Values reach the parser as Single, so inputs with more than
                                     ' about seven significant digits are rounded before
                                     ' evaluation; 1234567.89 becomes 1234568.
                                     ActVarA.Value = CSng(dValA)
                                 End If
-                                iz = 54
+                                iStep = 54
 
                                 ' bSuccess carries the outcome of the earlier checks; each further
                                 ' input is read only while it is True.
@@ -357,9 +357,9 @@ Namespace App.Support
                                         dValB = RasterHelpers.ETG_GetPBVal(dNoDataB, pPixelBlockB, 0, lcolc, lrowc)
                                         If RasterHelpers.isNodata(dValB, dNoDataB) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bSuccess = False
                                         Else
@@ -374,9 +374,9 @@ Namespace App.Support
                                         dValC = RasterHelpers.ETG_GetPBVal(dNoDataC, pPixelBlockC, 0, lcolc, lrowc)
                                         If RasterHelpers.isNodata(dValC, dNoDataC) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bSuccess = False
                                         Else
@@ -391,9 +391,9 @@ Namespace App.Support
                                         dValD = RasterHelpers.ETG_GetPBVal(dNoDataD, pPixelBlockD, 0, lcolc, lrowc)
                                         If RasterHelpers.isNodata(dValD, dNoDataD) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bSuccess = False
                                         Else
@@ -403,48 +403,48 @@ Namespace App.Support
                                     End If
                                 End If
 
-                                iz = 7
+                                iStep = 7
                                 ' Get the value of the result grid
                                 If bSuccess Then
 
-                                    iz = 71
+                                    iStep = 71
                                     ETgResult = ExpressionEvaluator.EvaluateCell(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
 
-                                    iz = 72
+                                    iStep = 72
                                     If bInt Then
                                         ' CLng rounds half to even, so a result of 2.5 is stored
                                         ' as 2 and 3.5 as 4. A result outside the Long range
                                         ' raises an overflow error, which the Catch logs.
-                                        vaA.SetValue(CLng(ETgResult), lcolc, lrowc)
+                                        vaOut.SetValue(CLng(ETgResult), lcolc, lrowc)
                                     Else 'single or double
                                         ' Non-integer results are stored as Single, whatever the
                                         ' output pixel type.
-                                        vaA.SetValue(Convert.ToSingle(ETgResult), lcolc, lrowc)
+                                        vaOut.SetValue(Convert.ToSingle(ETgResult), lcolc, lrowc)
                                     End If
-                                    iz = 74
+                                    iStep = 74
                                 End If
                             Next lcolc
                         Next lrowc
-                        ' p is the write position in the output; in this function it is the same
+                        ' pPntOut is the write position in the output; in this function it is the same
                         ' as the read position in A.
-                        p.X = j : p.Y = jTot
-                        ' Assigning vaA back to the block is what puts the computed cells into the
-                        ' write; the write uses the block, not vaA.
-                        pPixelBlockA3.PixelData(0) = vaA
+                        pPntOut.X = j : pPntOut.Y = jTot
+                        ' Assigning vaOut back to the block is what puts the computed cells into the
+                        ' write; the write uses the block, not vaOut.
+                        pPixelBlockOut.PixelData(0) = vaOut
                         ' Write the block to the raster object.
-                        pRawPixelsOut.Write(p, pPixelBlockA3)
-                        vaA = Nothing : pPixelBlockA3 = Nothing
+                        pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
+                        vaOut = Nothing : pPixelBlockOut = Nothing
                         noOfBlocks = noOfBlocks + CLng(1)
                     Next j
-                    bRead3 = False
-                    If pPntr.X <> cols Then pPntr.X = cols : bRead3 = True
+                    bResized = False
+                    If pBlockSize.X <> cols Then pBlockSize.X = cols : bResized = True
                     If lPblockYA - jTot < rows Then
-                        pPntr.Y = lPblockYA - jTot
-                        bRead3 = True
+                        pBlockSize.Y = lPblockYA - jTot
+                        bResized = True
                     End If
-                    If bRead3 Then
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelDataByRef(0)
+                    If bResized Then
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
                     noOfBlocks = noOfBlocks + CLng(1)
                 Next jTot
@@ -465,7 +465,7 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
+                pRawPixelsOut.ReturnCache(pCache) : pCache = Nothing
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
@@ -491,15 +491,15 @@ Namespace App.Support
                 If bSilent = False AndAlso Not pProgDialog2 Is Nothing Then
                     pProgDialog2.HideDialog()
                 End If
-                ' iz holds the last step marker reached before the error and is appended to the
+                ' iStep holds the last step marker reached before the error and is appended to the
                 ' log text. The Catch does not return, so the function ends with the Boolean
                 ' default False.
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87058) & CStr(iz), False)
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87058) & CStr(iStep), False)
 
             Finally
-                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
-                vaA = Nothing : pSRA = Nothing : pPixelBlockA3 = Nothing : pPixelBlockA = Nothing
-                pPixelBlockB = Nothing : ESRIjunk = Nothing
+                If Not pCache Is Nothing Then pRawPixelsOut.ReturnCache(pCache)
+                vaOut = Nothing : pSRA = Nothing : pPixelBlockOut = Nothing : pPixelBlockA = Nothing
+                pPixelBlockB = Nothing : pCache = Nothing
                 pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
                 pRasterBand = Nothing : pRasterStats = Nothing : pRasterPropsOut = Nothing
             End Try
@@ -523,7 +523,7 @@ Namespace App.Support
             ' and creating a int output raster
             ' output: IRasterDataset2 object for target raster
             '''''''''''''''''''''''''''''''''''''''''''
-            ' iz : some internal variable helping to determine the last accessed Line (for debugging)
+            ' iStep : some internal variable helping to determine the last accessed Line (for debugging)
             Dim dCellSizeA As Double, dCellSizeB As Double, dCellSizeC As Double, dCellSizeD As Double ' cell size for input rasters
             ' Evaluates sExpression over A and up to three more rasters, which may differ from A
             ' in extent and cell size. Inputs with a different cell size are resampled to A's cell
@@ -537,7 +537,7 @@ Namespace App.Support
             Dim lPblockXD As Integer, lPblockYD As Integer
             Dim pSR As ISpatialReference2 = Nothing, pSRB As ISpatialReference2 = Nothing
             Dim pSRC As ISpatialReference2 = Nothing, pSRD As ISpatialReference2 = Nothing
-            Dim bRasterBHasData As Boolean, bRasterCHasData As Boolean, bRasterDHasTDData As Boolean
+            Dim bRasterBHasData As Boolean, bRasterCHasData As Boolean, bRasterDHasData As Boolean
             Dim bResult As Boolean
             '''''''''''''''''''''''''''''''''''''
             ' Declarations of work variables
@@ -549,33 +549,33 @@ Namespace App.Support
             Dim dValA As Double, dValB As Double, dValC As Double, dValD As Double    ' Value of variables A, B,C,D
             Dim dOutX As Double, dOutY As Double
             Dim bContinue As Boolean
-            Dim pPntL As IPnt, pPntB As IPnt, pPntC As IPnt, pPntD As IPnt, p As IPnt
-            Dim pPixelBlockA3 As IPixelBlock3 'Used to access individual pixels in block
-            Dim vaA As System.Array, varSValue As Object
+            Dim pPntL As IPnt, pPntB As IPnt, pPntC As IPnt, pPntD As IPnt, pPntOut As IPnt
+            Dim pPixelBlockOut As IPixelBlock3 'Used to access individual pixels in block
+            Dim vaOut As System.Array, varSValue As Object
             Dim pEnvA As IEnvelope = Nothing, pEnvB As IEnvelope = Nothing, pEnvC As IEnvelope = Nothing, pEnvD As IEnvelope = Nothing
             Dim envelopeENew As IEnvelope
             Dim lXoffsetA As Integer, lYoffsetA As Integer
             Dim lXoffsetB As Integer, lYoffsetB As Integer
             Dim lXoffsetC As Integer, lYoffsetC As Integer
             Dim lXoffsetD As Integer, lYoffsetD As Integer
-            Dim pPntr As IPnt
+            Dim pBlockSize As IPnt
             Dim pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
             Dim pPixelBlockC As IPixelBlock = Nothing, pPixelBlockD As IPixelBlock = Nothing
             Dim pParsr As Parser, pNewPnt As IPoint
             Dim ActVarA As New ParserVariable, ActVarB As New ParserVariable
             Dim ActVarC As New ParserVariable, ActVarD As New ParserVariable
-            Dim ActVarAh As New ParserVariable
+            Dim ActVarANoData As New ParserVariable
             Dim pRDS As IRasterDataset2, pRDSRes As IRasterDataset2, bRead_Ok As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
             Dim SSep As String, sEvalTest As String, ETgResult As Single, Ph1 As Double
             Dim pRasterPropsOut As IRasterProps
-            Dim ESRIjunk As stdole.IUnknown, pRawPixelsOut As IRawPixels
+            Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
             Dim pProgDialog2 As IProgressDialog2 = Nothing, pTrackCancel As ITrackCancel = Nothing, pProgressdialogFact As IProgressDialogFactory
             Dim pStepProg As IStepProgressor = Nothing, bOK As Boolean
-            Dim bRead4 As Boolean
-            Dim dEnvelopeRight As Double, dEnvelopeBottom As Double
-            Dim iz As Long = 1
+            Dim bResized As Boolean
+            Dim dEnvelopeLeft As Double, dEnvelopeBottom As Double
+            Dim iStep As Long = 1
 
             ' Setup Parser and variables
             ' ---------------------------
@@ -603,10 +603,10 @@ Namespace App.Support
                     dNoDataA, dCellSizeA, dXA, dYA, lPblockXA, lPblockYA, pEnvA, 0)
                 If bResult = False Then Return Nothing
                 pParsr.DefineVar(ResourceStrings.uj(86659), ActVarA)
-                pParsr.DefineVar(ResourceStrings.uj(87095), ActVarAh)
+                pParsr.DefineVar(ResourceStrings.uj(87095), ActVarANoData)
                 ' This second variable holds A's NoData value for the whole run, so the expression
                 ' can refer to it; it is never changed per cell.
-                ActVarAh.Value = dNoDataA
+                ActVarANoData.Value = dNoDataA
                 ActVarA.Value = 1.0#
                 ' envelopeENew refers to the same envelope object as pEnvA, not a copy. Each
                 ' Intersect below therefore shrinks both to the area shared so far, so pEnvA no
@@ -701,7 +701,7 @@ Namespace App.Support
                         bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
                            dNoDataD, dCellSizeD, dXD, dYD, lPblockXD, lPblockYD, pEnvD, 0)
                     End If
-                    bRasterDHasTDData = True
+                    bRasterDHasData = True
                     pParsr.DefineVar(ResourceStrings.uj(86929), ActVarD) : ActVarD.Value = 1.0#
                     envelopeENew.Intersect(pEnvD)
                     If envelopeENew.IsEmpty Then
@@ -709,28 +709,28 @@ Namespace App.Support
                         Return Nothing
                     End If
                 Else
-                    bRasterDHasTDData = False
+                    bRasterDHasData = False
                 End If
 
                 ' In arrays: lXoffsetA-D, lYoffsetA-D Offset left corner of A for later use
                 ' in PBlock segments
 
-                dEnvelopeRight = envelopeENew.LowerLeft.X
+                dEnvelopeLeft = envelopeENew.LowerLeft.X
                 dEnvelopeBottom = envelopeENew.LowerLeft.Y
                 ' Every offset is divided by A's cell size. That holds for B, C and D only because
                 ' any input with another cell size was resampled to A's above.
-                lXoffsetA = RasterHelpers.ETG_GetOffset(dXA - dEnvelopeRight, dCellSizeA)
+                lXoffsetA = RasterHelpers.ETG_GetOffset(dXA - dEnvelopeLeft, dCellSizeA)
                 lYoffsetA = RasterHelpers.ETG_GetOffset(dYA - dEnvelopeBottom, dCellSizeA)
                 If bRasterBHasData Then
-                    lXoffsetB = RasterHelpers.ETG_GetOffset(dXB - dEnvelopeRight, dCellSizeA)
+                    lXoffsetB = RasterHelpers.ETG_GetOffset(dXB - dEnvelopeLeft, dCellSizeA)
                     lYoffsetB = RasterHelpers.ETG_GetOffset(dYB - dEnvelopeBottom, dCellSizeA)
                 End If
                 If bRasterCHasData Then
-                    lXoffsetC = RasterHelpers.ETG_GetOffset(dXC - dEnvelopeRight, dCellSizeA)
+                    lXoffsetC = RasterHelpers.ETG_GetOffset(dXC - dEnvelopeLeft, dCellSizeA)
                     lYoffsetC = RasterHelpers.ETG_GetOffset(dYC - dEnvelopeBottom, dCellSizeA)
                 End If
-                If bRasterDHasTDData = True Then
-                    lXoffsetD = RasterHelpers.ETG_GetOffset(dXD - dEnvelopeRight, dCellSizeA)
+                If bRasterDHasData = True Then
+                    lXoffsetD = RasterHelpers.ETG_GetOffset(dXD - dEnvelopeLeft, dCellSizeA)
                     lYoffsetD = RasterHelpers.ETG_GetOffset(dYD - dEnvelopeBottom, dCellSizeA)
                 End If
 
@@ -749,7 +749,7 @@ Namespace App.Support
                 If bRasterCHasData = True Then
                     lYoffsetC = lPblockYC - lYoffsetC - nrows
                 End If
-                If bRasterDHasTDData = True Then
+                If bRasterDHasData = True Then
                     lYoffsetD = lPblockYD - lYoffsetD - nrows
                 End If
 
@@ -757,7 +757,7 @@ Namespace App.Support
                 ' ----------------------------
 
                 pNewPnt = New PointClass
-                pNewPnt.PutCoords(dEnvelopeRight, dEnvelopeBottom)
+                pNewPnt.PutCoords(dEnvelopeLeft, dEnvelopeBottom)
                 ' The output origin is the shared lower-left corner and its size is the shared row
                 ' and column count. Output column and row 0 therefore lie at each input's offsets.
                 pRDS = RasterHelpers.ETG_CreateRasterDataset(sDir, sName, sFormat, pNewPnt, ncols, nrows, _
@@ -781,7 +781,7 @@ Namespace App.Support
                     LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86932), ResourceStrings.uj(86775), False)
                     Return Nothing
                 End If
-                ESRIjunk = pRawPixelsOut.AcquireCache
+                pCache = pRawPixelsOut.AcquireCache
 
                 ' Prepare RasterProperties interface
                 pRasterPropsOut = pRawPixelsOut        ' Cast the RasterProps from the PixelBlock object
@@ -789,8 +789,8 @@ Namespace App.Support
                 ' Set the NoData Value
                 ' -------------------
                 ' Set NoData property of output raster dataset raster to NoData.
-                iz = 2
-                If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasTDData And rstPixelTypA <> rstPixelTypD) Then
+                iStep = 2
+                If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasData And rstPixelTypA <> rstPixelTypD) Then
                     ' When pixel types differ, -1000000000 marks missing cells in the output.
                     varSValue = -1000000000
                 Else
@@ -808,24 +808,24 @@ Namespace App.Support
                     End If
                 End If
 
-                iz = 3
+                iStep = 3
                 ' The output NoData value is set only when the raw pixels expose raster
                 ' properties.
                 If Not pRasterPropsOut Is Nothing Then pRasterPropsOut.NoDataValue = varSValue
 
                 ' Set up output dimensions
                 '-------------------------
-                iz = 31
-                p = New PntClass
+                iStep = 31
+                pPntOut = New PntClass
                 cols = 1024 : rows = 1024
                 ' Small outputs use one block of exactly their size, so a 300 by 200 output is
                 ' processed as a single 300 by 200 block.
                 If ncols < cols Then cols = ncols
                 If nrows < rows Then rows = nrows
-                iz = 32
-                pPntr = New PntClass
-                pPntr.X = cols : pPntr.Y = rows
-                iz = 33
+                iStep = 32
+                pBlockSize = New PntClass
+                pBlockSize.X = cols : pBlockSize.Y = rows
+                iStep = 33
                 ' Calculate the number of passes of the next do loop
                 actblocknum = Math.Round(Math.Round(ncols / cols + 0.49) * _
                              Math.Round(nrows / rows + 0.49))
@@ -859,7 +859,7 @@ Namespace App.Support
                 ' Process raster or rasters pixel block by pixel block
                 ' ------------------------------------------------
 
-                iz = 4
+                iStep = 4
                 noOfBlocks = CLng(0)
                 ' jTot and j count rows and columns of the output grid, not of any input.
                 For jTot = 0 To nrows - 1 Step rows
@@ -882,65 +882,65 @@ Namespace App.Support
                         ' Each block is sized to the cells that are left, so edge blocks are
                         ' smaller; 2500 columns give blocks of 1024, 1024 and 452. The same size
                         ' is used for the output block and for every input read.
-                        pPntr.X = lResC : pPntr.Y = lResR
+                        pBlockSize.X = lResC : pBlockSize.Y = lResR
 
-                        iz = 41
+                        iStep = 41
                         ' Create new PixelBlock and read data for input raster A
-                        'All Read/Write Actions deal then with the pointer to the Variable vaA...
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelData(0) 'pointer to the raster block
+                        'All Read/Write Actions deal then with the pointer to the Variable vaOut...
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelData(0) 'pointer to the raster block
 
                         pPntL = New PntClass
                         ' Each input is read at its own offset to the shared extent plus the block
                         ' position, because each input may start at a different corner.
                         pPntL.SetCoords((j + lXoffsetA), (jTot + lYoffsetA))
 
-                        pPixelBlockA = pRA.CreatePixelBlock(pPntr)
+                        pPixelBlockA = pRA.CreatePixelBlock(pBlockSize)
                         pRA.Read(pPntL, pPixelBlockA)    'to the rastercache
 
                         If bRasterBHasData = True Then ' If exists: raster B
                             pPntB = New PntClass
                             pPntB.SetCoords((j + lXoffsetB), (jTot + lYoffsetB))
-                            pPixelBlockB = pRB.CreatePixelBlock(pPntr)
+                            pPixelBlockB = pRB.CreatePixelBlock(pBlockSize)
                             pRB.Read(pPntB, pPixelBlockB)    'to the rastercache
                         End If
 
                         If bRasterCHasData = True Then
                             pPntC = New PntClass
                             pPntC.SetCoords((j + lXoffsetC), (jTot + lYoffsetC))
-                            pPixelBlockC = pRC.CreatePixelBlock(pPntr)
+                            pPixelBlockC = pRC.CreatePixelBlock(pBlockSize)
                             pRC.Read(pPntC, pPixelBlockC)    'to the rastercache
                         End If
 
-                        If bRasterDHasTDData = True Then
+                        If bRasterDHasData = True Then
                             pPntD = New PntClass
                             pPntD.SetCoords((j + lXoffsetD), (jTot + lYoffsetD))
-                            pPixelBlockD = pRD.CreatePixelBlock(pPntr)
+                            pPixelBlockD = pRD.CreatePixelBlock(pBlockSize)
                             pRD.Read(pPntD, pPixelBlockD)    'to the rastercache
                         End If
 
                         ' Variable blocks are opened here which have to be read in per block and per pixel
-                        iz = 5
+                        iStep = 5
                         For lrowc = 0 To lResR - 1
                             For lcolc = 0 To lResC - 1
-                                iz = 51
+                                iStep = 51
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoDataA, pPixelBlockA, 0, lcolc, lrowc)
-                                iz = 52
+                                iStep = 52
                                 If RasterHelpers.isNodata(dValA, dNoDataA) Then ' If no data value
                                     ' Set the value of the output to the NoDataOutput
                                     If bInt Then
-                                        vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                     Else
-                                        vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                     End If
                                     bContinue = False
                                 Else
                                     bContinue = True
-                                    iz = 53
+                                    iStep = 53
                                     ActVarA.Value = CSng(dValA)
                                 End If
-                                iz = 54
+                                iStep = 54
 
                                 If bContinue Then
                                     ' Get cell value from Raster B
@@ -948,9 +948,9 @@ Namespace App.Support
                                         dValB = RasterHelpers.ETG_GetPBVal(dNoDataB, pPixelBlockB, 0, lcolc, lrowc)
                                         If RasterHelpers.isNodata(dValB, dNoDataB) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bContinue = False
                                         Else
@@ -965,9 +965,9 @@ Namespace App.Support
                                         dValC = RasterHelpers.ETG_GetPBVal(dNoDataC, pPixelBlockC, 0, lcolc, lrowc)
                                         If RasterHelpers.isNodata(dValC, dNoDataC) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bContinue = False
                                         Else
@@ -978,13 +978,13 @@ Namespace App.Support
                                 End If
                                 If bContinue Then
                                     ' Get cell value from Raster D
-                                    If bRasterDHasTDData Then
+                                    If bRasterDHasData Then
                                         dValD = RasterHelpers.ETG_GetPBVal(dNoDataD, pPixelBlockD, 0, lcolc, lrowc)
                                         If RasterHelpers.isNodata(dValD, dNoDataD) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bContinue = False
                                         Else
@@ -994,63 +994,63 @@ Namespace App.Support
                                     End If
                                 End If
 
-                                iz = 7
+                                iStep = 7
                                 ' Get the value of the result grid
                                 If bContinue Then
 
-                                    iz = 71
+                                    iStep = 71
                                     ETgResult = ExpressionEvaluator.EvaluateCell(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
-                                    iz = 72
+                                    iStep = 72
                                     ' A result that isNodata matches against A's NoData is written
                                     ' as the output NoData value instead of being stored as data.
                                     If RasterHelpers.isNodata(ETgResult, dNoDataA) Then
                                         If bInt Then
-                                            vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                            vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                         Else
-                                            vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                            vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                         End If
                                     Else
                                         If bInt Then
-                                            vaA.SetValue(CLng(ETgResult), lcolc, lrowc)
+                                            vaOut.SetValue(CLng(ETgResult), lcolc, lrowc)
                                         Else 'single or double
-                                            vaA.SetValue(CSng(ETgResult), lcolc, lrowc)
+                                            vaOut.SetValue(CSng(ETgResult), lcolc, lrowc)
                                         End If
                                     End If
-                                    iz = 74
+                                    iStep = 74
                                 End If
                             Next lcolc
                         Next lrowc
 
                         'This will write the entire Array into the Cache
                         'Finally, write full pixel Block into rasterdataset
-                        iz = 75
+                        iStep = 75
                         ' Output blocks are written at the plain block position, without offsets,
                         ' because the output grid starts at the shared corner.
-                        p.X = j : p.Y = jTot
-                        pPixelBlockA3.PixelData(0) = vaA
+                        pPntOut.X = j : pPntOut.Y = jTot
+                        pPixelBlockOut.PixelData(0) = vaOut
                         ' Write the block to the raster object.
-                        pRawPixelsOut.Write(p, pPixelBlockA3)
-                        vaA = Nothing : pPixelBlockA3 = Nothing
+                        pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
+                        vaOut = Nothing : pPixelBlockOut = Nothing
                         noOfBlocks = noOfBlocks + CLng(1)
-                        iz = 79
+                        iStep = 79
                     Next j
-                    iz = 8
-                    bRead4 = False
-                    If pPntr.X <> cols Then pPntr.X = cols : bRead4 = True
+                    iStep = 8
+                    bResized = False
+                    If pBlockSize.X <> cols Then pBlockSize.X = cols : bResized = True
                     If lPblockYA - jTot < rows Then
-                        pPntr.Y = lPblockYA - jTot
-                        bRead4 = True
+                        pBlockSize.Y = lPblockYA - jTot
+                        bResized = True
                     End If
-                    If bRead4 Then
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelDataByRef(0)
+                    If bResized Then
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
                     noOfBlocks = noOfBlocks + CLng(1)
-                    iz = 89
+                    iStep = 89
                 Next jTot
 
                 'End of loop section for pixel blocks
-                iz = 9
+                iStep = 9
                 If bSilent = False Then
                     pProgDialog2.HideDialog()
                     If bOK = False Then
@@ -1063,8 +1063,8 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
-                iz = 91
+                pRawPixelsOut.ReturnCache(pCache) : pCache = Nothing
+                iStep = 91
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
@@ -1073,16 +1073,16 @@ Namespace App.Support
                 bRead_Ok = CoreHolder.gv.ETS_Finalize2(pRDS)
 
                 'Statistics section:
-                iz = 92
+                iStep = 92
                 pRasterBandCollection = pRDS
-                iz = 93
+                iStep = 93
                 pRasterBand = pRasterBandCollection.Item(0)
                 ' Get RasterStatistics object and force a recalculation
-                iz = 94
+                iStep = 94
                 pRasterStats = pRasterBand.Statistics
                 If pRasterStats Is Nothing Then pRasterBand.ComputeStatsAndHist() : pRasterStats = pRasterBand.Statistics
                 pRasterStats.Recalculate()
-                iz = 99
+                iStep = 99
                 Return pRDS
 
             Catch ex As Exception
@@ -1090,14 +1090,14 @@ Namespace App.Support
                     pProgDialog2.HideDialog()
                 End If
 
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87350) & CStr(iz), False)
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87350) & CStr(iStep), False)
                 Return Nothing
 
             Finally
-                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
-                vaA = Nothing : pSR = Nothing : pPixelBlockA3 = Nothing
+                If Not pCache Is Nothing Then pRawPixelsOut.ReturnCache(pCache)
+                vaOut = Nothing : pSR = Nothing : pPixelBlockOut = Nothing
                 pPixelBlockA = Nothing : pPixelBlockB = Nothing
-                ESRIjunk = Nothing : pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
+                pCache = Nothing : pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
                 pRasterBand = Nothing : pRasterStats = Nothing : pRasterPropsOut = Nothing
             End Try
 
@@ -1128,7 +1128,7 @@ Namespace App.Support
             Dim bRasterBHasData As Boolean
             Dim bResult As Boolean
             ' Declarations of work variables
-            Dim iz As Long = 1
+            Dim iStep As Long = 1
             Dim j As Integer, lrowc As Integer, lcolc As Integer, jTot As Integer
             Dim actblocknum As Integer
             Dim noOfBlocks As Long
@@ -1137,12 +1137,12 @@ Namespace App.Support
             Dim dValA As Double, dValB As Double   ' Value of variables A, B
             Dim dNoData As Double    ' NoData value
             Dim vNoDataB As Double
-            Dim pPntL As IPnt, pPntB As IPnt, p As IPnt
-            Dim pPixelBlockA3 As IPixelBlock3 'Used to access individual pixels in block
-            Dim vaA As System.Array
+            Dim pPntL As IPnt, pPntB As IPnt, pPntOut As IPnt
+            Dim pPixelBlockOut As IPixelBlock3 'Used to access individual pixels in block
+            Dim vaOut As System.Array
             Dim pOutptExtnt As IEnvelope
             Dim pEnvA As IEnvelope = Nothing, pEnvB As IEnvelope = Nothing
-            Dim pPntr As IPnt, pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
+            Dim pBlockSize As IPnt, pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
             Dim varTmp As Object
             Dim pRDS As IRasterDataset2, bRead_Ok As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
@@ -1150,7 +1150,7 @@ Namespace App.Support
             Dim SSep As String
             Dim pNewPnt As IPoint
             Dim pRasterPropsOut As IRasterProps
-            Dim ESRIjunk As stdole.IUnknown, pRawPixelsOut As IRawPixels
+            Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
             Dim pRDS2 As IRasterDataset2
             Dim dX As Double, dY As Double
             Dim dOutX As Double, dOutY As Double
@@ -1159,7 +1159,7 @@ Namespace App.Support
             Dim varSValue As Object
             Dim pProgDialog2 As IProgressDialog2 = Nothing, pProgressdialogFact As IProgressDialogFactory
             Dim pStepProg As IStepProgressor = Nothing, pTrackCancel As ITrackCancel = Nothing
-            Dim bOK As Boolean, bRead3 As Boolean
+            Dim bOK As Boolean, bResized As Boolean
 
             Try
 
@@ -1265,28 +1265,28 @@ Namespace App.Support
                     LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86932), ResourceStrings.uj(87389), False)
                     Return Nothing
                 End If
-                ESRIjunk = pRawPixelsOut.AcquireCache           ' sperrt Image in Speicher
+                pCache = pRawPixelsOut.AcquireCache           ' sperrt Image in Speicher
                 ' Prepare RasterProperties interface
                 pRasterPropsOut = pRawPixelsOut        ' Cast the RasterProps from the PixelBlock object
 
                 ' Set the NoData Value
                 ' -------------------
                 ' Set NoData property of output raster dataset raster to NoData.
-                iz = 2
-                iz = 3
+                iStep = 2
+                iStep = 3
                 If Not pRasterPropsOut Is Nothing Then pRasterPropsOut.NoDataValue = varNoDataOutput
 
                 ' Set up output dimensions
                 '-------------------------
-                iz = 31
-                p = New PntClass
+                iStep = 31
+                pPntOut = New PntClass
                 cols = 1024 : rows = 1024
                 If lOutptCols < cols Then cols = lOutptCols ' in x coordinate
                 If lOutptRows < rows Then rows = lOutptRows ' in y coordinate
-                iz = 32
-                pPntr = New PntClass
-                pPntr.X = cols : pPntr.Y = rows
-                iz = 33
+                iStep = 32
+                pBlockSize = New PntClass
+                pBlockSize.X = cols : pBlockSize.Y = rows
+                iStep = 33
 
                 ' Calculate the number of passes of the next do loop
                 actblocknum = Math.Round(Math.Round(lOutptCols / cols + 0.49) * _
@@ -1322,7 +1322,7 @@ Namespace App.Support
                 ' Process raster or rasters pixel block by pixel block
                 ' ------------------------------------------------
 
-                iz = 4
+                iStep = 4
                 noOfBlocks = CLng(0)
                 For jTot = 0 To lOutptRows - 1 Step rows
                     For j = 0 To lOutptCols - 1 Step cols
@@ -1344,32 +1344,32 @@ Namespace App.Support
                         End If
                         ' Block size follows the cells that are left, as in ETG_CalcRastersA, so
                         ' input reads never reach past the shared extent.
-                        pPntr.X = lResC : pPntr.Y = lResR
+                        pBlockSize.X = lResC : pBlockSize.Y = lResR
 
-                        iz = 41
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelData(0) 'pointer to the raster block
+                        iStep = 41
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelData(0) 'pointer to the raster block
 
                         pPntL = New PntClass
                         pPntL.SetCoords(j + lXoffsetA, jTot + lYoffsetA)
                         ' Create new PixelBlock and read data for input raster A
-                        pPixelBlockA = pRA.CreatePixelBlock(pPntr)
+                        pPixelBlockA = pRA.CreatePixelBlock(pBlockSize)
                         pRA.Read(pPntL, pPixelBlockA)    'to the rastercache
 
                         If bRasterBHasData = True Then ' If exists: raster B
                             pPntB = New PntClass
                             pPntB.SetCoords(j + lXoffsetB, jTot + lYoffsetB)
-                            pPixelBlockB = pRB.CreatePixelBlock(pPntr)
+                            pPixelBlockB = pRB.CreatePixelBlock(pBlockSize)
                             pRB.Read(pPntB, pPixelBlockB)    'to the rastercache
                         End If
 
-                        iz = 5
+                        iStep = 5
                         For lrowc = 0 To lResR - 1
                             For lcolc = 0 To lResC - 1
-                                iz = 51
+                                iStep = 51
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoData, pPixelBlockA, 0, lcolc, lrowc)
-                                iz = 52
+                                iStep = 52
                                 If RasterHelpers.isNodata(dValA, dNoData) Then ' If nodata in A take the value from B
                                     If bRasterBHasData Then
                                         dValB = RasterHelpers.ETG_GetPBVal(vNoDataB, pPixelBlockB, 0, lcolc, lrowc)
@@ -1400,17 +1400,17 @@ Namespace App.Support
                                         ' data there; if it has none, A's NoData in the output
                                         ' type is written.
                                         If RasterHelpers.isNodata(dValB, vNoDataB) Then ' If no data value in 2nd variable
-                                            vaA.SetValue(varNoDataOutput, lcolc, lrowc)
+                                            vaOut.SetValue(varNoDataOutput, lcolc, lrowc)
                                         Else
-                                            vaA.SetValue(varSValue, lcolc, lrowc)
+                                            vaOut.SetValue(varSValue, lcolc, lrowc)
                                         End If
                                     Else
                                         ' Without B, every NoData cell of A takes dValue in the
                                         ' output type set above.
-                                        vaA.SetValue(varSValue, lcolc, lrowc)
+                                        vaOut.SetValue(varSValue, lcolc, lrowc)
                                     End If
                                 Else
-                                    iz = 55
+                                    iStep = 55
                                     ' Convert the value of A to the output type
                                     If rstPixelTypA < rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_SHORT Then
                                         ' A's value is converted to the output type before it is
@@ -1425,33 +1425,33 @@ Namespace App.Support
                                     Else
                                         varTmp = CDbl(dValA)
                                     End If
-                                    iz = 56
-                                    vaA.SetValue(varTmp, lcolc, lrowc)
-                                    iz = 57
+                                    iStep = 56
+                                    vaOut.SetValue(varTmp, lcolc, lrowc)
+                                    iStep = 57
                                 End If
                             Next lcolc
                         Next lrowc
                         ' Finally, write full pixel Block into rasterdataset
                         ' ''''''''''''''''''''''''''''''''''''''''''''''''''
-                        iz = 7
-                        p.X = j : p.Y = jTot
-                        pPixelBlockA3.PixelData(0) = vaA
+                        iStep = 7
+                        pPntOut.X = j : pPntOut.Y = jTot
+                        pPixelBlockOut.PixelData(0) = vaOut
                         ' Write the block to the raster object.
-                        pRawPixelsOut.Write(p, pPixelBlockA3)
-                        vaA = Nothing : pPixelBlockA3 = Nothing
+                        pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
+                        vaOut = Nothing : pPixelBlockOut = Nothing
                         noOfBlocks = noOfBlocks + CLng(1)
                     Next j
 
-                    bRead3 = False
+                    bResized = False
 
-                    If pPntr.X <> cols Then pPntr.X = cols : bRead3 = True
+                    If pBlockSize.X <> cols Then pBlockSize.X = cols : bResized = True
                     If lPblockYA - jTot < rows Then
-                        pPntr.Y = lPblockYA - jTot
-                        bRead3 = True
+                        pBlockSize.Y = lPblockYA - jTot
+                        bResized = True
                     End If
-                    If bRead3 Then
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelDataByRef(0)
+                    If bResized Then
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
                     noOfBlocks = noOfBlocks + CLng(1)
                 Next jTot
@@ -1469,7 +1469,7 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
+                pRawPixelsOut.ReturnCache(pCache) : pCache = Nothing
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
@@ -1494,14 +1494,14 @@ Namespace App.Support
                     pProgDialog2.HideDialog()
                 End If
 
-                ' iz is appended to the log text to show the last step reached before the error.
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87424) & CStr(iz), False)
+                ' iStep is appended to the log text to show the last step reached before the error.
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87424) & CStr(iStep), False)
                 Return Nothing
 
             Finally
-                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
-                vaA = Nothing : pSRA = Nothing : pPixelBlockA3 = Nothing : pPixelBlockA = Nothing
-                pPixelBlockB = Nothing : ESRIjunk = Nothing
+                If Not pCache Is Nothing Then pRawPixelsOut.ReturnCache(pCache)
+                vaOut = Nothing : pSRA = Nothing : pPixelBlockOut = Nothing : pPixelBlockA = Nothing
+                pPixelBlockB = Nothing : pCache = Nothing
                 pRawPixelsOut = Nothing : pRasterBandCollection = Nothing : pRasterBand = Nothing
                 pRasterStats = Nothing : pRasterPropsOut = Nothing
             End Try
