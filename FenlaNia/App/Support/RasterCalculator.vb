@@ -66,10 +66,10 @@ Namespace App.Support
             Dim bRead_Ok As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
-            Dim SSep As String, sEvalTest As String
+            Dim sEvalTest As String
             Dim pRasterPropsOut As IRasterProps
             Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
-            Dim varSValue As Object, Ph1 As Double
+            Dim varSValue As Object
             Dim pProgDialog2 As IProgressDialog2, pProgressdialogFact As IProgressDialogFactory
             Dim ETgResult As Single, pStepProg As IStepProgressor, pTrackCancel As ITrackCancel
             Dim bOK As Boolean
@@ -88,9 +88,7 @@ Namespace App.Support
             Try
 
                 'Define Parser object class
-                SSep = GeoHelpers.ET_GetDecimalSign()
-
-                pParsr = ExpressionEvaluator.CreateParser(SSep)
+                pParsr = ExpressionEvaluator.CreateParser(GeoHelpers.ET_GetDecimalSign())
 
                 ' Establishing pseudo-variables with the single pixel values
                 ' ----------------------------------------------------------
@@ -177,8 +175,7 @@ Namespace App.Support
                 ' passed, raise its error here inside the Try. That happens before the output
                 ' cache is taken or any block is written; the result itself is only turned into a
                 ' string.
-                Ph1 = pParsr.Eval()
-                sEvalTest = Ph1.ToString
+                sEvalTest = pParsr.Eval().ToString
 
                 ' Load rasterdataset with write access
                 pRawPixelsOut = RasterHelpers.ETG_GetRawPixels(pRDS, 0)
@@ -419,7 +416,7 @@ Namespace App.Support
                                     Else 'single or double
                                         ' Non-integer results are stored as Single, whatever the
                                         ' output pixel type.
-                                        vaOut.SetValue(Convert.ToSingle(ETgResult), lcolc, lrowc)
+                                        vaOut.SetValue(ETgResult, lcolc, lrowc)
                                     End If
                                     iStep = 74
                                 End If
@@ -434,7 +431,7 @@ Namespace App.Support
                         ' Write the block to the raster object.
                         pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
                         vaOut = Nothing : pPixelBlockOut = Nothing
-                        noOfBlocks = noOfBlocks + CLng(1)
+                        noOfBlocks = noOfBlocks + 1
                     Next j
                     bResized = False
                     If pBlockSize.X <> cols Then pBlockSize.X = cols : bResized = True
@@ -446,7 +443,7 @@ Namespace App.Support
                         pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
                         vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
-                    noOfBlocks = noOfBlocks + CLng(1)
+                    noOfBlocks = noOfBlocks + 1
                 Next jTot
 
                 'End of loop section for pixel blocks
@@ -471,7 +468,7 @@ Namespace App.Support
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
 
                 ' Build UFR and Pyramid files
-                bRead_Ok = CoreHolder.gv.ETS_Finalize2(CType(pRDS, IRasterDataset2))
+                bRead_Ok = CoreHolder.gv.ETS_Finalize2(pRDS)
 
                 'Statistics section:
                 pRasterBandCollection = pRDS
@@ -494,7 +491,7 @@ Namespace App.Support
                 ' iStep holds the last step marker reached before the error and is appended to the
                 ' log text. The Catch does not return, so the function ends with the Boolean
                 ' default False.
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87058) & CStr(iStep), False)
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87058) & iStep, False)
 
             Finally
                 If Not pCache Is Nothing Then pRawPixelsOut.ReturnCache(pCache)
@@ -568,7 +565,7 @@ Namespace App.Support
             Dim pRDS As IRasterDataset2, pRDSRes As IRasterDataset2, bRead_Ok As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
-            Dim SSep As String, sEvalTest As String, ETgResult As Single, Ph1 As Double
+            Dim sEvalTest As String, ETgResult As Single
             Dim pRasterPropsOut As IRasterProps
             Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
             Dim pProgDialog2 As IProgressDialog2 = Nothing, pTrackCancel As ITrackCancel = Nothing, pProgressdialogFact As IProgressDialogFactory
@@ -587,9 +584,7 @@ Namespace App.Support
             Try
 
                 'Define Parser object class
-                SSep = GeoHelpers.ET_GetDecimalSign()
-
-                pParsr = ExpressionEvaluator.CreateParser(SSep)
+                pParsr = ExpressionEvaluator.CreateParser(GeoHelpers.ET_GetDecimalSign())
 
                 ' Establishing pseudo-variables with the single pixel values
                 ' ----------------------------------------------------------
@@ -772,8 +767,7 @@ Namespace App.Support
                 ' As in ETG_CalcRasters, this single evaluation with the start values makes a bad
                 ' expression fail inside the Try. By this point the output dataset has already
                 ' been created, but nothing has been written to it yet.
-                Ph1 = pParsr.Eval()
-                sEvalTest = Ph1.ToString
+                sEvalTest = pParsr.Eval().ToString
 
                 ' Load rasterdataset with write access
                 pRawPixelsOut = RasterHelpers.ETG_GetRawPixels(pRDS, 0)
@@ -860,7 +854,7 @@ Namespace App.Support
                 ' ------------------------------------------------
 
                 iStep = 4
-                noOfBlocks = CLng(0)
+                noOfBlocks = 0
                 ' jTot and j count rows and columns of the output grid, not of any input.
                 For jTot = 0 To nrows - 1 Step rows
                     For j = 0 To ncols - 1 Step cols
@@ -1013,7 +1007,7 @@ Namespace App.Support
                                         If bInt Then
                                             vaOut.SetValue(CLng(ETgResult), lcolc, lrowc)
                                         Else 'single or double
-                                            vaOut.SetValue(CSng(ETgResult), lcolc, lrowc)
+                                            vaOut.SetValue(ETgResult, lcolc, lrowc)
                                         End If
                                     End If
                                     iStep = 74
@@ -1031,7 +1025,7 @@ Namespace App.Support
                         ' Write the block to the raster object.
                         pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
                         vaOut = Nothing : pPixelBlockOut = Nothing
-                        noOfBlocks = noOfBlocks + CLng(1)
+                        noOfBlocks = noOfBlocks + 1
                         iStep = 79
                     Next j
                     iStep = 8
@@ -1045,7 +1039,7 @@ Namespace App.Support
                         pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
                         vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
-                    noOfBlocks = noOfBlocks + CLng(1)
+                    noOfBlocks = noOfBlocks + 1
                     iStep = 89
                 Next jTot
 
@@ -1090,7 +1084,7 @@ Namespace App.Support
                     pProgDialog2.HideDialog()
                 End If
 
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87350) & CStr(iStep), False)
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87350) & iStep, False)
                 Return Nothing
 
             Finally
@@ -1245,7 +1239,7 @@ Namespace App.Support
                     varNoDataOutput = CSng(dNoData) : varSValue = CSng(dValue)
                     rstPixelTypA = rstPixelType.PT_FLOAT
                 Else ' Double float
-                    varNoDataOutput = CDbl(dNoData) : varSValue = CDbl(dValue)
+                    varNoDataOutput = dNoData : varSValue = dValue
                     rstPixelTypA = rstPixelType.PT_DOUBLE
                 End If
 
@@ -1323,7 +1317,7 @@ Namespace App.Support
                 ' ------------------------------------------------
 
                 iStep = 4
-                noOfBlocks = CLng(0)
+                noOfBlocks = 0
                 For jTot = 0 To lOutptRows - 1 Step rows
                     For j = 0 To lOutptCols - 1 Step cols
 
@@ -1393,7 +1387,7 @@ Namespace App.Support
                                                 varSValue = varNoDataOutput
                                             End If
                                         Else
-                                            varNoDataOutput = CDbl(dNoData) : varSValue = CDbl(dValB)
+                                            varNoDataOutput = dNoData : varSValue = dValB
                                             rstPixelTypA = rstPixelType.PT_DOUBLE
                                         End If
                                         ' B's own NoData value, not A's, decides whether B has
@@ -1423,7 +1417,7 @@ Namespace App.Support
                                     ElseIf rstPixelTypA = rstPixelType.PT_ULONG Or rstPixelTypA = rstPixelType.PT_FLOAT Then
                                         varTmp = CSng(dValA)
                                     Else
-                                        varTmp = CDbl(dValA)
+                                        varTmp = dValA
                                     End If
                                     iStep = 56
                                     vaOut.SetValue(varTmp, lcolc, lrowc)
@@ -1439,7 +1433,7 @@ Namespace App.Support
                         ' Write the block to the raster object.
                         pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
                         vaOut = Nothing : pPixelBlockOut = Nothing
-                        noOfBlocks = noOfBlocks + CLng(1)
+                        noOfBlocks = noOfBlocks + 1
                     Next j
 
                     bResized = False
@@ -1453,7 +1447,7 @@ Namespace App.Support
                         pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
                         vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
-                    noOfBlocks = noOfBlocks + CLng(1)
+                    noOfBlocks = noOfBlocks + 1
                 Next jTot
 
                 'End of loop section for pixel blocks
@@ -1495,7 +1489,7 @@ Namespace App.Support
                 End If
 
                 ' iStep is appended to the log text to show the last step reached before the error.
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87424) & CStr(iStep), False)
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87424) & iStep, False)
                 Return Nothing
 
             Finally
