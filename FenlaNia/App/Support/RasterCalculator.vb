@@ -1369,13 +1369,13 @@ Namespace App.Support
                                         dValB = RasterHelpers.ETG_GetPBVal(vNoDataB, pPixelBlockB, 0, lcolc, lrowc)
                                         ' Check the value of B against the range of the output type
                                         If rstPixelTypA < rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_SHORT Then
-                                            If dValB >= -32768.0# And dValB <= 32767.0# Then
+                                            If dValB >= Short.MinValue And dValB <= Short.MaxValue Then
                                                 varSValue = CShort(dValB)
                                             Else
                                                 varSValue = varNoDataOutput
                                             End If
                                         ElseIf rstPixelTypA = rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_LONG Then
-                                            If dValB >= -2147483648.0# And dValB <= 2147483647.0# Then
+                                            If dValB >= Integer.MinValue And dValB <= Integer.MaxValue Then
                                                 varSValue = CInt(dValB)
                                             Else
                                                 varSValue = varNoDataOutput
