@@ -324,7 +324,7 @@ Partial Module RasterHelpers
                 Case rstPixelType.PT_SHORT
                     If sOutType = "U8" Then
                         'No data loss if data is in the right range
-                        If dMin < 0.0# Or dMax > 255.0# Then
+                        If dMin < 0.0# Or dMax > Byte.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -341,7 +341,7 @@ Partial Module RasterHelpers
                 Case rstPixelType.PT_USHORT
                     If sOutType = "U8" Then
                         'No data loss if data is in the right range
-                        If dMin < 0.0# Or dMax > 255.0# Then
+                        If dMin < 0.0# Or dMax > Byte.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -350,7 +350,7 @@ Partial Module RasterHelpers
                         End If
                     ElseIf sOutType = "I16" Then
                         'No data loss if data is in the right range
-                        If dMax > 32767.0# Then
+                        If dMax > Short.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -366,7 +366,7 @@ Partial Module RasterHelpers
                 Case rstPixelType.PT_LONG
                     If sOutType = "U8" Then
                         'No data loss if data is in the right range
-                        If dMin < 0.0# Or dMax > 255.0# Then
+                        If dMin < 0.0# Or dMax > Byte.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -375,7 +375,7 @@ Partial Module RasterHelpers
                         End If
                     ElseIf sOutType = "I16" Then
                         'No data loss if data is in the right range
-                        If dMin < -32768.0# Or dMax > 32767.0# Then
+                        If dMin < Short.MinValue Or dMax > Short.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -391,7 +391,7 @@ Partial Module RasterHelpers
                 Case rstPixelType.PT_ULONG
                     If sOutType = "U8" Then
                         'No data loss if data is in the right range
-                        If dMin < 0.0# Or dMax > 255.0# Then
+                        If dMin < 0.0# Or dMax > Byte.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -400,7 +400,7 @@ Partial Module RasterHelpers
                         End If
                     ElseIf sOutType = "I16" Then
                         'No data loss if data is in the right range
-                        If dMin < -32768.0# Or dMax > 32767.0# Then
+                        If dMin < Short.MinValue Or dMax > Short.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -409,7 +409,7 @@ Partial Module RasterHelpers
                         End If
                     ElseIf sOutType = "I32" Then
                         'No data loss if data is in the right range
-                        If dMax > 2147483647.0# Then
+                        If dMax > Integer.MaxValue Then
                             ETG_CanChangeType = False
                             Exit Function
                         Else
@@ -850,7 +850,7 @@ Partial Module RasterHelpers
                                         Case "U8"
 
                                             'Value does not accommodate a value
-                                            If dInValue > 255.0# Or dInValue < 0.0# Then
+                                            If dInValue > Byte.MaxValue Or dInValue < 0.0# Then
 
                                                 'Set to nodata
                                                 dInValue = dNodataOut
@@ -861,7 +861,7 @@ Partial Module RasterHelpers
                                             ' 255 or 0, so CByte does not overflow.
                                             ao.SetValue(CByte(dInValue), iXFromLocation, iYFromLocation)
                                         Case "I16"
-                                            If dInValue < -32768.0# Or dInValue > 32767.0# Then
+                                            If dInValue < Short.MinValue Or dInValue > Short.MaxValue Then
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
@@ -879,7 +879,7 @@ Partial Module RasterHelpers
                                             End If
 
                                         Case "I32"
-                                            If dInValue < -2147483648.0# Or dInValue > 2147483647.0# Then
+                                            If dInValue < Integer.MinValue Or dInValue > Integer.MaxValue Then
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
@@ -914,7 +914,7 @@ Partial Module RasterHelpers
                                             End If
 
                                         Case "F64"
-                                            If dInValue < -1.7976931348623157E+308 Or dInValue > 1.7976931348623157E+308 Then
+                                            If dInValue < Double.MinValue Or dInValue > Double.MaxValue Then
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
