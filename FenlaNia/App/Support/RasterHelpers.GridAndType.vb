@@ -210,14 +210,12 @@ Partial Module RasterHelpers
     ''' </summary>
     Public Function ETG_GetNoDataValue(ByVal pRaster As ESRI.ArcGIS.Geodatabase.IRaster, Optional ByVal iBand As Integer = 0) As Double
         'Purpose: This function obtains the nodata value of a raster band
-        Dim dTemp As Double
         Dim pRasterProps As ESRI.ArcGIS.DataSourcesRaster.IRasterProps
 
         Try
 
             pRasterProps = pRaster
-            dTemp = pRasterProps.NoDataValue(iBand)
-            ETG_GetNoDataValue = dTemp
+            ETG_GetNoDataValue = pRasterProps.NoDataValue(iBand)
 
         Catch
 
@@ -671,7 +669,7 @@ Partial Module RasterHelpers
                     Case "F32"
                         pRasterOutProps.NoDataValue = CSng(dNodataOut)
                     Case "F64"
-                        pRasterOutProps.NoDataValue = CDbl(dNodataOut)
+                        pRasterOutProps.NoDataValue = dNodataOut
                 End Select
 
                 'Set a reference point for the upper left corner of output band
@@ -745,7 +743,7 @@ Partial Module RasterHelpers
 
                             ' + binds tighter than &, so the band number is shown counting from 1,
                             ' e.g. "Band: 1 of 3".
-                            pStepProg.Message = "Band: " & lSavedBand + 1 & " of " & iBands & vbNewLine & "Block: " & CStr(lRepNum) & " of " & iOutBytes & vbNewLine
+                            pStepProg.Message = "Band: " & lSavedBand + 1 & " of " & iBands & vbNewLine & "Block: " & lRepNum & " of " & iOutBytes & vbNewLine
                             bContinue = pTrackCan.Continue
                             pStepProg.Step()
                             ' Exit For leaves only the column loop, and the row loop keeps
@@ -838,7 +836,7 @@ Partial Module RasterHelpers
                                             ao.SetValue(CSng(dNodataOut), iXFromLocation, iYFromLocation)
 
                                         Case "F64"
-                                            ao.SetValue(CDbl(dNodataOut), iXFromLocation, iYFromLocation)
+                                            ao.SetValue(dNodataOut, iXFromLocation, iYFromLocation)
 
                                     End Select
 
@@ -918,12 +916,12 @@ Partial Module RasterHelpers
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
-                                                ao.SetValue(CDbl(dInValue), iXFromLocation, iYFromLocation)
+                                                ao.SetValue(dInValue, iXFromLocation, iYFromLocation)
                                             Else
 
                                                 'We've already tested and know that the cell is not nodata
                                                 'and that we can copy it without a rangechange
-                                                ao.SetValue(CDbl(dInValue), iXFromLocation, iYFromLocation)
+                                                ao.SetValue(dInValue, iXFromLocation, iYFromLocation)
                                             End If
 
                                     End Select
@@ -1026,7 +1024,7 @@ Partial Module RasterHelpers
             ' The iCase value added to the procedure name marks the stage that failed, e.g.
             ' ETG_Change_type.503 for the input read. The codes are markers only, and their
             ' numbers do not follow the order of the steps.
-            LogWriter.ET_WriteLogEntry(Err.Description & GeoHelpers.ET_GetVerString(), "ETG_Change_type." & CStr(iCase), False)
+            LogWriter.ET_WriteLogEntry(Err.Description & GeoHelpers.ET_GetVerString(), "ETG_Change_type." & iCase, False)
             ETG_ChangeDataType = Nothing
 
         Finally

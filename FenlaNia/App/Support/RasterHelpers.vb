@@ -44,12 +44,10 @@ Partial Module RasterHelpers
         Try
 
             Dim pFact As Type
-            Dim pObj As Object
             Dim pWSfact As IWorkspaceFactory
 
             ' The factory is created from its ProgID at run time instead of with New.
-            pObj = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
-            pWSfact = pObj
+            pWSfact = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
             ' The second argument is a parent window handle; 0 means no parent window for any
             ' dialog.
             ETG_OpenRasterWorkspace = pWSfact.OpenFromFile(sDir, 0)
@@ -184,10 +182,8 @@ Partial Module RasterHelpers
 
 		Try
             ' New raster Ws factory
-            Dim pObj As Object
             Dim pFact As Type
-            pObj = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
-            pWorkspaceFact = pObj
+            pWorkspaceFact = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
             ' For this format a request for double pixels is changed to float before the dataset
             ' is created, so callers asking for double get single precision here.
             If sFormat = "ERDAS IMAGINE" Then
@@ -275,8 +271,7 @@ Partial Module RasterHelpers
 		Try
             ' The cell value is turned into text and trimmed; an empty result means the cell holds
             ' no value, and dNodata is returned instead.
-            Dim i As Integer = Len(Trim(pPB.GetVal(band, x, y)))
-            If i <> 0 Then
+            If Len(Trim(pPB.GetVal(band, x, y))) <> 0 Then
                 ETG_GetPBVal = pPB.GetVal(band, x, y)
             Else
                 ETG_GetPBVal = dNodata
@@ -373,7 +368,7 @@ Partial Module RasterHelpers
 						PROGRESS_DEF_TITLE, PROGRESS_DEF_MSG, True)
 
 			For i = 0 To pRasterBandColl.Count - 1
-				pStepProg.Message = PROGRESS_STATSMSG & CStr(i + 1) & "/" & CStr(nTotBand)
+				pStepProg.Message = PROGRESS_STATSMSG & i + 1 & "/" & nTotBand
                 bRet = pTrackCancel.Continue
                 pStepProg.Step()
                 ' Continue is read and the bar stepped before this test, so a cancel stops the
@@ -389,8 +384,7 @@ Partial Module RasterHelpers
                 pRasterStats.Recalculate()
             Next
 0:          If Not bRet Then
-                Dim oMsg2 As String = "User cancelled"
-                Dim oMsg3 As String = "" : ET_WriteLogEntry(oMsg2, oMsg3, False)
+                ET_WriteLogEntry("User cancelled", "", False)
                 Exit Sub
             End If
 
@@ -412,8 +406,7 @@ Partial Module RasterHelpers
 			End If
 1:
         Catch
-            Dim oMsg2 As String = "Error building pyramids" : Dim oMsg3 As String = "ETG_CalcStats"
-            Dim oRet As Boolean = ET_WriteLogEntry(oMsg2, oMsg3, False)
+            Dim oRet As Boolean = ET_WriteLogEntry("Error building pyramids", "ETG_CalcStats", False)
         Finally
             ' Runs on every exit, including a cancel, a pyramid skip or an error, so the progress
             ' dialog is always closed.
