@@ -501,19 +501,19 @@ Partial Module RasterHelpers
         Dim pPt As ESRI.ArcGIS.Geometry.IPoint
         Dim lNewXPos As Long
         Dim lNewYPos As Long
-        Dim pNewPoint As ESRI.ArcGIS.Geodatabase.IPnt
-        Dim iOutBytes As Integer
+        Dim pBlockSize As ESRI.ArcGIS.Geodatabase.IPnt
+        Dim iBlockCount As Integer
         Dim pOutRasterBandColl As ESRI.ArcGIS.DataSourcesRaster.IRasterBandCollection
-        Dim lSavedBand As Short
+        Dim iBand As Short
         Dim dNodataOut As Double
         Dim iPBXSize As Integer
         Dim iPBYSize As Integer
         Dim iYFromLocation As Integer
         Dim iXFromLocation As Integer
-        Dim pPBNewPnt As ESRI.ArcGIS.Geodatabase.IPnt
-        Dim bSkipProgress As Boolean
-        Dim iXInOrigin As Integer
-        Dim iYInOrigin As Integer
+        Dim pInBlockSize As ESRI.ArcGIS.Geodatabase.IPnt
+        Dim bResized As Boolean
+        Dim iBlockWidth As Integer
+        Dim iBlockHeight As Integer
         Dim pPixelBlock As ESRI.ArcGIS.DataSourcesRaster.IPixelBlock3
         Dim pInPixelBlock As ESRI.ArcGIS.Geodatabase.IPixelBlock
         Dim pPBOutPnt As ESRI.ArcGIS.Geodatabase.IPnt
@@ -529,7 +529,7 @@ Partial Module RasterHelpers
         Dim pTrackCan As ESRI.ArcGIS.esriSystem.ITrackCancel = Nothing
         Dim pOutEnv As ESRI.ArcGIS.Geometry.IEnvelope = Nothing
         Dim dInValue As Double
-        Dim ao As System.Array
+        Dim vaOut As System.Array
         Dim iCase As Long
         Dim sMsg As String
         Dim sProc As String
@@ -623,7 +623,7 @@ Partial Module RasterHelpers
             pOutRasterBandColl = pOutDS
 
             'Cycle through each band copying the data
-            For lSavedBand = 0 To iBands - 1
+            For iBand = 0 To iBands - 1
                 iCase = 1
 
                 ' The copy goes on even when this check fails. The call still has to run because
@@ -631,7 +631,7 @@ Partial Module RasterHelpers
                 ' that do not fit the output type become nodata in the cell loop. If the call
                 ' fails before it picks an output nodata value, dNodataOut keeps the value from
                 ' the previous band, or 0 on the first band.
-                bRet = ETG_CanChangeType(pRasterIn, lSavedBand, sOutType, dNodata, dNodataOut)
+                bRet = ETG_CanChangeType(pRasterIn, iBand, sOutType, dNodata, dNodataOut)
                 If Not (bRet) Then
 
                     'Handle an error
@@ -645,7 +645,7 @@ Partial Module RasterHelpers
 
                 'Get Destination Raster Band
                 'ranges from 0 to iBands-1
-                pPBRawPixels = RasterHelpers.ETG_GetRawPixels(pOutDS, lSavedBand)
+                pPBRawPixels = RasterHelpers.ETG_GetRawPixels(pOutDS, iBand)
                 If pPBRawPixels Is Nothing Then
                     sMsg = "Error obtaining output image raster band"
                     sProc = "ETG_ChangeDataType"
@@ -677,29 +677,29 @@ Partial Module RasterHelpers
                 pPBOutPnt = New ESRI.ArcGIS.Geodatabase.Pnt
 
                 'The maximum chunk size when reading chunks
-                iXInOrigin = 1024
+                iBlockWidth = 1024
                 ' Blocks are at most 1024 x 1024 pixels. A raster smaller than that in one
                 ' direction is read as a single block in that direction.
-                If lCol < iXInOrigin Then
-                    iXInOrigin = lCol
+                If lCol < iBlockWidth Then
+                    iBlockWidth = lCol
                 End If
 
                 'Assume 1024 by 1024 chunks reading
-                iYInOrigin = 1024
+                iBlockHeight = 1024
 
                 'Make sure grid is big enough
-                If lRow < iYInOrigin Then
-                    iYInOrigin = lRow
+                If lRow < iBlockHeight Then
+                    iBlockHeight = lRow
                 End If
 
                 'Size of the chunks
-                pNewPoint = New ESRI.ArcGIS.Geodatabase.Pnt
+                pBlockSize = New ESRI.ArcGIS.Geodatabase.Pnt
 
-                pNewPoint.X = iXInOrigin
-                pNewPoint.Y = iYInOrigin
+                pBlockSize.X = iBlockWidth
+                pBlockSize.Y = iBlockHeight
 
                 'Compute the total number of chunks
-                iOutBytes = System.Math.Round(lCol / iXInOrigin + 0.49) * System.Math.Round(lRow / iYInOrigin + 0.49)
+                iBlockCount = System.Math.Round(lCol / iBlockWidth + 0.49) * System.Math.Round(lRow / iBlockHeight + 0.49)
 
                 'Display a progress indicator
                 System.Windows.Forms.Application.DoEvents()
@@ -725,7 +725,7 @@ Partial Module RasterHelpers
                     pStepProg = pProgDiag
                     With pStepProg
                         .MinRange = 0
-                        .MaxRange = iOutBytes
+                        .MaxRange = iBlockCount
                         .StepValue = 1
                     End With
                 End If
@@ -733,17 +733,17 @@ Partial Module RasterHelpers
                 'Write Rows
                 iCase = 5
                 lRepNum = 1
-                For lNewYPos = 0 To (lRow - 1) Step iYInOrigin
+                For lNewYPos = 0 To (lRow - 1) Step iBlockHeight
 
                     'Write Columns
-                    For lNewXPos = 0 To (lCol - 1) Step iXInOrigin
+                    For lNewXPos = 0 To (lCol - 1) Step iBlockWidth
 
                         'The chunks will be variable length
                         If Not bSilent Then
 
                             ' + binds tighter than &, so the band number is shown counting from 1,
                             ' e.g. "Band: 1 of 3".
-                            pStepProg.Message = "Band: " & lSavedBand + 1 & " of " & iBands & vbNewLine & "Block: " & lRepNum & " of " & iOutBytes & vbNewLine
+                            pStepProg.Message = "Band: " & iBand + 1 & " of " & iBands & vbNewLine & "Block: " & lRepNum & " of " & iBlockCount & vbNewLine
                             bContinue = pTrackCan.Continue
                             pStepProg.Step()
                             ' Exit For leaves only the column loop, and the row loop keeps
@@ -757,46 +757,46 @@ Partial Module RasterHelpers
                         End If
 
                         'Assume chunk reading
-                        If lCol - lNewXPos <= iXInOrigin Then
+                        If lCol - lNewXPos <= iBlockWidth Then
 
                             'The value was less that the number of pixels
-                            pNewPoint.X = lCol - lNewXPos
-                            iPBXSize = pNewPoint.X
+                            pBlockSize.X = lCol - lNewXPos
+                            iPBXSize = pBlockSize.X
 
                         Else
                             'The value can be a full row length
-                            iPBXSize = iXInOrigin
+                            iPBXSize = iBlockWidth
 
                         End If
-                        If lRow - lNewYPos <= iYInOrigin Then
-                            pNewPoint.Y = lRow - lNewYPos
-                            iPBYSize = pNewPoint.Y
+                        If lRow - lNewYPos <= iBlockHeight Then
+                            pBlockSize.Y = lRow - lNewYPos
+                            iPBYSize = pBlockSize.Y
 
                         Else
                             'The value can be a full column width
-                            iPBYSize = iYInOrigin
+                            iPBYSize = iBlockHeight
 
                         End If
 
                         'Define the output pixel block
                         iCase = 501
-                        pPixelBlock = pPBRawPixels.CreatePixelBlock(pNewPoint)
+                        pPixelBlock = pPBRawPixels.CreatePixelBlock(pBlockSize)
 
                         iCase = 502
                         ' The array is indexed (column, row), which is why every SetValue below
                         ' passes x before y.
-                        ao = pPixelBlock.PixelData(0)
+                        vaOut = pPixelBlock.PixelData(0)
 
                         'Read the matching block of the input raster
                         iCase = 503
                         pPnt = New ESRI.ArcGIS.Geodatabase.Pnt
                         pPnt.SetCoords(lNewXPos, lNewYPos)
-                        pPBNewPnt = New ESRI.ArcGIS.Geodatabase.Pnt
-                        pPBNewPnt.X = pNewPoint.X
-                        pPBNewPnt.Y = pNewPoint.Y
-                        ' The input block has the same size as the output block. lSavedBand is
+                        pInBlockSize = New ESRI.ArcGIS.Geodatabase.Pnt
+                        pInBlockSize.X = pBlockSize.X
+                        pInBlockSize.Y = pBlockSize.Y
+                        ' The input block has the same size as the output block. iBand is
                         ' passed to ETG_GetPBVal to pick the band being copied.
-                        pInPixelBlock = pRasterIn.CreatePixelBlock(pPBNewPnt)
+                        pInPixelBlock = pRasterIn.CreatePixelBlock(pInBlockSize)
                         ' Pixel positions count from the upper left of the raster. The input block
                         ' read at (lNewXPos, lNewYPos) therefore lines up with the output block
                         ' written at the same position below.
@@ -810,7 +810,7 @@ Partial Module RasterHelpers
                                 iCase = 506
                                 'The safeget functions will not generate errors
                                 'If a coordinate is outside of an image
-                                dInValue = RasterHelpers.ETG_GetPBVal(dNodata, pInPixelBlock, lSavedBand, iXFromLocation, iYFromLocation)
+                                dInValue = RasterHelpers.ETG_GetPBVal(dNodata, pInPixelBlock, iBand, iXFromLocation, iYFromLocation)
 
                                 'Set the cell's value
                                 iCase = 51
@@ -824,19 +824,19 @@ Partial Module RasterHelpers
                                     Select Case sOutType
 
                                         Case "U8"
-                                            ao.SetValue(CByte(dNodataOut), iXFromLocation, iYFromLocation)
+                                            vaOut.SetValue(CByte(dNodataOut), iXFromLocation, iYFromLocation)
 
                                         Case "I16"
-                                            ao.SetValue(CShort(dNodataOut), iXFromLocation, iYFromLocation)
+                                            vaOut.SetValue(CShort(dNodataOut), iXFromLocation, iYFromLocation)
 
                                         Case "I32"
-                                            ao.SetValue(CInt(dNodataOut), iXFromLocation, iYFromLocation)
+                                            vaOut.SetValue(CInt(dNodataOut), iXFromLocation, iYFromLocation)
 
                                         Case "F32"
-                                            ao.SetValue(CSng(dNodataOut), iXFromLocation, iYFromLocation)
+                                            vaOut.SetValue(CSng(dNodataOut), iXFromLocation, iYFromLocation)
 
                                         Case "F64"
-                                            ao.SetValue(dNodataOut, iXFromLocation, iYFromLocation)
+                                            vaOut.SetValue(dNodataOut, iXFromLocation, iYFromLocation)
 
                                     End Select
 
@@ -857,22 +857,22 @@ Partial Module RasterHelpers
                                             ' so 2.5 is written as 2. Values outside 0 to 255 were
                                             ' replaced by dNodataOut just above, and that value is
                                             ' 255 or 0, so CByte does not overflow.
-                                            ao.SetValue(CByte(dInValue), iXFromLocation, iYFromLocation)
+                                            vaOut.SetValue(CByte(dInValue), iXFromLocation, iYFromLocation)
                                         Case "I16"
                                             If dInValue < Short.MinValue Or dInValue > Short.MaxValue Then
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
-                                                ao.SetValue(CShort(dInValue), iXFromLocation, iYFromLocation)
+                                                vaOut.SetValue(CShort(dInValue), iXFromLocation, iYFromLocation)
                                             Else
 
                                                 'We've already tested and know that the cell is not nodata
                                                 'and that we can copy it without a rangechange
                                                 'Replace the value in the raster
                                                 If iDataType >= 10 Then
-                                                    ao.SetValue(CShort(System.Math.Round(dInValue, 0)), iXFromLocation, iYFromLocation)
+                                                    vaOut.SetValue(CShort(System.Math.Round(dInValue, 0)), iXFromLocation, iYFromLocation)
                                                 Else
-                                                    ao.SetValue(CShort(dInValue), iXFromLocation, iYFromLocation)
+                                                    vaOut.SetValue(CShort(dInValue), iXFromLocation, iYFromLocation)
                                                 End If
                                             End If
 
@@ -881,16 +881,16 @@ Partial Module RasterHelpers
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
-                                                ao.SetValue(CInt(dInValue), iXFromLocation, iYFromLocation)
+                                                vaOut.SetValue(CInt(dInValue), iXFromLocation, iYFromLocation)
                                             Else
 
                                                 'We've already tested and know that the cell is not nodata
                                                 'and that we can copy it without a rangechange
                                                 'Replace the value in the raster
                                                 If iDataType >= 10 Then
-                                                    ao.SetValue(CInt(System.Math.Round(dInValue, 0)), iXFromLocation, iYFromLocation)
+                                                    vaOut.SetValue(CInt(System.Math.Round(dInValue, 0)), iXFromLocation, iYFromLocation)
                                                 Else
-                                                    ao.SetValue(CInt(dInValue), iXFromLocation, iYFromLocation)
+                                                    vaOut.SetValue(CInt(dInValue), iXFromLocation, iYFromLocation)
                                                 End If
                                             End If
 
@@ -902,13 +902,13 @@ Partial Module RasterHelpers
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
-                                                ao.SetValue(CSng(dInValue), iXFromLocation, iYFromLocation)
+                                                vaOut.SetValue(CSng(dInValue), iXFromLocation, iYFromLocation)
                                             Else
 
                                                 'We've already tested and know that the cell is not nodata
                                                 'and that we can copy it without a rangechange
                                                 'Replace the value in the raster
-                                                ao.SetValue(CSng(dInValue), iXFromLocation, iYFromLocation)
+                                                vaOut.SetValue(CSng(dInValue), iXFromLocation, iYFromLocation)
                                             End If
 
                                         Case "F64"
@@ -916,12 +916,12 @@ Partial Module RasterHelpers
 
                                                 'Data are outside acceptable range
                                                 dInValue = dNodataOut
-                                                ao.SetValue(dInValue, iXFromLocation, iYFromLocation)
+                                                vaOut.SetValue(dInValue, iXFromLocation, iYFromLocation)
                                             Else
 
                                                 'We've already tested and know that the cell is not nodata
                                                 'and that we can copy it without a rangechange
-                                                ao.SetValue(dInValue, iXFromLocation, iYFromLocation)
+                                                vaOut.SetValue(dInValue, iXFromLocation, iYFromLocation)
                                             End If
 
                                     End Select
@@ -935,11 +935,11 @@ Partial Module RasterHelpers
                         iCase = 55
                         pPBOutPnt.X = lNewXPos
                         pPBOutPnt.Y = lNewYPos
-                        pPixelBlock.PixelData(0) = ao
+                        pPixelBlock.PixelData(0) = vaOut
                         pPBRawPixels.Write(pPBOutPnt, pPixelBlock)
 
                         'Clear the pixel blocks
-                        ao = Nothing
+                        vaOut = Nothing
                         pInPixelBlock = Nothing
 
                         lRepNum = lRepNum + 1
@@ -948,27 +948,27 @@ Partial Module RasterHelpers
 
                     'Set the pixel block back to full arrangement
                     iCase = 6
-                    bSkipProgress = False
+                    bResized = False
                     ' When lCol is not a multiple of the block width, each row ends on a narrow
-                    ' block and pNewPoint.X still holds that narrow width. It is widened back here
+                    ' block and pBlockSize.X still holds that narrow width. It is widened back here
                     ' so the next row starts with full-width blocks again.
-                    If pNewPoint.X <> iXInOrigin Then
-                        pNewPoint.X = iXInOrigin
-                        bSkipProgress = True
+                    If pBlockSize.X <> iBlockWidth Then
+                        pBlockSize.X = iBlockWidth
+                        bResized = True
                     End If
-                    If lRow - lNewYPos < iYInOrigin Then
+                    If lRow - lNewYPos < iBlockHeight Then
 
                         'Found a change of length
-                        pNewPoint.Y = lRow - lNewYPos
-                        bSkipProgress = True
+                        pBlockSize.Y = lRow - lNewYPos
+                        bResized = True
                     End If
-                    If bSkipProgress Then
+                    If bResized Then
 
                         'Change the size of the pixel block
-                        pPixelBlock = pPBRawPixels.CreatePixelBlock(pNewPoint)
+                        pPixelBlock = pPBRawPixels.CreatePixelBlock(pBlockSize)
 
                         'Assign the cache to the pixel block
-                        ao = pPixelBlock.PixelData(0)
+                        vaOut = pPixelBlock.PixelData(0)
                     End If
                     iCase = 61
 
@@ -1000,7 +1000,7 @@ Partial Module RasterHelpers
 
                 'read a raster band at a time
                 iCase = 8
-                pRasterOutBand = pOutRasterBandColl.Item(lSavedBand)
+                pRasterOutBand = pOutRasterBandColl.Item(iBand)
 
                 'Change does not have intrinsic no data information
                 pRasterOutStats = pRasterOutBand.Statistics
@@ -1038,7 +1038,7 @@ Partial Module RasterHelpers
             pTrackCan = Nothing
             pProgFact = Nothing
             pProgDiag = Nothing
-            ao = Nothing
+            vaOut = Nothing
             ' Clearing pOutDS here does not clear the return value, which already holds its own
             ' reference to the dataset.
             pOutDS = Nothing
@@ -1047,8 +1047,8 @@ Partial Module RasterHelpers
             pPixelBlock = Nothing
             pInPixelBlock = Nothing
             pPBOutPnt = Nothing
-            pNewPoint = Nothing
-            pPBNewPnt = Nothing
+            pBlockSize = Nothing
+            pInBlockSize = Nothing
             If pPBOutCache IsNot Nothing Then pPBRawPixels.ReturnCache(pPBOutCache)
             pPBOutCache = Nothing
             pOutRasterBandColl = Nothing
@@ -1105,10 +1105,10 @@ Partial Module RasterHelpers
         Dim iCount As Integer
         Dim pFromColor As ESRI.ArcGIS.Display.IColor
         Dim pToColor As ESRI.ArcGIS.Display.IColor
-        Dim pRandColRamp As ESRI.ArcGIS.Display.IAlgorithmicColorRamp
+        Dim pColorRamp As ESRI.ArcGIS.Display.IAlgorithmicColorRamp
         Dim pRres As ESRI.ArcGIS.Carto.IRasterRenderer
         Dim pRasterRen As ESRI.ArcGIS.Carto.IRasterClassifyColorRampRenderer
-        Dim pStretch As Boolean
+        Dim bRampOK As Boolean
         Dim pRSym As ESRI.ArcGIS.Display.ISimpleFillSymbol
 
         Const iNum As Integer = 9
@@ -1122,12 +1122,12 @@ Partial Module RasterHelpers
             'Create intermediate colors and a ramp for the symbology
             pToColor = New ESRI.ArcGIS.Display.RgbColor
             pToColor.RGB = RGB(255, 0, 0)
-            pRandColRamp = New ESRI.ArcGIS.Display.AlgorithmicColorRamp
-            pRandColRamp.Size = iNum
-            pRandColRamp.FromColor = pFromColor
-            pRandColRamp.ToColor = pToColor
-            pStretch = True
-            pRandColRamp.CreateRamp(pStretch)
+            pColorRamp = New ESRI.ArcGIS.Display.AlgorithmicColorRamp
+            pColorRamp.Size = iNum
+            pColorRamp.FromColor = pFromColor
+            pColorRamp.ToColor = pToColor
+            bRampOK = True
+            pColorRamp.CreateRamp(bRampOK)
 
             'Set colors for class breaks raster renderer
             pRasterRen = New ESRI.ArcGIS.Carto.RasterClassifyColorRampRenderer
@@ -1142,7 +1142,7 @@ Partial Module RasterHelpers
 
             For iCount = 0 To pRasterRen.ClassCount - 1
 
-                pRSym.Color = pRandColRamp.Color(iCount)
+                pRSym.Color = pColorRamp.Color(iCount)
                 pRasterRen.Symbol(iCount) = pRSym
 
             Next
@@ -1327,7 +1327,7 @@ Partial Module RasterHelpers
         Dim dClose As Double
         Dim dDiff As Double
 
-        Dim dTemp As Double
+        Dim dRatio As Double
         dClose = 0.0000000001
 
         Try
@@ -1343,9 +1343,9 @@ Partial Module RasterHelpers
                 End If
 
             Else
-                dTemp = dVal / dNodata
+                dRatio = dVal / dNodata
 
-                If Math.Abs(1.0 - dTemp) < dClose Then
+                If Math.Abs(1.0 - dRatio) < dClose Then
                     'The output cell is nodata
                     isNodata = True
 

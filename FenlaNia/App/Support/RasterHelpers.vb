@@ -373,7 +373,7 @@ Partial Module RasterHelpers
                 pStepProg.Step()
                 ' Continue is read and the bar stepped before this test, so a cancel stops the
                 ' work before the current band is touched.
-                If bRet = False Then GoTo 0
+                If bRet = False Then GoTo BandsDone
 
                 pRasterBand = pRasterBandColl.Item(i)
                 pRasterStats = pRasterBand.Statistics
@@ -383,7 +383,7 @@ Partial Module RasterHelpers
                 End If
                 pRasterStats.Recalculate()
             Next
-0:          If Not bRet Then
+BandsDone:  If Not bRet Then
                 ET_WriteLogEntry("User cancelled", "", False)
                 Exit Sub
             End If
@@ -401,10 +401,10 @@ Partial Module RasterHelpers
 				pPyramid = pRDS
 				' Existing pyramids are left as they are; the jump skips Create and still reaches
 				' the Finally block.
-				If pPyramid.Present Then GoTo 1
+				If pPyramid.Present Then GoTo PyramidsDone
 				pPyramid.Create()
 			End If
-1:
+PyramidsDone:
         Catch
             Dim oRet As Boolean = ET_WriteLogEntry("Error building pyramids", "ETG_CalcStats", False)
         Finally
