@@ -96,13 +96,13 @@ Public Class frmETG_RasterCalc
 
     ''' <summary>True when every raster given lies on A's grid: cell size, lower-left corner and size.</summary>
     Private Shared Function OnGridOf(ByVal pRA As IRaster, ByVal pRasters() As IRaster) As Boolean
-        Dim pSR As ISpatialReference2 = Nothing, t As rstPixelType, dNoData, dCell, dX, dY As Double, nC, nR As Integer, pEnv As IEnvelope = Nothing
-        RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSR, t, dNoData, dCell, dX, dY, nC, nR, pEnv)
-        For Each pR In pRasters
-            Dim dCell2, dX2, dY2 As Double, nC2, nR2 As Integer
-            If pR Is Nothing Then Continue For
-            RasterHelpers.ETG_GetGridParamsFromRaster(pR, pSR, t, dNoData, dCell2, dX2, dY2, nC2, nR2, pEnv)
-            If dCell2 <> dCell Or dX2 <> dX Or dY2 <> dY Or nC2 <> nC Or nR2 <> nR Then Return False
+        Dim pSR As ISpatialReference2 = Nothing, ePixelType As rstPixelType, dNoData, dCell, dX, dY As Double, nCols, nRows As Integer, pEnv As IEnvelope = Nothing
+        RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSR, ePixelType, dNoData, dCell, dX, dY, nCols, nRows, pEnv)
+        For Each pRaster In pRasters
+            Dim dCell2, dX2, dY2 As Double, nCols2, nRows2 As Integer
+            If pRaster Is Nothing Then Continue For
+            RasterHelpers.ETG_GetGridParamsFromRaster(pRaster, pSR, ePixelType, dNoData, dCell2, dX2, dY2, nCols2, nRows2, pEnv)
+            If dCell2 <> dCell Or dX2 <> dX Or dY2 <> dY Or nCols2 <> nCols Or nRows2 <> nRows Then Return False
         Next
         Return True
     End Function
@@ -118,21 +118,21 @@ Public Class frmETG_RasterCalc
     End Function
 
     Private Sub Calculate(ByVal sender As Object, ByVal e As EventArgs)
-        Dim pR(3) As IRaster, pRDS As IRasterDataset2 = Nothing
+        Dim pRasters(3) As IRaster, pRDS As IRasterDataset2 = Nothing
         For i As Integer = 0 To 3
-            pR(i) = RasterOf(i)
+            pRasters(i) = RasterOf(i)
         Next
-        If Not InputsReady(pR(0)) Then Return
-        If OnGridOf(pR(0), pR) And InStr(LCase(txtExpression.Text), ResourceStrings.uj(87095)) = 0 Then
+        If Not InputsReady(pRasters(0)) Then Return
+        If OnGridOf(pRasters(0), pRasters) And InStr(LCase(txtExpression.Text), ResourceStrings.uj(87095)) = 0 Then
             ' Every input on A's grid: the output is made over A's grid and filled in place.
-            Dim pSR As ISpatialReference2 = Nothing, t As rstPixelType, dNoData, dCell, dX, dY As Double, nC, nR As Integer, pEnv As IEnvelope = Nothing
-            RasterHelpers.ETG_GetGridParamsFromRaster(pR(0), pSR, t, dNoData, dCell, dX, dY, nC, nR, pEnv)
+            Dim pSR As ISpatialReference2 = Nothing, ePixelType As rstPixelType, dNoData, dCell, dX, dY As Double, nCols, nRows As Integer, pEnv As IEnvelope = Nothing
+            RasterHelpers.ETG_GetGridParamsFromRaster(pRasters(0), pSR, ePixelType, dNoData, dCell, dX, dY, nCols, nRows, pEnv)
             Dim pOrigin As IPoint = New PointClass
             pOrigin.PutCoords(dX, dY)
-            pRDS = RasterHelpers.ETG_CreateRasterDataset(txtDir.Text, Trim(txtName.Text), CStr(cboFormat.SelectedItem), pOrigin, nC, nR, dCell, rstPixelType.PT_FLOAT, pSR, chkPerm.Checked, 1)
-            If Not pRDS Is Nothing AndAlso Not RasterCalculator.ETG_CalcRasters(pR(0), pR(1), pR(2), pR(3), pRDS, txtExpression.Text, chkInt.Checked) Then pRDS = Nothing
+            pRDS = RasterHelpers.ETG_CreateRasterDataset(txtDir.Text, Trim(txtName.Text), CStr(cboFormat.SelectedItem), pOrigin, nCols, nRows, dCell, rstPixelType.PT_FLOAT, pSR, chkPerm.Checked, 1)
+            If Not pRDS Is Nothing AndAlso Not RasterCalculator.ETG_CalcRasters(pRasters(0), pRasters(1), pRasters(2), pRasters(3), pRDS, txtExpression.Text, chkInt.Checked) Then pRDS = Nothing
         Else
-            pRDS = RasterCalculator.ETG_CalcRastersA(txtDir.Text, Trim(txtName.Text), CStr(cboFormat.SelectedItem), pR(0), pR(1), pR(2), pR(3), txtExpression.Text, chkPerm.Checked, chkInt.Checked)
+            pRDS = RasterCalculator.ETG_CalcRastersA(txtDir.Text, Trim(txtName.Text), CStr(cboFormat.SelectedItem), pRasters(0), pRasters(1), pRasters(2), pRasters(3), txtExpression.Text, chkPerm.Checked, chkInt.Checked)
         End If
         AddResult(pRDS)
     End Sub
