@@ -63,7 +63,7 @@ Namespace App.Support
             Dim pPixelBlockC As IPixelBlock = Nothing, pPixelBlockD As IPixelBlock = Nothing
             Dim pParsr As Parser
             Dim ActVarA As New ParserVariable, ActVarB As New ParserVariable, ActVarC As New ParserVariable, ActVarD As New ParserVariable
-            Dim bRead_Ok As Boolean
+            Dim bFinalizeOk As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
             Dim sEvalTest As String
@@ -468,7 +468,7 @@ Namespace App.Support
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
 
                 ' Build UFR and Pyramid files
-                bRead_Ok = CoreHolder.gv.ETS_Finalize2(pRDS)
+                bFinalizeOk = CoreHolder.gv.ETS_Finalize2(pRDS)
 
                 'Statistics section:
                 pRasterBandCollection = pRDS
@@ -550,7 +550,7 @@ Namespace App.Support
             Dim pPixelBlockOut As IPixelBlock3 'Used to access individual pixels in block
             Dim vaOut As System.Array, varSValue As Object
             Dim pEnvA As IEnvelope = Nothing, pEnvB As IEnvelope = Nothing, pEnvC As IEnvelope = Nothing, pEnvD As IEnvelope = Nothing
-            Dim envelopeENew As IEnvelope
+            Dim pEnvShared As IEnvelope
             Dim lXoffsetA As Integer, lYoffsetA As Integer
             Dim lXoffsetB As Integer, lYoffsetB As Integer
             Dim lXoffsetC As Integer, lYoffsetC As Integer
@@ -562,7 +562,7 @@ Namespace App.Support
             Dim ActVarA As New ParserVariable, ActVarB As New ParserVariable
             Dim ActVarC As New ParserVariable, ActVarD As New ParserVariable
             Dim ActVarANoData As New ParserVariable
-            Dim pRDS As IRasterDataset2, pRDSRes As IRasterDataset2, bRead_Ok As Boolean
+            Dim pRDS As IRasterDataset2, pRDSRes As IRasterDataset2, bFinalizeOk As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
             Dim sEvalTest As String, ETgResult As Single
@@ -603,10 +603,10 @@ Namespace App.Support
                 ' can refer to it; it is never changed per cell.
                 ActVarANoData.Value = dNoDataA
                 ActVarA.Value = 1.0#
-                ' envelopeENew refers to the same envelope object as pEnvA, not a copy. Each
+                ' pEnvShared refers to the same envelope object as pEnvA, not a copy. Each
                 ' Intersect below therefore shrinks both to the area shared so far, so pEnvA no
                 ' longer holds A's full extent after this point.
-                envelopeENew = pEnvA
+                pEnvShared = pEnvA
 
                 If Not pRB Is Nothing Then
                     bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
@@ -639,10 +639,10 @@ Namespace App.Support
                     pParsr.DefineVar(ResourceStrings.uj(86923), ActVarB) : ActVarB.Value = 1.0#
                     ' Intersect changes the envelope in place. Example: A over x 0 to 1000 and B
                     ' over x 500 to 1500 leave x 500 to 1000, and C and D narrow it further.
-                    envelopeENew.Intersect(pEnvB)
+                    pEnvShared.Intersect(pEnvB)
                     ' An empty intersection means the inputs share no cells and nothing can be
                     ' computed.
-                    If envelopeENew.IsEmpty Then
+                    If pEnvShared.IsEmpty Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(87165), ResourceStrings.uj(86775), False)
                         Return Nothing
                     End If
@@ -670,8 +670,8 @@ Namespace App.Support
                     ' Raster C now has the cell size of raster A
                     bRasterCHasData = True
                     pParsr.DefineVar(ResourceStrings.uj(86926), ActVarC) : ActVarC.Value = 1.0#
-                    envelopeENew.Intersect(pEnvC)
-                    If envelopeENew.IsEmpty Then
+                    pEnvShared.Intersect(pEnvC)
+                    If pEnvShared.IsEmpty Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(87165), ResourceStrings.uj(86775), False)
                         Return Nothing
                     End If
@@ -698,8 +698,8 @@ Namespace App.Support
                     End If
                     bRasterDHasData = True
                     pParsr.DefineVar(ResourceStrings.uj(86929), ActVarD) : ActVarD.Value = 1.0#
-                    envelopeENew.Intersect(pEnvD)
-                    If envelopeENew.IsEmpty Then
+                    pEnvShared.Intersect(pEnvD)
+                    If pEnvShared.IsEmpty Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(87165), ResourceStrings.uj(86775), False)
                         Return Nothing
                     End If
@@ -710,8 +710,8 @@ Namespace App.Support
                 ' In arrays: lXoffsetA-D, lYoffsetA-D Offset left corner of A for later use
                 ' in PBlock segments
 
-                dEnvelopeLeft = envelopeENew.LowerLeft.X
-                dEnvelopeBottom = envelopeENew.LowerLeft.Y
+                dEnvelopeLeft = pEnvShared.LowerLeft.X
+                dEnvelopeBottom = pEnvShared.LowerLeft.Y
                 ' Every offset is divided by A's cell size. That holds for B, C and D only because
                 ' any input with another cell size was resampled to A's above.
                 lXoffsetA = RasterHelpers.ETG_GetOffset(dXA - dEnvelopeLeft, dCellSizeA)
@@ -731,7 +731,7 @@ Namespace App.Support
 
                 ' Get the output raster dimensions
                 ' ---------------------------------------------------------------------
-                bResult = RasterHelpers.ETG_GetGridParamsFromEnvelope(envelopeENew, dCellSizeA, dOutY, dOutX, ncols, nrows)
+                bResult = RasterHelpers.ETG_GetGridParamsFromEnvelope(pEnvShared, dCellSizeA, dOutY, dOutX, ncols, nrows)
                 ' Offsets from ETG_GetOffset are measured between lower-left corners, but
                 ' pixel-block reads take a column and row counted from the top-left. This turns
                 ' each row offset into the top row of the shared extent within that input. For
@@ -1064,7 +1064,7 @@ Namespace App.Support
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
 
                 ' Build UFR and Pyramid files
-                bRead_Ok = CoreHolder.gv.ETS_Finalize2(pRDS)
+                bFinalizeOk = CoreHolder.gv.ETS_Finalize2(pRDS)
 
                 'Statistics section:
                 iStep = 92
@@ -1138,7 +1138,7 @@ Namespace App.Support
             Dim pEnvA As IEnvelope = Nothing, pEnvB As IEnvelope = Nothing
             Dim pBlockSize As IPnt, pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
             Dim varTmp As Object
-            Dim pRDS As IRasterDataset2, bRead_Ok As Boolean
+            Dim pRDS As IRasterDataset2, bFinalizeOk As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
             Dim SSep As String
@@ -1469,7 +1469,7 @@ Namespace App.Support
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
 
                 ' Build UFR and Pyramid files
-                bRead_Ok = CoreHolder.gv.ETS_Finalize2(pRDS2)
+                bFinalizeOk = CoreHolder.gv.ETS_Finalize2(pRDS2)
 
                 'Statistics section:
                 pRasterBandCollection = pRDS2
