@@ -69,8 +69,8 @@ Module ClassBreaksProvider
 
     ''' <summary>The class text as the slope renderer labels it: "0 - 10", or "> 20" for the top class.</summary>
     Private Function ClassText(ByVal lower As Double, ByVal upper As Double) As String
-        If upper = TopBound Then Return "> " & CStr(lower)
-        Return CStr(lower) & " - " & CStr(upper)
+        If upper = TopBound Then Return "> " & lower
+        Return lower & " - " & upper
     End Function
 End Module
 End Namespace
