@@ -53,27 +53,27 @@ Namespace App.Support
             Dim rows, cols As Integer   ' Number of rows and columns of a pixel block
             Dim lResC, lResR As Integer ' Number of columns and rows used in the current pixel block
             Dim dValA, dValB, dValC, dValD As Double    ' Value of variables A, B,C,D
-            Dim pPntL As IPnt, p As IPnt
-            Dim bRead3 As Boolean
-            Dim pPixelBlockA3 As IPixelBlock3, bSuccess As Boolean
-            Dim vaA As System.Array
+            Dim pPntL As IPnt, pPntOut As IPnt
+            Dim bResized As Boolean
+            Dim pPixelBlockOut As IPixelBlock3, bSuccess As Boolean
+            Dim vaOut As System.Array
             Dim pEnvA As IEnvelope, pEnvB As IEnvelope, pEnvC As IEnvelope, pEnvD As IEnvelope
-            Dim pPntr As IPnt
+            Dim pBlockSize As IPnt
             Dim pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
             Dim pPixelBlockC As IPixelBlock = Nothing, pPixelBlockD As IPixelBlock = Nothing
             Dim pParsr As Parser
             Dim ActVarA As New ParserVariable, ActVarB As New ParserVariable, ActVarC As New ParserVariable, ActVarD As New ParserVariable
-            Dim bRead_Ok As Boolean
+            Dim bFinalizeOk As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
-            Dim SSep As String, sEvalTest As String
+            Dim sEvalTest As String
             Dim pRasterPropsOut As IRasterProps
-            Dim ESRIjunk As stdole.IUnknown, pRawPixelsOut As IRawPixels
-            Dim varSValue As Object, Ph1 As Double
+            Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
+            Dim varSValue As Object
             Dim pProgDialog2 As IProgressDialog2, pProgressdialogFact As IProgressDialogFactory
             Dim ETgResult As Single, pStepProg As IStepProgressor, pTrackCancel As ITrackCancel
             Dim bOK As Boolean
-            Dim iz As Long = 1
+            Dim iStep As Long = 1
 
             pEnvA = Nothing : pEnvB = Nothing : pEnvC = Nothing : pEnvD = Nothing
             pProgDialog2 = Nothing : pStepProg = Nothing : pTrackCancel = Nothing
@@ -88,9 +88,7 @@ Namespace App.Support
             Try
 
                 'Define Parser object class
-                SSep = GeoHelpers.ET_GetDecimalSign()
-
-                pParsr = ExpressionEvaluator.fy(SSep)
+                pParsr = ExpressionEvaluator.CreateParser(GeoHelpers.ET_GetDecimalSign())
 
                 ' Establishing pseudo-variables with the single pixel values
                 ' ----------------------------------------------------------
@@ -100,7 +98,7 @@ Namespace App.Support
                 'pseudo-variables are defined here.
 
                 ' Get the grid parameters (raster dimensions, cell size, SR etc.
-                bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
+                bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
                     dNoDataA, dCellSizeA, dXA, dYA, lPblockXA, lPblockYA, pEnvA, 0)
                 If bResult = False Then Return False
                 ' A's variable is always bound; B, C and D are bound only when their rasters are
@@ -108,7 +106,7 @@ Namespace App.Support
                 pParsr.DefineVar(ResourceStrings.uj(86659), ActVarA) : ActVarA.Value = 1.0#
 
                 If Not pRB Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                         dNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     ' The spatial reference is checked before the grid geometry; a mismatch logs
                     ' and ends the run, and the same rule applies to C and D.
@@ -131,7 +129,7 @@ Namespace App.Support
                 End If
 
                 If Not pRC Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
                         dNoDataC, dCellSizeC, dXC, dYC, lPblockXC, lPblockYC, pEnvC, 0)
                     If GeoHelpers.ET_CompareSrefs(pSRA, pSRC) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -148,7 +146,7 @@ Namespace App.Support
                     bRasterCHasData = False
                 End If
                 If Not pRD Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
                         dNoDataD, dCellSizeD, dXD, dYD, lPblockXD, lPblockYD, pEnvD, 0)
                     If GeoHelpers.ET_CompareSrefs(pSRA, pSRD) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -177,8 +175,7 @@ Namespace App.Support
                 ' passed, raise its error here inside the Try. That happens before the output
                 ' cache is taken or any block is written; the result itself is only turned into a
                 ' string.
-                Ph1 = pParsr.Eval()
-                sEvalTest = Ph1.ToString
+                sEvalTest = pParsr.Eval().ToString
 
                 ' Load rasterdataset with write access
                 pRawPixelsOut = RasterHelpers.ETG_GetRawPixels(pRDS, 0)
@@ -188,7 +185,7 @@ Namespace App.Support
                 End If
                 ' AcquireCache and ReturnCache enclose all writes. Blocks are written into the
                 ' cache, and the cache is flushed by ReturnCache after the loops.
-                ESRIjunk = pRawPixelsOut.AcquireCache
+                pCache = pRawPixelsOut.AcquireCache
 
                 ' Prepare RasterProperties interface
                 pRasterPropsOut = pRawPixelsOut        ' Cast the RasterProps from the PixelBlock object
@@ -196,7 +193,7 @@ Namespace App.Support
                 ' Set the NoData Value
                 ' -------------------
                 ' Set NoData property of output raster dataset raster to NoData.
-                iz = 2
+                iStep = 2
                 ' When the pixel types differ, A's NoData as Single becomes the output NoData.
                 If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasData And rstPixelTypA <> rstPixelTypD) Then
                     varSValue = CSng(dNoDataA)
@@ -217,23 +214,23 @@ Namespace App.Support
                         End Select
                     End If
                 End If
-                iz = 3
+                iStep = 3
                 ' The NoData value is set before any block is written; the missing cells below are
                 ' filled with this same value.
                 pRasterPropsOut.NoDataValue = varSValue
 
                 ' Set up output dimensions
                 '-------------------------
-                iz = 31
-                p = New PntClass
-                ' Blocks are 1024 by 1024 cells. Here pPntr keeps that size for every block,
+                iStep = 31
+                pPntOut = New PntClass
+                ' Blocks are 1024 by 1024 cells. Here pBlockSize keeps that size for every block,
                 ' including those at the right and bottom edges, while only the lResC by lResR
                 ' cells inside A are computed.
                 cols = 1024 : rows = 1024
-                iz = 32
-                pPntr = New PntClass
-                pPntr.X = cols : pPntr.Y = rows
-                iz = 33
+                iStep = 32
+                pBlockSize = New PntClass
+                pBlockSize.X = cols : pBlockSize.Y = rows
+                iStep = 33
                 ' Calculate the number of passes of the next do loop
                 actblocknum = Math.Round(Math.Round(lPblockXA / cols + 0.49) * _
                     Math.Round(lPblockYA / rows + 0.49))
@@ -275,7 +272,7 @@ Namespace App.Support
                 ' Process raster or rasters pixel block by pixel block
                 ' ------------------------------------------------
 
-                iz = 4
+                iStep = 4
                 noOfBlocks = 0
                 ' jTot is the top row and j the left column of the current block, both in A's
                 ' cells.
@@ -296,58 +293,58 @@ Namespace App.Support
                         Else : lResR = rows
                         End If
 
-                        iz = 41
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelData(0) ' Output PixelBlock
+                        iStep = 41
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelData(0) ' Output PixelBlock
                         pPntL = New PntClass
                         pPntL.SetCoords(j, jTot)
                         ' Create new PixelBlock and read data for input raster A
-                        pPixelBlockA = pRA.CreatePixelBlock(pPntr)
+                        pPixelBlockA = pRA.CreatePixelBlock(pBlockSize)
                         ' pPntL is the top-left column and row of the block in A. B, C and D are
                         ' read at the same position because their grids were checked to match A
                         ' exactly.
                         pRA.Read(pPntL, pPixelBlockA)    'bring raster in memory
                         If bRasterBHasData Then ' If exists: raster B
-                            pPixelBlockB = pRB.CreatePixelBlock(pPntr)
+                            pPixelBlockB = pRB.CreatePixelBlock(pBlockSize)
                             pRB.Read(pPntL, pPixelBlockB)
                         End If
                         If bRasterCHasData Then ' If exists: raster C
-                            pPixelBlockC = pRC.CreatePixelBlock(pPntr)
+                            pPixelBlockC = pRC.CreatePixelBlock(pBlockSize)
                             pRC.Read(pPntL, pPixelBlockC)
                         End If
                         If bRasterDHasData Then ' If exists: raster D
-                            pPixelBlockD = pRD.CreatePixelBlock(pPntr)
+                            pPixelBlockD = pRD.CreatePixelBlock(pBlockSize)
                             pRD.Read(pPntL, pPixelBlockD)
                         End If
                         ' Variable blocks are opened here which have to be read in per block and per pixel
-                        iz = 5
+                        iStep = 5
                         For lrowc = 0 To lResR - 1
                             For lcolc = 0 To lResC - 1
-                                iz = 51
+                                iStep = 51
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoDataA, pPixelBlockA, 0, lcolc, lrowc)
-                                iz = 52
+                                iStep = 52
                                 ' A cell gets the output NoData as soon as one input is NoData,
                                 ' checked in the order A, B, C, D. Later inputs are then not read
                                 ' and the expression is not evaluated for that cell. The parser
                                 ' variables keep the values of the last evaluated cell.
-                                If RasterHelpers2.isNodata(dValA, dNoDataA) Then ' If no data value
+                                If RasterHelpers.isNodata(dValA, dNoDataA) Then ' If no data value
                                     ' Set the value of the output to the NoDataOutput
                                     If bInt Then
-                                        vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                     Else
-                                        vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                     End If
                                     bSuccess = False
                                 Else
                                     bSuccess = True
-                                    iz = 53
+                                    iStep = 53
                                     ' Values reach the parser as Single, so inputs with more than
                                     ' about seven significant digits are rounded before
                                     ' evaluation; 1234567.89 becomes 1234568.
                                     ActVarA.Value = CSng(dValA)
                                 End If
-                                iz = 54
+                                iStep = 54
 
                                 ' bSuccess carries the outcome of the earlier checks; each further
                                 ' input is read only while it is True.
@@ -355,11 +352,11 @@ Namespace App.Support
                                     ' Get cell value from Raster B
                                     If bRasterBHasData Then
                                         dValB = RasterHelpers.ETG_GetPBVal(dNoDataB, pPixelBlockB, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValB, dNoDataB) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValB, dNoDataB) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bSuccess = False
                                         Else
@@ -372,11 +369,11 @@ Namespace App.Support
                                     ' Get cell value from Raster C
                                     If bRasterCHasData Then
                                         dValC = RasterHelpers.ETG_GetPBVal(dNoDataC, pPixelBlockC, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValC, dNoDataC) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValC, dNoDataC) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bSuccess = False
                                         Else
@@ -389,11 +386,11 @@ Namespace App.Support
                                     ' Get cell value from Raster D
                                     If bRasterDHasData Then
                                         dValD = RasterHelpers.ETG_GetPBVal(dNoDataD, pPixelBlockD, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValD, dNoDataD) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValD, dNoDataD) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bSuccess = False
                                         Else
@@ -403,50 +400,50 @@ Namespace App.Support
                                     End If
                                 End If
 
-                                iz = 7
+                                iStep = 7
                                 ' Get the value of the result grid
                                 If bSuccess Then
 
-                                    iz = 71
-                                    ETgResult = ExpressionEvaluator.gb(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
+                                    iStep = 71
+                                    ETgResult = ExpressionEvaluator.EvaluateCell(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
 
-                                    iz = 72
+                                    iStep = 72
                                     If bInt Then
                                         ' CLng rounds half to even, so a result of 2.5 is stored
                                         ' as 2 and 3.5 as 4. A result outside the Long range
                                         ' raises an overflow error, which the Catch logs.
-                                        vaA.SetValue(CLng(ETgResult), lcolc, lrowc)
+                                        vaOut.SetValue(CLng(ETgResult), lcolc, lrowc)
                                     Else 'single or double
                                         ' Non-integer results are stored as Single, whatever the
                                         ' output pixel type.
-                                        vaA.SetValue(Convert.ToSingle(ETgResult), lcolc, lrowc)
+                                        vaOut.SetValue(ETgResult, lcolc, lrowc)
                                     End If
-                                    iz = 74
+                                    iStep = 74
                                 End If
                             Next lcolc
                         Next lrowc
-                        ' p is the write position in the output; in this function it is the same
+                        ' pPntOut is the write position in the output; in this function it is the same
                         ' as the read position in A.
-                        p.X = j : p.Y = jTot
-                        ' Assigning vaA back to the block is what puts the computed cells into the
-                        ' write; the write uses the block, not vaA.
-                        pPixelBlockA3.PixelData(0) = vaA
+                        pPntOut.X = j : pPntOut.Y = jTot
+                        ' Assigning vaOut back to the block is what puts the computed cells into the
+                        ' write; the write uses the block, not vaOut.
+                        pPixelBlockOut.PixelData(0) = vaOut
                         ' Write the block to the raster object.
-                        pRawPixelsOut.Write(p, pPixelBlockA3)
-                        vaA = Nothing : pPixelBlockA3 = Nothing
-                        noOfBlocks = noOfBlocks + CLng(1)
+                        pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
+                        vaOut = Nothing : pPixelBlockOut = Nothing
+                        noOfBlocks = noOfBlocks + 1
                     Next j
-                    bRead3 = False
-                    If pPntr.X <> cols Then pPntr.X = cols : bRead3 = True
+                    bResized = False
+                    If pBlockSize.X <> cols Then pBlockSize.X = cols : bResized = True
                     If lPblockYA - jTot < rows Then
-                        pPntr.Y = lPblockYA - jTot
-                        bRead3 = True
+                        pBlockSize.Y = lPblockYA - jTot
+                        bResized = True
                     End If
-                    If bRead3 Then
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelDataByRef(0)
+                    If bResized Then
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
-                    noOfBlocks = noOfBlocks + CLng(1)
+                    noOfBlocks = noOfBlocks + 1
                 Next jTot
 
                 'End of loop section for pixel blocks
@@ -465,13 +462,13 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
+                pRawPixelsOut.ReturnCache(pCache) : pCache = Nothing
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
 
                 ' Build UFR and Pyramid files
-                bRead_Ok = CoreHolder.gv.ETS_Finalize2(CType(pRDS, IRasterDataset2))
+                bFinalizeOk = CoreHolder.gv.ETS_Finalize2(pRDS)
 
                 'Statistics section:
                 pRasterBandCollection = pRDS
@@ -491,15 +488,15 @@ Namespace App.Support
                 If bSilent = False AndAlso Not pProgDialog2 Is Nothing Then
                     pProgDialog2.HideDialog()
                 End If
-                ' iz holds the last step marker reached before the error and is appended to the
+                ' iStep holds the last step marker reached before the error and is appended to the
                 ' log text. The Catch does not return, so the function ends with the Boolean
                 ' default False.
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87058) & CStr(iz), False)
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87058) & iStep, False)
 
             Finally
-                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
-                vaA = Nothing : pSRA = Nothing : pPixelBlockA3 = Nothing : pPixelBlockA = Nothing
-                pPixelBlockB = Nothing : ESRIjunk = Nothing
+                If Not pCache Is Nothing Then pRawPixelsOut.ReturnCache(pCache)
+                vaOut = Nothing : pSRA = Nothing : pPixelBlockOut = Nothing : pPixelBlockA = Nothing
+                pPixelBlockB = Nothing : pCache = Nothing
                 pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
                 pRasterBand = Nothing : pRasterStats = Nothing : pRasterPropsOut = Nothing
             End Try
@@ -523,7 +520,7 @@ Namespace App.Support
             ' and creating a int output raster
             ' output: IRasterDataset2 object for target raster
             '''''''''''''''''''''''''''''''''''''''''''
-            ' iz : some internal variable helping to determine the last accessed Line (for debugging)
+            ' iStep : some internal variable helping to determine the last accessed Line (for debugging)
             Dim dCellSizeA As Double, dCellSizeB As Double, dCellSizeC As Double, dCellSizeD As Double ' cell size for input rasters
             ' Evaluates sExpression over A and up to three more rasters, which may differ from A
             ' in extent and cell size. Inputs with a different cell size are resampled to A's cell
@@ -537,7 +534,7 @@ Namespace App.Support
             Dim lPblockXD As Integer, lPblockYD As Integer
             Dim pSR As ISpatialReference2 = Nothing, pSRB As ISpatialReference2 = Nothing
             Dim pSRC As ISpatialReference2 = Nothing, pSRD As ISpatialReference2 = Nothing
-            Dim bRasterBHasData As Boolean, bRasterCHasData As Boolean, bRasterDHasTDData As Boolean
+            Dim bRasterBHasData As Boolean, bRasterCHasData As Boolean, bRasterDHasData As Boolean
             Dim bResult As Boolean
             '''''''''''''''''''''''''''''''''''''
             ' Declarations of work variables
@@ -549,33 +546,33 @@ Namespace App.Support
             Dim dValA As Double, dValB As Double, dValC As Double, dValD As Double    ' Value of variables A, B,C,D
             Dim dOutX As Double, dOutY As Double
             Dim bContinue As Boolean
-            Dim pPntL As IPnt, pPntB As IPnt, pPntC As IPnt, pPntD As IPnt, p As IPnt
-            Dim pPixelBlockA3 As IPixelBlock3 'Used to access individual pixels in block
-            Dim vaA As System.Array, varSValue As Object
+            Dim pPntL As IPnt, pPntB As IPnt, pPntC As IPnt, pPntD As IPnt, pPntOut As IPnt
+            Dim pPixelBlockOut As IPixelBlock3 'Used to access individual pixels in block
+            Dim vaOut As System.Array, varSValue As Object
             Dim pEnvA As IEnvelope = Nothing, pEnvB As IEnvelope = Nothing, pEnvC As IEnvelope = Nothing, pEnvD As IEnvelope = Nothing
-            Dim envelopeENew As IEnvelope
+            Dim pEnvShared As IEnvelope
             Dim lXoffsetA As Integer, lYoffsetA As Integer
             Dim lXoffsetB As Integer, lYoffsetB As Integer
             Dim lXoffsetC As Integer, lYoffsetC As Integer
             Dim lXoffsetD As Integer, lYoffsetD As Integer
-            Dim pPntr As IPnt
+            Dim pBlockSize As IPnt
             Dim pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
             Dim pPixelBlockC As IPixelBlock = Nothing, pPixelBlockD As IPixelBlock = Nothing
             Dim pParsr As Parser, pNewPnt As IPoint
             Dim ActVarA As New ParserVariable, ActVarB As New ParserVariable
             Dim ActVarC As New ParserVariable, ActVarD As New ParserVariable
-            Dim ActVarAh As New ParserVariable
-            Dim pRDS As IRasterDataset2, pRDSRes As IRasterDataset2, bRead_Ok As Boolean
+            Dim ActVarANoData As New ParserVariable
+            Dim pRDS As IRasterDataset2, pRDSRes As IRasterDataset2, bFinalizeOk As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
-            Dim SSep As String, sEvalTest As String, ETgResult As Single, Ph1 As Double
+            Dim sEvalTest As String, ETgResult As Single
             Dim pRasterPropsOut As IRasterProps
-            Dim ESRIjunk As stdole.IUnknown, pRawPixelsOut As IRawPixels
+            Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
             Dim pProgDialog2 As IProgressDialog2 = Nothing, pTrackCancel As ITrackCancel = Nothing, pProgressdialogFact As IProgressDialogFactory
             Dim pStepProg As IStepProgressor = Nothing, bOK As Boolean
-            Dim bRead4 As Boolean
-            Dim dEnvelopeRight As Double, dEnvelopeBottom As Double
-            Dim iz As Long = 1
+            Dim bResized As Boolean
+            Dim dEnvelopeLeft As Double, dEnvelopeBottom As Double
+            Dim iStep As Long = 1
 
             ' Setup Parser and variables
             ' ---------------------------
@@ -587,9 +584,7 @@ Namespace App.Support
             Try
 
                 'Define Parser object class
-                SSep = GeoHelpers.ET_GetDecimalSign()
-
-                pParsr = ExpressionEvaluator.fy(SSep)
+                pParsr = ExpressionEvaluator.CreateParser(GeoHelpers.ET_GetDecimalSign())
 
                 ' Establishing pseudo-variables with the single pixel values
                 ' ----------------------------------------------------------
@@ -599,22 +594,22 @@ Namespace App.Support
                 'pseudo-variables are defined here.
 
                 ' Get the grid parameters (Raster dimensions, cell size, SR etc.
-                bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRA, pSR, rstPixelTypA, _
+                bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSR, rstPixelTypA, _
                     dNoDataA, dCellSizeA, dXA, dYA, lPblockXA, lPblockYA, pEnvA, 0)
                 If bResult = False Then Return Nothing
                 pParsr.DefineVar(ResourceStrings.uj(86659), ActVarA)
-                pParsr.DefineVar(ResourceStrings.uj(87095), ActVarAh)
+                pParsr.DefineVar(ResourceStrings.uj(87095), ActVarANoData)
                 ' This second variable holds A's NoData value for the whole run, so the expression
                 ' can refer to it; it is never changed per cell.
-                ActVarAh.Value = dNoDataA
+                ActVarANoData.Value = dNoDataA
                 ActVarA.Value = 1.0#
-                ' envelopeENew refers to the same envelope object as pEnvA, not a copy. Each
+                ' pEnvShared refers to the same envelope object as pEnvA, not a copy. Each
                 ' Intersect below therefore shrinks both to the area shared so far, so pEnvA no
                 ' longer holds A's full extent after this point.
-                envelopeENew = pEnvA
+                pEnvShared = pEnvA
 
                 If Not pRB Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                         dNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     If GeoHelpers.ET_CompareSrefs(pSR, pSRB) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -636,7 +631,7 @@ Namespace App.Support
                         ' size and NoData used for offsets and reads belong to it and not to the
                         ' original B. pRB is passed ByVal, so the caller's raster variable still
                         ' refers to the original.
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                            dNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     End If
                     ' Raster B now has the cell size of raster A
@@ -644,10 +639,10 @@ Namespace App.Support
                     pParsr.DefineVar(ResourceStrings.uj(86923), ActVarB) : ActVarB.Value = 1.0#
                     ' Intersect changes the envelope in place. Example: A over x 0 to 1000 and B
                     ' over x 500 to 1500 leave x 500 to 1000, and C and D narrow it further.
-                    envelopeENew.Intersect(pEnvB)
+                    pEnvShared.Intersect(pEnvB)
                     ' An empty intersection means the inputs share no cells and nothing can be
                     ' computed.
-                    If envelopeENew.IsEmpty Then
+                    If pEnvShared.IsEmpty Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(87165), ResourceStrings.uj(86775), False)
                         Return Nothing
                     End If
@@ -655,7 +650,7 @@ Namespace App.Support
                     bRasterBHasData = False
                 End If
                 If Not pRC Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
                         dNoDataC, dCellSizeC, dXC, dYC, lPblockXC, lPblockYC, pEnvC, 0)
                     If GeoHelpers.ET_CompareSrefs(pSR, pSRC) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -669,14 +664,14 @@ Namespace App.Support
                             Return Nothing
                         End If
                         pRC = pRDSRes.CreateFullRaster
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRC, pSRC, rstPixelTypC, _
                            dNoDataC, dCellSizeC, dXC, dYC, lPblockXC, lPblockYC, pEnvC, 0)
                     End If
                     ' Raster C now has the cell size of raster A
                     bRasterCHasData = True
                     pParsr.DefineVar(ResourceStrings.uj(86926), ActVarC) : ActVarC.Value = 1.0#
-                    envelopeENew.Intersect(pEnvC)
-                    If envelopeENew.IsEmpty Then
+                    pEnvShared.Intersect(pEnvC)
+                    If pEnvShared.IsEmpty Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(87165), ResourceStrings.uj(86775), False)
                         Return Nothing
                     End If
@@ -684,7 +679,7 @@ Namespace App.Support
                     bRasterCHasData = False
                 End If
                 If Not pRD Is Nothing Then
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
                         dNoDataD, dCellSizeD, dXD, dYD, lPblockXD, lPblockYD, pEnvD, 0)
                     If GeoHelpers.ET_CompareSrefs(pSR, pSRD) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(86775), False)
@@ -698,45 +693,45 @@ Namespace App.Support
                         End If
                         pRD = pRDSRes.CreateFullRaster
                         ' Raster D now has the cell size of raster A
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRD, pSRD, rstPixelTypD, _
                            dNoDataD, dCellSizeD, dXD, dYD, lPblockXD, lPblockYD, pEnvD, 0)
                     End If
-                    bRasterDHasTDData = True
+                    bRasterDHasData = True
                     pParsr.DefineVar(ResourceStrings.uj(86929), ActVarD) : ActVarD.Value = 1.0#
-                    envelopeENew.Intersect(pEnvD)
-                    If envelopeENew.IsEmpty Then
+                    pEnvShared.Intersect(pEnvD)
+                    If pEnvShared.IsEmpty Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(87165), ResourceStrings.uj(86775), False)
                         Return Nothing
                     End If
                 Else
-                    bRasterDHasTDData = False
+                    bRasterDHasData = False
                 End If
 
                 ' In arrays: lXoffsetA-D, lYoffsetA-D Offset left corner of A for later use
                 ' in PBlock segments
 
-                dEnvelopeRight = envelopeENew.LowerLeft.X
-                dEnvelopeBottom = envelopeENew.LowerLeft.Y
+                dEnvelopeLeft = pEnvShared.LowerLeft.X
+                dEnvelopeBottom = pEnvShared.LowerLeft.Y
                 ' Every offset is divided by A's cell size. That holds for B, C and D only because
                 ' any input with another cell size was resampled to A's above.
-                lXoffsetA = RasterHelpers2.ETG_GetOffset(dXA - dEnvelopeRight, dCellSizeA)
-                lYoffsetA = RasterHelpers2.ETG_GetOffset(dYA - dEnvelopeBottom, dCellSizeA)
+                lXoffsetA = RasterHelpers.ETG_GetOffset(dXA - dEnvelopeLeft, dCellSizeA)
+                lYoffsetA = RasterHelpers.ETG_GetOffset(dYA - dEnvelopeBottom, dCellSizeA)
                 If bRasterBHasData Then
-                    lXoffsetB = RasterHelpers2.ETG_GetOffset(dXB - dEnvelopeRight, dCellSizeA)
-                    lYoffsetB = RasterHelpers2.ETG_GetOffset(dYB - dEnvelopeBottom, dCellSizeA)
+                    lXoffsetB = RasterHelpers.ETG_GetOffset(dXB - dEnvelopeLeft, dCellSizeA)
+                    lYoffsetB = RasterHelpers.ETG_GetOffset(dYB - dEnvelopeBottom, dCellSizeA)
                 End If
                 If bRasterCHasData Then
-                    lXoffsetC = RasterHelpers2.ETG_GetOffset(dXC - dEnvelopeRight, dCellSizeA)
-                    lYoffsetC = RasterHelpers2.ETG_GetOffset(dYC - dEnvelopeBottom, dCellSizeA)
+                    lXoffsetC = RasterHelpers.ETG_GetOffset(dXC - dEnvelopeLeft, dCellSizeA)
+                    lYoffsetC = RasterHelpers.ETG_GetOffset(dYC - dEnvelopeBottom, dCellSizeA)
                 End If
-                If bRasterDHasTDData = True Then
-                    lXoffsetD = RasterHelpers2.ETG_GetOffset(dXD - dEnvelopeRight, dCellSizeA)
-                    lYoffsetD = RasterHelpers2.ETG_GetOffset(dYD - dEnvelopeBottom, dCellSizeA)
+                If bRasterDHasData = True Then
+                    lXoffsetD = RasterHelpers.ETG_GetOffset(dXD - dEnvelopeLeft, dCellSizeA)
+                    lYoffsetD = RasterHelpers.ETG_GetOffset(dYD - dEnvelopeBottom, dCellSizeA)
                 End If
 
                 ' Get the output raster dimensions
                 ' ---------------------------------------------------------------------
-                bResult = RasterHelpers2.ETG_GetGridParamsFromEnvelope(envelopeENew, dCellSizeA, dOutY, dOutX, ncols, nrows)
+                bResult = RasterHelpers.ETG_GetGridParamsFromEnvelope(pEnvShared, dCellSizeA, dOutY, dOutX, ncols, nrows)
                 ' Offsets from ETG_GetOffset are measured between lower-left corners, but
                 ' pixel-block reads take a column and row counted from the top-left. This turns
                 ' each row offset into the top row of the shared extent within that input. For
@@ -749,7 +744,7 @@ Namespace App.Support
                 If bRasterCHasData = True Then
                     lYoffsetC = lPblockYC - lYoffsetC - nrows
                 End If
-                If bRasterDHasTDData = True Then
+                If bRasterDHasData = True Then
                     lYoffsetD = lPblockYD - lYoffsetD - nrows
                 End If
 
@@ -757,7 +752,7 @@ Namespace App.Support
                 ' ----------------------------
 
                 pNewPnt = New PointClass
-                pNewPnt.PutCoords(dEnvelopeRight, dEnvelopeBottom)
+                pNewPnt.PutCoords(dEnvelopeLeft, dEnvelopeBottom)
                 ' The output origin is the shared lower-left corner and its size is the shared row
                 ' and column count. Output column and row 0 therefore lie at each input's offsets.
                 pRDS = RasterHelpers.ETG_CreateRasterDataset(sDir, sName, sFormat, pNewPnt, ncols, nrows, _
@@ -772,8 +767,7 @@ Namespace App.Support
                 ' As in ETG_CalcRasters, this single evaluation with the start values makes a bad
                 ' expression fail inside the Try. By this point the output dataset has already
                 ' been created, but nothing has been written to it yet.
-                Ph1 = pParsr.Eval()
-                sEvalTest = Ph1.ToString
+                sEvalTest = pParsr.Eval().ToString
 
                 ' Load rasterdataset with write access
                 pRawPixelsOut = RasterHelpers.ETG_GetRawPixels(pRDS, 0)
@@ -781,7 +775,7 @@ Namespace App.Support
                     LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86932), ResourceStrings.uj(86775), False)
                     Return Nothing
                 End If
-                ESRIjunk = pRawPixelsOut.AcquireCache
+                pCache = pRawPixelsOut.AcquireCache
 
                 ' Prepare RasterProperties interface
                 pRasterPropsOut = pRawPixelsOut        ' Cast the RasterProps from the PixelBlock object
@@ -789,8 +783,8 @@ Namespace App.Support
                 ' Set the NoData Value
                 ' -------------------
                 ' Set NoData property of output raster dataset raster to NoData.
-                iz = 2
-                If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasTDData And rstPixelTypA <> rstPixelTypD) Then
+                iStep = 2
+                If (bRasterBHasData And rstPixelTypA <> rstPixelTypB) Or (bRasterCHasData And rstPixelTypA <> rstPixelTypC) Or (bRasterDHasData And rstPixelTypA <> rstPixelTypD) Then
                     ' When pixel types differ, -1000000000 marks missing cells in the output.
                     varSValue = -1000000000
                 Else
@@ -808,24 +802,24 @@ Namespace App.Support
                     End If
                 End If
 
-                iz = 3
+                iStep = 3
                 ' The output NoData value is set only when the raw pixels expose raster
                 ' properties.
                 If Not pRasterPropsOut Is Nothing Then pRasterPropsOut.NoDataValue = varSValue
 
                 ' Set up output dimensions
                 '-------------------------
-                iz = 31
-                p = New PntClass
+                iStep = 31
+                pPntOut = New PntClass
                 cols = 1024 : rows = 1024
                 ' Small outputs use one block of exactly their size, so a 300 by 200 output is
                 ' processed as a single 300 by 200 block.
                 If ncols < cols Then cols = ncols
                 If nrows < rows Then rows = nrows
-                iz = 32
-                pPntr = New PntClass
-                pPntr.X = cols : pPntr.Y = rows
-                iz = 33
+                iStep = 32
+                pBlockSize = New PntClass
+                pBlockSize.X = cols : pBlockSize.Y = rows
+                iStep = 33
                 ' Calculate the number of passes of the next do loop
                 actblocknum = Math.Round(Math.Round(ncols / cols + 0.49) * _
                              Math.Round(nrows / rows + 0.49))
@@ -859,8 +853,8 @@ Namespace App.Support
                 ' Process raster or rasters pixel block by pixel block
                 ' ------------------------------------------------
 
-                iz = 4
-                noOfBlocks = CLng(0)
+                iStep = 4
+                noOfBlocks = 0
                 ' jTot and j count rows and columns of the output grid, not of any input.
                 For jTot = 0 To nrows - 1 Step rows
                     For j = 0 To ncols - 1 Step cols
@@ -882,75 +876,75 @@ Namespace App.Support
                         ' Each block is sized to the cells that are left, so edge blocks are
                         ' smaller; 2500 columns give blocks of 1024, 1024 and 452. The same size
                         ' is used for the output block and for every input read.
-                        pPntr.X = lResC : pPntr.Y = lResR
+                        pBlockSize.X = lResC : pBlockSize.Y = lResR
 
-                        iz = 41
+                        iStep = 41
                         ' Create new PixelBlock and read data for input raster A
-                        'All Read/Write Actions deal then with the pointer to the Variable vaA...
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelData(0) 'pointer to the raster block
+                        'All Read/Write Actions deal then with the pointer to the Variable vaOut...
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelData(0) 'pointer to the raster block
 
                         pPntL = New PntClass
                         ' Each input is read at its own offset to the shared extent plus the block
                         ' position, because each input may start at a different corner.
                         pPntL.SetCoords((j + lXoffsetA), (jTot + lYoffsetA))
 
-                        pPixelBlockA = pRA.CreatePixelBlock(pPntr)
+                        pPixelBlockA = pRA.CreatePixelBlock(pBlockSize)
                         pRA.Read(pPntL, pPixelBlockA)    'to the rastercache
 
                         If bRasterBHasData = True Then ' If exists: raster B
                             pPntB = New PntClass
                             pPntB.SetCoords((j + lXoffsetB), (jTot + lYoffsetB))
-                            pPixelBlockB = pRB.CreatePixelBlock(pPntr)
+                            pPixelBlockB = pRB.CreatePixelBlock(pBlockSize)
                             pRB.Read(pPntB, pPixelBlockB)    'to the rastercache
                         End If
 
                         If bRasterCHasData = True Then
                             pPntC = New PntClass
                             pPntC.SetCoords((j + lXoffsetC), (jTot + lYoffsetC))
-                            pPixelBlockC = pRC.CreatePixelBlock(pPntr)
+                            pPixelBlockC = pRC.CreatePixelBlock(pBlockSize)
                             pRC.Read(pPntC, pPixelBlockC)    'to the rastercache
                         End If
 
-                        If bRasterDHasTDData = True Then
+                        If bRasterDHasData = True Then
                             pPntD = New PntClass
                             pPntD.SetCoords((j + lXoffsetD), (jTot + lYoffsetD))
-                            pPixelBlockD = pRD.CreatePixelBlock(pPntr)
+                            pPixelBlockD = pRD.CreatePixelBlock(pBlockSize)
                             pRD.Read(pPntD, pPixelBlockD)    'to the rastercache
                         End If
 
                         ' Variable blocks are opened here which have to be read in per block and per pixel
-                        iz = 5
+                        iStep = 5
                         For lrowc = 0 To lResR - 1
                             For lcolc = 0 To lResC - 1
-                                iz = 51
+                                iStep = 51
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoDataA, pPixelBlockA, 0, lcolc, lrowc)
-                                iz = 52
-                                If RasterHelpers2.isNodata(dValA, dNoDataA) Then ' If no data value
+                                iStep = 52
+                                If RasterHelpers.isNodata(dValA, dNoDataA) Then ' If no data value
                                     ' Set the value of the output to the NoDataOutput
                                     If bInt Then
-                                        vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                     Else
-                                        vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                        vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                     End If
                                     bContinue = False
                                 Else
                                     bContinue = True
-                                    iz = 53
+                                    iStep = 53
                                     ActVarA.Value = CSng(dValA)
                                 End If
-                                iz = 54
+                                iStep = 54
 
                                 If bContinue Then
                                     ' Get cell value from Raster B
                                     If bRasterBHasData Then
                                         dValB = RasterHelpers.ETG_GetPBVal(dNoDataB, pPixelBlockB, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValB, dNoDataB) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValB, dNoDataB) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bContinue = False
                                         Else
@@ -963,11 +957,11 @@ Namespace App.Support
                                     ' Get cell value from Raster C
                                     If bRasterCHasData Then
                                         dValC = RasterHelpers.ETG_GetPBVal(dNoDataC, pPixelBlockC, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValC, dNoDataC) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValC, dNoDataC) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bContinue = False
                                         Else
@@ -978,13 +972,13 @@ Namespace App.Support
                                 End If
                                 If bContinue Then
                                     ' Get cell value from Raster D
-                                    If bRasterDHasTDData Then
+                                    If bRasterDHasData Then
                                         dValD = RasterHelpers.ETG_GetPBVal(dNoDataD, pPixelBlockD, 0, lcolc, lrowc)
-                                        If RasterHelpers2.isNodata(dValD, dNoDataD) Then ' If no data value
+                                        If RasterHelpers.isNodata(dValD, dNoDataD) Then ' If no data value
                                             If bInt Then
-                                                vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                             Else
-                                                vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                                vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                             End If
                                             bContinue = False
                                         Else
@@ -994,63 +988,63 @@ Namespace App.Support
                                     End If
                                 End If
 
-                                iz = 7
+                                iStep = 7
                                 ' Get the value of the result grid
                                 If bContinue Then
 
-                                    iz = 71
-                                    ETgResult = ExpressionEvaluator.gb(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
-                                    iz = 72
+                                    iStep = 71
+                                    ETgResult = ExpressionEvaluator.EvaluateCell(pParsr, CSng(dNoDataA), S1, S2, S3, S4)
+                                    iStep = 72
                                     ' A result that isNodata matches against A's NoData is written
                                     ' as the output NoData value instead of being stored as data.
-                                    If RasterHelpers2.isNodata(ETgResult, dNoDataA) Then
+                                    If RasterHelpers.isNodata(ETgResult, dNoDataA) Then
                                         If bInt Then
-                                            vaA.SetValue(CLng(varSValue), lcolc, lrowc)
+                                            vaOut.SetValue(CLng(varSValue), lcolc, lrowc)
                                         Else
-                                            vaA.SetValue(CSng(varSValue), lcolc, lrowc)
+                                            vaOut.SetValue(CSng(varSValue), lcolc, lrowc)
                                         End If
                                     Else
                                         If bInt Then
-                                            vaA.SetValue(CLng(ETgResult), lcolc, lrowc)
+                                            vaOut.SetValue(CLng(ETgResult), lcolc, lrowc)
                                         Else 'single or double
-                                            vaA.SetValue(CSng(ETgResult), lcolc, lrowc)
+                                            vaOut.SetValue(ETgResult, lcolc, lrowc)
                                         End If
                                     End If
-                                    iz = 74
+                                    iStep = 74
                                 End If
                             Next lcolc
                         Next lrowc
 
                         'This will write the entire Array into the Cache
                         'Finally, write full pixel Block into rasterdataset
-                        iz = 75
+                        iStep = 75
                         ' Output blocks are written at the plain block position, without offsets,
                         ' because the output grid starts at the shared corner.
-                        p.X = j : p.Y = jTot
-                        pPixelBlockA3.PixelData(0) = vaA
+                        pPntOut.X = j : pPntOut.Y = jTot
+                        pPixelBlockOut.PixelData(0) = vaOut
                         ' Write the block to the raster object.
-                        pRawPixelsOut.Write(p, pPixelBlockA3)
-                        vaA = Nothing : pPixelBlockA3 = Nothing
-                        noOfBlocks = noOfBlocks + CLng(1)
-                        iz = 79
+                        pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
+                        vaOut = Nothing : pPixelBlockOut = Nothing
+                        noOfBlocks = noOfBlocks + 1
+                        iStep = 79
                     Next j
-                    iz = 8
-                    bRead4 = False
-                    If pPntr.X <> cols Then pPntr.X = cols : bRead4 = True
+                    iStep = 8
+                    bResized = False
+                    If pBlockSize.X <> cols Then pBlockSize.X = cols : bResized = True
                     If lPblockYA - jTot < rows Then
-                        pPntr.Y = lPblockYA - jTot
-                        bRead4 = True
+                        pBlockSize.Y = lPblockYA - jTot
+                        bResized = True
                     End If
-                    If bRead4 Then
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelDataByRef(0)
+                    If bResized Then
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
-                    noOfBlocks = noOfBlocks + CLng(1)
-                    iz = 89
+                    noOfBlocks = noOfBlocks + 1
+                    iStep = 89
                 Next jTot
 
                 'End of loop section for pixel blocks
-                iz = 9
+                iStep = 9
                 If bSilent = False Then
                     pProgDialog2.HideDialog()
                     If bOK = False Then
@@ -1063,26 +1057,26 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
-                iz = 91
+                pRawPixelsOut.ReturnCache(pCache) : pCache = Nothing
+                iStep = 91
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
 
                 ' Build UFR and Pyramid files
-                bRead_Ok = CoreHolder.gv.ETS_Finalize2(pRDS)
+                bFinalizeOk = CoreHolder.gv.ETS_Finalize2(pRDS)
 
                 'Statistics section:
-                iz = 92
+                iStep = 92
                 pRasterBandCollection = pRDS
-                iz = 93
+                iStep = 93
                 pRasterBand = pRasterBandCollection.Item(0)
                 ' Get RasterStatistics object and force a recalculation
-                iz = 94
+                iStep = 94
                 pRasterStats = pRasterBand.Statistics
                 If pRasterStats Is Nothing Then pRasterBand.ComputeStatsAndHist() : pRasterStats = pRasterBand.Statistics
                 pRasterStats.Recalculate()
-                iz = 99
+                iStep = 99
                 Return pRDS
 
             Catch ex As Exception
@@ -1090,14 +1084,14 @@ Namespace App.Support
                     pProgDialog2.HideDialog()
                 End If
 
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87350) & CStr(iz), False)
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87350) & iStep, False)
                 Return Nothing
 
             Finally
-                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
-                vaA = Nothing : pSR = Nothing : pPixelBlockA3 = Nothing
+                If Not pCache Is Nothing Then pRawPixelsOut.ReturnCache(pCache)
+                vaOut = Nothing : pSR = Nothing : pPixelBlockOut = Nothing
                 pPixelBlockA = Nothing : pPixelBlockB = Nothing
-                ESRIjunk = Nothing : pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
+                pCache = Nothing : pRawPixelsOut = Nothing : pRasterBandCollection = Nothing
                 pRasterBand = Nothing : pRasterStats = Nothing : pRasterPropsOut = Nothing
             End Try
 
@@ -1128,7 +1122,7 @@ Namespace App.Support
             Dim bRasterBHasData As Boolean
             Dim bResult As Boolean
             ' Declarations of work variables
-            Dim iz As Long = 1
+            Dim iStep As Long = 1
             Dim j As Integer, lrowc As Integer, lcolc As Integer, jTot As Integer
             Dim actblocknum As Integer
             Dim noOfBlocks As Long
@@ -1137,20 +1131,20 @@ Namespace App.Support
             Dim dValA As Double, dValB As Double   ' Value of variables A, B
             Dim dNoData As Double    ' NoData value
             Dim vNoDataB As Double
-            Dim pPntL As IPnt, pPntB As IPnt, p As IPnt
-            Dim pPixelBlockA3 As IPixelBlock3 'Used to access individual pixels in block
-            Dim vaA As System.Array
+            Dim pPntL As IPnt, pPntB As IPnt, pPntOut As IPnt
+            Dim pPixelBlockOut As IPixelBlock3 'Used to access individual pixels in block
+            Dim vaOut As System.Array
             Dim pOutptExtnt As IEnvelope
             Dim pEnvA As IEnvelope = Nothing, pEnvB As IEnvelope = Nothing
-            Dim pPntr As IPnt, pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
+            Dim pBlockSize As IPnt, pPixelBlockA As IPixelBlock = Nothing, pPixelBlockB As IPixelBlock = Nothing
             Dim varTmp As Object
-            Dim pRDS As IRasterDataset2, bRead_Ok As Boolean
+            Dim pRDS As IRasterDataset2, bFinalizeOk As Boolean
             Dim pRasterBandCollection As IRasterBandCollection
             Dim pRasterBand As IRasterBand, pRasterStats As IRasterStatistics
             Dim SSep As String
             Dim pNewPnt As IPoint
             Dim pRasterPropsOut As IRasterProps
-            Dim ESRIjunk As stdole.IUnknown, pRawPixelsOut As IRawPixels
+            Dim pCache As stdole.IUnknown, pRawPixelsOut As IRawPixels
             Dim pRDS2 As IRasterDataset2
             Dim dX As Double, dY As Double
             Dim dOutX As Double, dOutY As Double
@@ -1159,13 +1153,13 @@ Namespace App.Support
             Dim varSValue As Object
             Dim pProgDialog2 As IProgressDialog2 = Nothing, pProgressdialogFact As IProgressDialogFactory
             Dim pStepProg As IStepProgressor = Nothing, pTrackCancel As ITrackCancel = Nothing
-            Dim bOK As Boolean, bRead3 As Boolean
+            Dim bOK As Boolean, bResized As Boolean
 
             Try
 
                 SSep = GeoHelpers.ET_GetDecimalSign()
                 ' Get the grid parameters (Raster dimensions, cell size, SR etc.
-                bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
+                bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRA, pSRA, rstPixelTypA, _
                     dNoData, dCellSizeA, dXA, dYA, lPblockXA, lPblockYA, pEnvA, 0)
                 If bResult = False Then Return Nothing
 
@@ -1175,7 +1169,7 @@ Namespace App.Support
                 ' Get the grid parameters from input raster B -- check whether spatial references agree.
                 If Not pRB Is Nothing Then
 
-                    bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                    bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                         vNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     If GeoHelpers.ET_CompareSrefs(pSRA, pSRB) = False Then
                         LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86662), ResourceStrings.uj(87389), False)
@@ -1189,7 +1183,7 @@ Namespace App.Support
                         End If
                         pRB = pRDS.CreateFullRaster
                         ' Now, read the resampled raster B into the processing pipe
-                        bResult = RasterHelpers2.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
+                        bResult = RasterHelpers.ETG_GetGridParamsFromRaster(pRB, pSRB, rstPixelTypB, _
                             vNoDataB, dCellSizeB, dXB, dYB, lPblockXB, lPblockYB, pEnvB, 0)
                     End If
 
@@ -1213,17 +1207,17 @@ Namespace App.Support
 
                 ' The offsets locate the shared lower-left corner within A and B in cells of A's
                 ' size; B has that cell size after any resampling above.
-                lXoffsetA = RasterHelpers2.ETG_GetOffset(dXA - dX, dCellSizeA)
-                lYoffsetA = RasterHelpers2.ETG_GetOffset(dYA - dY, dCellSizeA)
+                lXoffsetA = RasterHelpers.ETG_GetOffset(dXA - dX, dCellSizeA)
+                lYoffsetA = RasterHelpers.ETG_GetOffset(dYA - dY, dCellSizeA)
                 If bRasterBHasData Then
-                    lXoffsetB = RasterHelpers2.ETG_GetOffset(dXB - dX, dCellSizeA)
-                    lYoffsetB = RasterHelpers2.ETG_GetOffset(dYB - dY, dCellSizeA)
+                    lXoffsetB = RasterHelpers.ETG_GetOffset(dXB - dX, dCellSizeA)
+                    lYoffsetB = RasterHelpers.ETG_GetOffset(dYB - dY, dCellSizeA)
                 End If
 
                 ' Get the output raster dimensions
                 ' ---------------------------------------------------------------------
 
-                bResult = RasterHelpers2.ETG_GetGridParamsFromEnvelope(pOutptExtnt, dCellSizeA, dOutY, dOutX, lOutptCols, lOutptRows)
+                bResult = RasterHelpers.ETG_GetGridParamsFromEnvelope(pOutptExtnt, dCellSizeA, dOutY, dOutX, lOutptCols, lOutptRows)
                 ' As in ETG_CalcRastersA, the bottom-based row offsets become top-based row
                 ' indices for the reads. Example: with 500 rows in A, 300 output rows and an
                 ' offset of 50, reading starts at row 500 - 50 - 300 = 150.
@@ -1245,7 +1239,7 @@ Namespace App.Support
                     varNoDataOutput = CSng(dNoData) : varSValue = CSng(dValue)
                     rstPixelTypA = rstPixelType.PT_FLOAT
                 Else ' Double float
-                    varNoDataOutput = CDbl(dNoData) : varSValue = CDbl(dValue)
+                    varNoDataOutput = dNoData : varSValue = dValue
                     rstPixelTypA = rstPixelType.PT_DOUBLE
                 End If
 
@@ -1265,28 +1259,28 @@ Namespace App.Support
                     LogWriter.ET_WriteLogEntry(ResourceStrings.uj(86932), ResourceStrings.uj(87389), False)
                     Return Nothing
                 End If
-                ESRIjunk = pRawPixelsOut.AcquireCache           ' sperrt Image in Speicher
+                pCache = pRawPixelsOut.AcquireCache           ' sperrt Image in Speicher
                 ' Prepare RasterProperties interface
                 pRasterPropsOut = pRawPixelsOut        ' Cast the RasterProps from the PixelBlock object
 
                 ' Set the NoData Value
                 ' -------------------
                 ' Set NoData property of output raster dataset raster to NoData.
-                iz = 2
-                iz = 3
+                iStep = 2
+                iStep = 3
                 If Not pRasterPropsOut Is Nothing Then pRasterPropsOut.NoDataValue = varNoDataOutput
 
                 ' Set up output dimensions
                 '-------------------------
-                iz = 31
-                p = New PntClass
+                iStep = 31
+                pPntOut = New PntClass
                 cols = 1024 : rows = 1024
                 If lOutptCols < cols Then cols = lOutptCols ' in x coordinate
                 If lOutptRows < rows Then rows = lOutptRows ' in y coordinate
-                iz = 32
-                pPntr = New PntClass
-                pPntr.X = cols : pPntr.Y = rows
-                iz = 33
+                iStep = 32
+                pBlockSize = New PntClass
+                pBlockSize.X = cols : pBlockSize.Y = rows
+                iStep = 33
 
                 ' Calculate the number of passes of the next do loop
                 actblocknum = Math.Round(Math.Round(lOutptCols / cols + 0.49) * _
@@ -1322,8 +1316,8 @@ Namespace App.Support
                 ' Process raster or rasters pixel block by pixel block
                 ' ------------------------------------------------
 
-                iz = 4
-                noOfBlocks = CLng(0)
+                iStep = 4
+                noOfBlocks = 0
                 For jTot = 0 To lOutptRows - 1 Step rows
                     For j = 0 To lOutptCols - 1 Step cols
 
@@ -1344,44 +1338,44 @@ Namespace App.Support
                         End If
                         ' Block size follows the cells that are left, as in ETG_CalcRastersA, so
                         ' input reads never reach past the shared extent.
-                        pPntr.X = lResC : pPntr.Y = lResR
+                        pBlockSize.X = lResC : pBlockSize.Y = lResR
 
-                        iz = 41
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelData(0) 'pointer to the raster block
+                        iStep = 41
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelData(0) 'pointer to the raster block
 
                         pPntL = New PntClass
                         pPntL.SetCoords(j + lXoffsetA, jTot + lYoffsetA)
                         ' Create new PixelBlock and read data for input raster A
-                        pPixelBlockA = pRA.CreatePixelBlock(pPntr)
+                        pPixelBlockA = pRA.CreatePixelBlock(pBlockSize)
                         pRA.Read(pPntL, pPixelBlockA)    'to the rastercache
 
                         If bRasterBHasData = True Then ' If exists: raster B
                             pPntB = New PntClass
                             pPntB.SetCoords(j + lXoffsetB, jTot + lYoffsetB)
-                            pPixelBlockB = pRB.CreatePixelBlock(pPntr)
+                            pPixelBlockB = pRB.CreatePixelBlock(pBlockSize)
                             pRB.Read(pPntB, pPixelBlockB)    'to the rastercache
                         End If
 
-                        iz = 5
+                        iStep = 5
                         For lrowc = 0 To lResR - 1
                             For lcolc = 0 To lResC - 1
-                                iz = 51
+                                iStep = 51
                                 ' Get single cell value from Raster A
                                 dValA = RasterHelpers.ETG_GetPBVal(dNoData, pPixelBlockA, 0, lcolc, lrowc)
-                                iz = 52
-                                If RasterHelpers2.isNodata(dValA, dNoData) Then ' If nodata in A take the value from B
+                                iStep = 52
+                                If RasterHelpers.isNodata(dValA, dNoData) Then ' If nodata in A take the value from B
                                     If bRasterBHasData Then
                                         dValB = RasterHelpers.ETG_GetPBVal(vNoDataB, pPixelBlockB, 0, lcolc, lrowc)
                                         ' Check the value of B against the range of the output type
                                         If rstPixelTypA < rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_SHORT Then
-                                            If dValB >= -32768.0# And dValB <= 32767.0# Then
+                                            If dValB >= Short.MinValue And dValB <= Short.MaxValue Then
                                                 varSValue = CShort(dValB)
                                             Else
                                                 varSValue = varNoDataOutput
                                             End If
                                         ElseIf rstPixelTypA = rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_LONG Then
-                                            If dValB >= -2147483648.0# And dValB <= 2147483647.0# Then
+                                            If dValB >= Integer.MinValue And dValB <= Integer.MaxValue Then
                                                 varSValue = CInt(dValB)
                                             Else
                                                 varSValue = varNoDataOutput
@@ -1393,24 +1387,24 @@ Namespace App.Support
                                                 varSValue = varNoDataOutput
                                             End If
                                         Else
-                                            varNoDataOutput = CDbl(dNoData) : varSValue = CDbl(dValB)
+                                            varNoDataOutput = dNoData : varSValue = dValB
                                             rstPixelTypA = rstPixelType.PT_DOUBLE
                                         End If
                                         ' B's own NoData value, not A's, decides whether B has
                                         ' data there; if it has none, A's NoData in the output
                                         ' type is written.
-                                        If RasterHelpers2.isNodata(dValB, vNoDataB) Then ' If no data value in 2nd variable
-                                            vaA.SetValue(varNoDataOutput, lcolc, lrowc)
+                                        If RasterHelpers.isNodata(dValB, vNoDataB) Then ' If no data value in 2nd variable
+                                            vaOut.SetValue(varNoDataOutput, lcolc, lrowc)
                                         Else
-                                            vaA.SetValue(varSValue, lcolc, lrowc)
+                                            vaOut.SetValue(varSValue, lcolc, lrowc)
                                         End If
                                     Else
                                         ' Without B, every NoData cell of A takes dValue in the
                                         ' output type set above.
-                                        vaA.SetValue(varSValue, lcolc, lrowc)
+                                        vaOut.SetValue(varSValue, lcolc, lrowc)
                                     End If
                                 Else
-                                    iz = 55
+                                    iStep = 55
                                     ' Convert the value of A to the output type
                                     If rstPixelTypA < rstPixelType.PT_USHORT Or rstPixelTypA = rstPixelType.PT_SHORT Then
                                         ' A's value is converted to the output type before it is
@@ -1423,37 +1417,37 @@ Namespace App.Support
                                     ElseIf rstPixelTypA = rstPixelType.PT_ULONG Or rstPixelTypA = rstPixelType.PT_FLOAT Then
                                         varTmp = CSng(dValA)
                                     Else
-                                        varTmp = CDbl(dValA)
+                                        varTmp = dValA
                                     End If
-                                    iz = 56
-                                    vaA.SetValue(varTmp, lcolc, lrowc)
-                                    iz = 57
+                                    iStep = 56
+                                    vaOut.SetValue(varTmp, lcolc, lrowc)
+                                    iStep = 57
                                 End If
                             Next lcolc
                         Next lrowc
                         ' Finally, write full pixel Block into rasterdataset
                         ' ''''''''''''''''''''''''''''''''''''''''''''''''''
-                        iz = 7
-                        p.X = j : p.Y = jTot
-                        pPixelBlockA3.PixelData(0) = vaA
+                        iStep = 7
+                        pPntOut.X = j : pPntOut.Y = jTot
+                        pPixelBlockOut.PixelData(0) = vaOut
                         ' Write the block to the raster object.
-                        pRawPixelsOut.Write(p, pPixelBlockA3)
-                        vaA = Nothing : pPixelBlockA3 = Nothing
-                        noOfBlocks = noOfBlocks + CLng(1)
+                        pRawPixelsOut.Write(pPntOut, pPixelBlockOut)
+                        vaOut = Nothing : pPixelBlockOut = Nothing
+                        noOfBlocks = noOfBlocks + 1
                     Next j
 
-                    bRead3 = False
+                    bResized = False
 
-                    If pPntr.X <> cols Then pPntr.X = cols : bRead3 = True
+                    If pBlockSize.X <> cols Then pBlockSize.X = cols : bResized = True
                     If lPblockYA - jTot < rows Then
-                        pPntr.Y = lPblockYA - jTot
-                        bRead3 = True
+                        pBlockSize.Y = lPblockYA - jTot
+                        bResized = True
                     End If
-                    If bRead3 Then
-                        pPixelBlockA3 = pRawPixelsOut.CreatePixelBlock(pPntr)
-                        vaA = pPixelBlockA3.PixelDataByRef(0)
+                    If bResized Then
+                        pPixelBlockOut = pRawPixelsOut.CreatePixelBlock(pBlockSize)
+                        vaOut = pPixelBlockOut.PixelDataByRef(0)
                     End If
-                    noOfBlocks = noOfBlocks + CLng(1)
+                    noOfBlocks = noOfBlocks + 1
                 Next jTot
 
                 'End of loop section for pixel blocks
@@ -1469,13 +1463,13 @@ Namespace App.Support
                 ' -------------------------
 
                 ' Calling flush method
-                pRawPixelsOut.ReturnCache(ESRIjunk) : ESRIjunk = Nothing
+                pRawPixelsOut.ReturnCache(pCache) : pCache = Nothing
 
                 ' Declare UFR object if it was not declared before
                 If CoreHolder.gv Is Nothing Then CoreHolder.gv = New STE_GenFR
 
                 ' Build UFR and Pyramid files
-                bRead_Ok = CoreHolder.gv.ETS_Finalize2(pRDS2)
+                bFinalizeOk = CoreHolder.gv.ETS_Finalize2(pRDS2)
 
                 'Statistics section:
                 pRasterBandCollection = pRDS2
@@ -1494,14 +1488,14 @@ Namespace App.Support
                     pProgDialog2.HideDialog()
                 End If
 
-                ' iz is appended to the log text to show the last step reached before the error.
-                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87424) & CStr(iz), False)
+                ' iStep is appended to the log text to show the last step reached before the error.
+                LogWriter.ET_WriteLogEntry(Err.Description, ResourceStrings.uj(87424) & iStep, False)
                 Return Nothing
 
             Finally
-                If Not ESRIjunk Is Nothing Then pRawPixelsOut.ReturnCache(ESRIjunk)
-                vaA = Nothing : pSRA = Nothing : pPixelBlockA3 = Nothing : pPixelBlockA = Nothing
-                pPixelBlockB = Nothing : ESRIjunk = Nothing
+                If Not pCache Is Nothing Then pRawPixelsOut.ReturnCache(pCache)
+                vaOut = Nothing : pSRA = Nothing : pPixelBlockOut = Nothing : pPixelBlockA = Nothing
+                pPixelBlockB = Nothing : pCache = Nothing
                 pRawPixelsOut = Nothing : pRasterBandCollection = Nothing : pRasterBand = Nothing
                 pRasterStats = Nothing : pRasterPropsOut = Nothing
             End Try
