@@ -107,8 +107,8 @@ Public Class TinBuilderTests
         AddLayer(fc, "ettin")
         Assert.Equal("TIN ", LayerQueries.ET_SurfaceLayerType("ettin"))
 
-        ' hr: the ET TIN's vertices make the same TIN again.
-        Dim t = TinBuilder.hr(fc, m_dir & "\back", err)
+        ' ET_CreateTINFromPolygonZ: the ET TIN's vertices make the same TIN again.
+        Dim t = TinBuilder.ET_CreateTINFromPolygonZ(fc, m_dir & "\back", err)
         Assert.NotNull(t)
         Assert.Equal(4, CType(t, Tin).TinData.dtriangles)
         Assert.Equal({1.0F, 2.0F, 3.0F, 4.0F, 5.0F}, Heights(t))

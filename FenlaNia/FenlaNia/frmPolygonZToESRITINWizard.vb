@@ -143,7 +143,7 @@ Partial Public Class frmPolygonZToESRITINWizard
                 Exit Sub
             End If
         End If
-        pTIN = TinBuilder.hr(pFeatureClass, FWname, ETSErr)
+        pTIN = TinBuilder.ET_CreateTINFromPolygonZ(pFeatureClass, FWname, ETSErr)
         If Not pTIN Is Nothing Then
             Dim m_pLayer As ESRI.ArcGIS.Carto.ITinLayer = New ESRI.ArcGIS.Carto.TinLayer
             m_pLayer.Dataset = pTIN
@@ -156,8 +156,8 @@ Partial Public Class frmPolygonZToESRITINWizard
             LogWriter.ET_WriteLogEntry("TIN creation done", FTitle, True)
             LogWriter.ET_WriteLogEntry("Exit INtoTIN Wizard", "", False)
         Else
-            ' An empty ETSErr means hr returned Nothing without giving a reason, so a generic
-            ' message is shown instead.
+            ' An empty ETSErr means ET_CreateTINFromPolygonZ returned Nothing without giving a
+            ' reason, so a generic message is shown instead.
             If ETSErr = String.Empty Then
                 f.ehr.Text = "UNEXPECTED ERROR!"
             Else

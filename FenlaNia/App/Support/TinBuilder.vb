@@ -107,7 +107,7 @@ Partial Module TinBuilder
     ''' class; of a multipart feature only the first part is taken. Nothing, with err set, on
     ''' failure.
     ''' </summary>
-    Public Function hr(ByVal pFC As IFeatureClass, ByVal tinPath As String, ByRef err As String) As ITin
+    Public Function ET_CreateTINFromPolygonZ(ByVal pFC As IFeatureClass, ByVal tinPath As String, ByRef err As String) As ITin
         Try
             Return WriteTinFolder(ReadNodes(pFC, "", True, 0, err), pFC, tinPath, err)
         Catch ex As Exception
