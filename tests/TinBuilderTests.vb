@@ -141,7 +141,7 @@ Public Class TinBuilderTests
                                           Finish(b, "Wizard1_Click_FinishClick", "TextFWdetails", outBuild)
                                           Dim p As New FenlaNia.frmPolygonZToESRITINWizard
                                           p.cmbLay.SelectedItem = "ettin"
-                                          Finish(p, "MainWizard_FinishClick", "FWz", outPolyZ)
+                                          Finish(p, "MainWizard_FinishClick", "m_FWdetails", outPolyZ)
                                       End Sub)
         Assert.Equal({"CREATE TIN Wizard: " & GeoHelpers.sNotLicensedMsg,
                       "Surface Creation Wizard - Create TIN from Polygon Z Class: " & GeoHelpers.sNotLicensedMsg}, seen)

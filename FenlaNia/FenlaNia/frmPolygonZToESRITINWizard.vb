@@ -25,10 +25,10 @@ Partial Public Class frmPolygonZToESRITINWizard
 
 #Region "Variable declaration"
 
-    Dim FCz As ETHelperFunctions.FCdetails
-    Dim FWz As ETHelperFunctions.FWdetails
-    Dim FWname As String
-    Dim FCname As String
+    Dim m_FCdetails As ETHelperFunctions.FCdetails
+    Dim m_FWdetails As ETHelperFunctions.FWdetails
+    Dim m_OutputFolder As String
+    Dim m_OutputName As String
     Dim ETSBuildPoly As String
 
 #End Region
@@ -51,8 +51,8 @@ Partial Public Class frmPolygonZToESRITINWizard
             Me.Close()
             Exit Sub
         ElseIf colLayers.Count = 0 Then
-            Dim Mst As MsgBoxResult
-            Mst = MsgBox("No TIN (*.tin) or Continuous Terrain Model (*.ctm) layer exists!" & vbNewLine & _
+            Dim msgResult As MsgBoxResult
+            msgResult = MsgBox("No TIN (*.tin) or Continuous Terrain Model (*.ctm) layer exists!" & vbNewLine & _
                   "Please first define at least one TIN or CTM layer using the Surface menu.", vbOKOnly, "One way objects scaffolding error - INtoTINWizard")
             Me.Close()
             Exit Sub
@@ -94,8 +94,8 @@ Partial Public Class frmPolygonZToESRITINWizard
     End Sub
 
     Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
-        Dim msg1 As MsgBoxResult = MsgBox("Are you done with creating surfaces and wish to close the wizard?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Surface Creation Wizard")
-        If msg1 = MsgBoxResult.Yes Then Me.Close()
+        Dim answer As MsgBoxResult = MsgBox("Are you done with creating surfaces and wish to close the wizard?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Surface Creation Wizard")
+        If answer = MsgBoxResult.Yes Then Me.Close()
     End Sub
 
     Private Sub MainWizard_OnMoveNext(ByVal args As WizardPage) Handles MainWizard.OnMoveNext
@@ -111,15 +111,15 @@ Partial Public Class frmPolygonZToESRITINWizard
         m_pMap = m_pMxDoc.FocusMap
         Dim pTIN As ESRI.ArcGIS.Geodatabase.ITin
         Dim FTitle As String = Me.Text        '-- Logging
-        Dim cmbl As String = cmbLay.Text
-        Dim FWname As String
+        Dim layerName As String = cmbLay.Text
+        Dim tinPath As String
         Dim CustFN As String = "Surface Creation Wizard"
         Dim ETSErr As String
-        pFLayer = LayerQueries.ET_getLayer(cmbl)
+        pFLayer = LayerQueries.ET_getLayer(layerName)
         pFeatureClass = pFLayer.FeatureClass
         ETSErr = String.Empty
-        Dim f As New ProgressDialog
-        f.Text = FTitle
+        Dim resultDialog As New ProgressDialog
+        resultDialog.Text = FTitle
         Dim bLog As Boolean
         LogWriter.ET_WriteLogEntry("Enter INtoTIN Wizard", FTitle, True)
 
@@ -131,49 +131,48 @@ Partial Public Class frmPolygonZToESRITINWizard
             Exit Sub
         End If
 
-        ' The path comes from FWz as set by the folder picker; the local FWname declared above
-        ' hides the field of the same name.
-        FWname = FWz.wsName
-        Dim imaskPath As DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(FWname)
+        ' The path comes from m_FWdetails as set by the folder picker, not from m_OutputFolder.
+        tinPath = m_FWdetails.wsName
+        Dim outFolderInfo As DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(tinPath)
         ' The read-only check runs only for an existing folder; a path that does not exist yet
         ' goes straight to the TIN build.
-        If imaskPath.Exists Then
-            If (imaskPath.Attributes And FileAttributes.ReadOnly) = FileAttributes.ReadOnly Then
+        If outFolderInfo.Exists Then
+            If (outFolderInfo.Attributes And FileAttributes.ReadOnly) = FileAttributes.ReadOnly Then
                 MsgBox("Readonly folder! Delete the folder and start again. Exit..", MsgBoxStyle.Critical, "One way objects scaffolding error - INtoTINWizard")
                 Exit Sub
             End If
         End If
-        pTIN = TinBuilder.ET_CreateTINFromPolygonZ(pFeatureClass, FWname, ETSErr)
+        pTIN = TinBuilder.ET_CreateTINFromPolygonZ(pFeatureClass, tinPath, ETSErr)
         If Not pTIN Is Nothing Then
             Dim m_pLayer As ESRI.ArcGIS.Carto.ITinLayer = New ESRI.ArcGIS.Carto.TinLayer
             m_pLayer.Dataset = pTIN
             Dim pLayer As ESRI.ArcGIS.Carto.ILayer = m_pLayer
-            ' The layer takes the name FCname returned by the picker, not the name of the source
-            ' layer.
-            pLayer.Name = FCname
+            ' The layer takes the name m_OutputName returned by the picker, not the name of the
+            ' source layer.
+            pLayer.Name = m_OutputName
             m_pMap.AddLayer(m_pLayer)
-            f.ehr.Text = "Features scaffolded to TIN."
+            resultDialog.ehr.Text = "Features scaffolded to TIN."
             LogWriter.ET_WriteLogEntry("TIN creation done", FTitle, True)
             LogWriter.ET_WriteLogEntry("Exit INtoTIN Wizard", "", False)
         Else
             ' An empty ETSErr means ET_CreateTINFromPolygonZ returned Nothing without giving a
             ' reason, so a generic message is shown instead.
             If ETSErr = String.Empty Then
-                f.ehr.Text = "UNEXPECTED ERROR!"
+                resultDialog.ehr.Text = "UNEXPECTED ERROR!"
             Else
-                f.ehr.Text = ETSErr
+                resultDialog.ehr.Text = ETSErr
             End If
             LogWriter.ET_WriteLogEntry(GeoHelpers.ET_GetETSVersion("") & " " & ETSErr, FTitle, True)
             LogWriter.ET_WriteLogEntry("Exit INtoTIN Wizard", "", False)
         End If
         ' The result dialog opens over the wizard's top-left corner with the same owner; the
         ' wizard closes only after it is dismissed.
-        f.StartPosition = FormStartPosition.Manual
-        f.Left = Me.Left
-        f.Top = Me.Top
-        f.Owner = Me.Owner
-        Dim dlg As DialogResult = f.ShowDialog()
-        f.Dispose()
+        resultDialog.StartPosition = FormStartPosition.Manual
+        resultDialog.Left = Me.Left
+        resultDialog.Top = Me.Top
+        resultDialog.Owner = Me.Owner
+        Dim dlg As DialogResult = resultDialog.ShowDialog()
+        resultDialog.Dispose()
         Me.Close()
 
         Me.Finalize()
@@ -201,8 +200,8 @@ Partial Public Class frmPolygonZToESRITINWizard
             Exit Sub
         End If
 
-        If ETHelperFunctions.PickTinSaveLocation("Specify a target folder in an ArcCatalog system folder :", FWz, FWname, FCname, Me) Then
-            Me.txtResult.Text = FWz.wsName
+        If ETHelperFunctions.PickTinSaveLocation("Specify a target folder in an ArcCatalog system folder :", m_FWdetails, m_OutputFolder, m_OutputName, Me) Then
+            Me.txtResult.Text = m_FWdetails.wsName
         Else
             ' A cancelled pick clears the box, which disables Finish again.
             Me.txtResult.Text = String.Empty
