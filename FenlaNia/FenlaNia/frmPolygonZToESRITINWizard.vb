@@ -67,7 +67,7 @@ Partial Public Class frmPolygonZToESRITINWizard
         If CoreHolder.gw Is Nothing Then CoreHolder.gw = New ETS41_101.ETS_Core
 
         '--Help Screen
-        CType(DetailsPage, WizardPage).HelpText = "The TIN File Method processes a polygonZ geodatabase feature layer to the TIN that will be stored in " & _
+        DetailsPage.HelpText = "The TIN File Method processes a polygonZ geodatabase feature layer to the TIN that will be stored in " & _
         "a specified folder. The TIN will contain all features of the source layer. One way to include features in the TIN is " & _
         "using custom TIN feature definitions based on the PointValues, SoftEdges and HardReplace methods. " & vbNewLine & vbNewLine & _
         "Multipart features are supported, but only first part is considered."
@@ -146,10 +146,9 @@ Partial Public Class frmPolygonZToESRITINWizard
         If Not pTIN Is Nothing Then
             Dim m_pLayer As ESRI.ArcGIS.Carto.ITinLayer = New ESRI.ArcGIS.Carto.TinLayer
             m_pLayer.Dataset = pTIN
-            Dim pLayer As ESRI.ArcGIS.Carto.ILayer = m_pLayer
             ' The layer takes the name m_OutputName returned by the picker, not the name of the
             ' source layer.
-            pLayer.Name = m_OutputName
+            m_pLayer.Name = m_OutputName
             m_pMap.AddLayer(m_pLayer)
             resultDialog.ehr.Text = "Features scaffolded to TIN."
             LogWriter.ET_WriteLogEntry("TIN creation done", FTitle, True)
