@@ -20,8 +20,8 @@ Public Class frmBuildTINWizard
     Private GridFcDetails As ETHelperFunctions.FCdetails
     Private TextFWdetails As ETHelperFunctions.FWdetails
     Private resultString As String
-    Private gridString As String
-    Private nameString As String
+    Private tinFolder As String
+    Private tinName As String
 
     Public Sub New()
         MyBase.New()
@@ -29,13 +29,13 @@ Public Class frmBuildTINWizard
         InitializeComponent()
 
         Dim FLnames As New Collection
-        Dim HaveSoilLY As Boolean
+        Dim hasUnprojected As Boolean
 
-        ' HaveSoilLY is set by this call when an unprojected layer was left out. The user is only
-        ' told, and the dialog still opens.
-        FLnames = ET_GetProjectedFL(ET_GetMapString(ETMapStrings.lyrPolygon), HaveSoilLY)
+        ' hasUnprojected is set by this call when an unprojected layer was left out. The user is
+        ' only told, and the dialog still opens.
+        FLnames = ET_GetProjectedFL(ET_GetMapString(ETMapStrings.lyrPolygon), hasUnprojected)
 
-        If HaveSoilLY Then
+        If hasUnprojected Then
             Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_NoSoilSelected))
         End If
 
@@ -128,14 +128,14 @@ Public Class frmBuildTINWizard
         Dim pFeatClass As IFeatureClass
         Dim clsNew As IFeatureClass
         Dim layerName As String = LayerComboBox.Text  'Layer name for tin
-        Dim zUnits As String = ZFieldComboBox.Text  'Z-field name
+        Dim zField As String = ZFieldComboBox.Text  'Z-field name
         Dim resultTIN As ITin
         Dim pTinLayer As ITinLayer
         Dim pLayer As ILayer
 
         Dim opsLayFlag As Boolean
         Dim dirInfo As IO.DirectoryInfo
-        Dim xSpace As Double, ySpace As Double
+        Dim edgeLength As Double, pixelRes As Double
 
         pMxApp = ETHelperFunctions.m_App
         pMxDoc = pMxApp.Document
@@ -147,9 +147,9 @@ Public Class frmBuildTINWizard
         pFeatLayer = ET_getLayer(layerName)
         pFeatClass = pFeatLayer.FeatureClass
         Dim errorMsg As String = ""  'initialize error message
-        Dim frmBuildContourInstance As New ProgressDialog
+        Dim resultDialog As New ProgressDialog
 
-        frmBuildContourInstance.Text = frmTitle
+        resultDialog.Text = frmTitle
 
         'Write to log file and check for a valid license
         opsLayFlag = ET_WriteLogEntry(ET_GetMapString(ETMapStrings.logS_Start), frmTitle, True)
@@ -163,7 +163,7 @@ Public Class frmBuildTINWizard
 
         If Me.EsriRadio.Checked = True Then
 
-            Dim tinQuality As String = cmbInter.Text
+            Dim sInterpolation As String = cmbInter.Text
             Dim workSpacestring As String = TextFWdetails.wsName
             dirInfo = My.Computer.FileSystem.GetDirectoryInfo(workSpacestring)
             With dirInfo
@@ -180,16 +180,16 @@ Public Class frmBuildTINWizard
 
             End With
 
-            resultTIN = ET_CreateTIN(pFeatClass, workSpacestring, zUnits, tinQuality, errorMsg)
+            resultTIN = ET_CreateTIN(pFeatClass, workSpacestring, zField, sInterpolation, errorMsg)
             If resultTIN IsNot Nothing Then
 
                 pTinLayer = New TinLayer
                 pTinLayer.Dataset = resultTIN
                 pLayer = pTinLayer
-                ' nameString comes from the save-location picker, not from the source layer.
-                pLayer.Name = nameString
+                ' tinName comes from the save-location picker, not from the source layer.
+                pLayer.Name = tinName
                 pMap.AddLayer(pTinLayer)
-                frmBuildContourInstance.labelComplete.Text = ET_GetMapString(ETMapStrings.logS_Complete)
+                resultDialog.labelComplete.Text = ET_GetMapString(ETMapStrings.logS_Complete)
                 opsLayFlag = ET_WriteLogEntry(ET_GetMapString(ETMapStrings.logS_Complete), frmTitle, True)
                 opsLayFlag = ET_WriteLogEntry(ET_GetMapString(ETMapStrings.warningS_None), "", False)
 
@@ -198,9 +198,9 @@ Public Class frmBuildTINWizard
                 ' An empty errorMsg falls back to the generic partial-error text. The log line
                 ' below still gets the version prefix with the empty message.
                 If errorMsg = String.Empty Then
-                    frmBuildContourInstance.labelComplete.Text = ET_GetMapString(ETMapStrings.info_ErrorPartial)
+                    resultDialog.labelComplete.Text = ET_GetMapString(ETMapStrings.info_ErrorPartial)
                 Else
-                    frmBuildContourInstance.labelComplete.Text = errorMsg
+                    resultDialog.labelComplete.Text = errorMsg
                 End If
 
                 opsLayFlag = ET_WriteLogEntry(ET_GetETSVersion("") & " : " & errorMsg, frmTitle, True)
@@ -222,19 +222,19 @@ Public Class frmBuildTINWizard
                 End If
             End If
 
-            ' AltitudeBox is labelled "Edge length:" (default 50) and fills xSpace; AzimuthBox is
-            ' labelled "Pixel Resolution:" (default 5) and fills ySpace. Both are in map units,
+            ' AltitudeBox is labelled "Edge length:" (default 50) and fills edgeLength; AzimuthBox
+            ' is labelled "Pixel Resolution:" (default 5) and fills pixelRes. Both are in map units,
             ' and the text is converted to Double implicitly.
-            xSpace = AltitudeBox.Text
-            ySpace = AzimuthBox.Text
+            edgeLength = AltitudeBox.Text
+            pixelRes = AzimuthBox.Text
 
-            clsNew = ET_CreateGrid(pFeatClass, fcPath, zUnits, xSpace, ySpace, errorMsg)
+            clsNew = ET_CreateGrid(pFeatClass, fcPath, zField, edgeLength, pixelRes, errorMsg)
 
             If Not (clsNew Is Nothing) Then
 
                 ET_AddLayerToMap(clsNew, pMap)
 
-                frmBuildContourInstance.labelComplete.Text = ET_GetMapString(ETMapStrings.logS_Complete)
+                resultDialog.labelComplete.Text = ET_GetMapString(ETMapStrings.logS_Complete)
                 opsLayFlag = ET_WriteLogEntry(ET_GetMapString(ETMapStrings.logS_Complete), frmTitle, True)
                 opsLayFlag = ET_WriteLogEntry(ET_GetMapString(ETMapStrings.warningS_None), "", False)
 
@@ -242,9 +242,9 @@ Public Class frmBuildTINWizard
                 'No features created
 
                 If errorMsg = String.Empty Then
-                    frmBuildContourInstance.labelComplete.Text = ET_GetMapString(ETMapStrings.info_ErrorPartial)
+                    resultDialog.labelComplete.Text = ET_GetMapString(ETMapStrings.info_ErrorPartial)
                 Else
-                    frmBuildContourInstance.labelComplete.Text = errorMsg
+                    resultDialog.labelComplete.Text = errorMsg
                 End If
 
                 opsLayFlag = ET_WriteLogEntry(ET_GetETSVersion("") & " : " & errorMsg, frmTitle, True)
@@ -255,14 +255,14 @@ Public Class frmBuildTINWizard
 
         ' The dialog is shown only after the work is done, at the wizard's own position, so it
         ' reports the outcome.
-        frmBuildContourInstance.StartPosition = System.Windows.Forms.FormStartPosition.Manual
-        frmBuildContourInstance.Left = Me.Left
-        frmBuildContourInstance.Top = Me.Top
-        frmBuildContourInstance.Owner = Owner
+        resultDialog.StartPosition = System.Windows.Forms.FormStartPosition.Manual
+        resultDialog.Left = Me.Left
+        resultDialog.Top = Me.Top
+        resultDialog.Owner = Owner
 
         ' Modal, so the wizard closes only after the user dismisses the result dialog.
-        Dim result As DialogResult = frmBuildContourInstance.ShowDialog()
-        frmBuildContourInstance.Dispose()
+        Dim result As DialogResult = resultDialog.ShowDialog()
+        resultDialog.Dispose()
         'Exit the wizard
         Me.Close()
 
@@ -331,19 +331,19 @@ Public Class frmBuildTINWizard
 
 
     Private Sub cmdResultShape_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdResultShape.Click
-        Dim reslt As MsgBoxResult
+        Dim msgResult As MsgBoxResult
 
         ' The output picker depends on the output type and the layer, so a layer must be chosen
         ' first.
         If LayerComboBox.SelectedIndex < 0 Then
-            reslt = MsgBox(ET_GetMapString(ETMapStrings.info_CreateLayerFirst), MsgBoxStyle.OkOnly, ET_GetMapString(ETMapStrings.m_AppName))
+            msgResult = MsgBox(ET_GetMapString(ETMapStrings.info_CreateLayerFirst), MsgBoxStyle.OkOnly, ET_GetMapString(ETMapStrings.m_AppName))
             Exit Sub
         End If
 
         If EsriRadio.Checked Then 'TIN
-            ' PickTinSaveLocation fills TextFWdetails, gridString and nameString. Finish reads
+            ' PickTinSaveLocation fills TextFWdetails, tinFolder and tinName. Finish reads
             ' wsName from the first and the layer name from the last.
-            If ETHelperFunctions.PickTinSaveLocation(ET_GetMapString(ETMapStrings.title_ExportSelectTinWorkspace), TextFWdetails, gridString, nameString, Me) Then
+            If ETHelperFunctions.PickTinSaveLocation(ET_GetMapString(ETMapStrings.title_ExportSelectTinWorkspace), TextFWdetails, tinFolder, tinName, Me) Then
                 txtResult.Text = TextFWdetails.wsName
 
             Else
@@ -437,13 +437,13 @@ Public Class frmBuildTINWizard
         Dim pGeoDef As IGeometryDef
         Dim pShpFld As IField
         Dim i As Integer
-        Dim infield As Integer
+        Dim shapeFieldIndex As Integer
         Dim shapeFieldName As String
 
         pFields = pFeatCls.Fields
         shapeFieldName = pFeatCls.ShapeFieldName
-        infield = pFields.FindField(shapeFieldName)
-        pShpFld = pFields.Field(infield)
+        shapeFieldIndex = pFields.FindField(shapeFieldName)
+        pShpFld = pFields.Field(shapeFieldIndex)
         pGeoDef = pShpFld.GeometryDef
 
 
