@@ -78,9 +78,8 @@ Public Class frmBuildTINWizard
 #Region "frmBuildContour Form Control Events"
     Private Sub frmBuildTINWizard_KeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         'allows the HELP about this tool to work
-        Dim KeyCode As Integer = eventArgs.KeyCode
 
-        Select Case KeyCode
+        Select Case eventArgs.KeyCode
             Case System.Windows.Forms.Keys.F1
                 ' KeyPreview is set on the form, so F1 reaches here whichever control has focus.
                 ET_ShowHelp(Me.Handle.ToInt32, ET_GetMapString(ETMapStrings.help_HelpDocument))
@@ -131,7 +130,6 @@ Public Class frmBuildTINWizard
         Dim zField As String = ZFieldComboBox.Text  'Z-field name
         Dim resultTIN As ITin
         Dim pTinLayer As ITinLayer
-        Dim pLayer As ILayer
 
         Dim opsLayFlag As Boolean
         Dim dirInfo As IO.DirectoryInfo
@@ -171,7 +169,7 @@ Public Class frmBuildTINWizard
                 ' A read-only workspace directory stops the run before any TIN is written. A
                 ' directory that does not exist passes on to ET_CreateTIN.
                 If (.Exists) Then
-                    If ((CInt(dirInfo.Attributes) And System.IO.FileAttributes.ReadOnly) > 0) Then
+                    If ((dirInfo.Attributes And System.IO.FileAttributes.ReadOnly) > 0) Then
 
                         MsgBox(ET_GetMapString(ETMapStrings.info_ToGridWorkspaceLocRO), MsgBoxStyle.Critical, Me.Text)
                         Exit Sub
@@ -185,9 +183,8 @@ Public Class frmBuildTINWizard
 
                 pTinLayer = New TinLayer
                 pTinLayer.Dataset = resultTIN
-                pLayer = pTinLayer
                 ' tinName comes from the save-location picker, not from the source layer.
-                pLayer.Name = tinName
+                pTinLayer.Name = tinName
                 pMap.AddLayer(pTinLayer)
                 resultDialog.labelComplete.Text = ET_GetMapString(ETMapStrings.logS_Complete)
                 opsLayFlag = ET_WriteLogEntry(ET_GetMapString(ETMapStrings.logS_Complete), frmTitle, True)
