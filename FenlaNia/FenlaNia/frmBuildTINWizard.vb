@@ -43,11 +43,11 @@ Public Class frmBuildTINWizard
         If FLnames Is Nothing Then
             ' A Nothing result and an empty collection get the same message, and the combo is not
             ' filled.
-            Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_NoPolygonLayers), 0, m_AppName)
+            Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_NoPolygonLayers), MsgBoxStyle.OkOnly, m_AppName)
             Me.Close()
             Exit Sub
         ElseIf FLnames.Count = 0 Then
-            Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_NoPolygonLayers), 0, m_AppName)
+            Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_NoPolygonLayers), MsgBoxStyle.OkOnly, m_AppName)
             Me.Close()
             Exit Sub
         End If
