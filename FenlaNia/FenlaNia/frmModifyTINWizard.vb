@@ -116,8 +116,8 @@ Public Class frmModifyTINWizard
         Dim sourceSurfaceLyr As String = Me.LayerComboBox.Text
         Dim sourceDatasetName As String = String.Empty
         Dim strFilename As String = String.Empty
-        Dim baseFeatureLayer As String = Me.TargetLayerComboBox.Text
-        alignLayer = LayerQueries.ET_getLayer(baseFeatureLayer)
+        Dim baseLayerName As String = Me.TargetLayerComboBox.Text
+        alignLayer = LayerQueries.ET_getLayer(baseLayerName)
         baseFeatureClass = alignLayer.FeatureClass
         FCads = baseFeatureClass
         FCsr = FCads.SpatialReference
@@ -128,7 +128,7 @@ Public Class frmModifyTINWizard
         modifyTINFrm = New ProgressDialog
         modifyTINFrm.Text = frmTitle
 
-        Dim test1 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21620, frmTitle, True)
+        Dim startLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21620, frmTitle, True)
 
         ' The wizard goes on only when this weighted sum of license codes equals 28. Otherwise it
         ' logs the refusal and returns before any layer is touched.
@@ -142,9 +142,9 @@ Public Class frmModifyTINWizard
         Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
         If sourceSurfaceLyrType = "TIN" Then
             Dim tinLyr As ESRI.ArcGIS.Carto.ITinLayer
-            Dim tin0 As ESRI.ArcGIS.Geodatabase.ITin
+            Dim sourceTin As ESRI.ArcGIS.Geodatabase.ITin
             Dim inDataset As ESRI.ArcGIS.Geodatabase.IGeoDataset
-            Dim target_tin2 As ESRI.ArcGIS.Geodatabase.ITin
+            Dim newTin As ESRI.ArcGIS.Geodatabase.ITin
             Dim outTinSurface As ESRI.ArcGIS.Carto.ITinLayer
             Dim newExtent As ESRI.ArcGIS.Geometry.IEnvelope
             Dim newSR As ESRI.ArcGIS.Geometry.ISpatialReference
@@ -157,10 +157,10 @@ Public Class frmModifyTINWizard
                 txtResult.Text = ""
                 Exit Sub
             End If
-            tin0 = tinLyr.Dataset
-            Dim pDS As ESRI.ArcGIS.Geodatabase.IDataset = tin0
+            sourceTin = tinLyr.Dataset
+            Dim pDS As ESRI.ArcGIS.Geodatabase.IDataset = sourceTin
             sourceDatasetName = pDS.BrowseName
-            inDataset = tin0
+            inDataset = sourceTin
             newSR = inDataset.SpatialReference
             ' The coordinate systems are compared before the extents, because the extent test only
             ' means something when both layers share a coordinate system.
@@ -182,10 +182,10 @@ Public Class frmModifyTINWizard
             ' For a TIN the output goes to the workspace chosen with cmdResultShape. A read-only
             ' existing folder stops the run. A folder that does not exist yet passes this check.
             strFilename = m_FWdetails.wsName
-            Dim shapeFileCheck As System.IO.DirectoryInfo
-            shapeFileCheck = My.Computer.FileSystem.GetDirectoryInfo(strFilename)
-            If shapeFileCheck.Exists Then
-                If (shapeFileCheck.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
+            Dim outFolderInfo As System.IO.DirectoryInfo
+            outFolderInfo = My.Computer.FileSystem.GetDirectoryInfo(strFilename)
+            If outFolderInfo.Exists Then
+                If (outFolderInfo.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
                     ' Show msg and exit
                     MsgBox(My.Resources.ET_Folder, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Application.ProductName)
                     Exit Sub
@@ -195,17 +195,17 @@ Public Class frmModifyTINWizard
             ' This method hides the Z field combo, so any value left in it is replaced by a fixed
             ' resource value.
             If triType = My.Resources.cdl_70493 Then zField = My.Resources.str71642
-            target_tin2 = TinBuilder.ET_ModifyTin(sourceDatasetName, baseFeatureClass, strFilename, inDataset, zField, triType, retStr)
-            If target_tin2 IsNot Nothing Then
+            newTin = TinBuilder.ET_ModifyTin(sourceDatasetName, baseFeatureClass, strFilename, inDataset, zField, triType, retStr)
+            If newTin IsNot Nothing Then
                 outTinSurface = New ESRI.ArcGIS.Carto.TinLayer
-                outTinSurface.Dataset = target_tin2
+                outTinSurface.Dataset = newTin
                 outLayer = outTinSurface
                 outLayer.Name = m_OutputName
 
                 m_Map.AddLayer(outTinSurface)
                 modifyTINFrm.txtResult.Text = My.Resources.str71636
-                Dim test2 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
-                Dim test3 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
+                Dim doneLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
+                Dim endLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
             Else
                 ' An empty retStr after a failure falls back to the generic message, so the
                 ' progress dialog never shows a blank result.
@@ -262,16 +262,16 @@ Public Class frmModifyTINWizard
             If outputFC IsNot Nothing Then
                 LayerQueries.ET_AddLayerToMap(outputFC, m_Map)
                 modifyTINFrm.txtResult.Text = My.Resources.str71636
-                Dim test2 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
-                Dim test3 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
+                Dim doneLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
+                Dim endLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
             Else
                 If retStr = String.Empty Then
                     modifyTINFrm.txtResult.Text = My.Resources.str43036
                 Else
                     modifyTINFrm.txtResult.Text = retStr
                 End If
-                Dim test2 As Boolean = LogWriter.ET_WriteLogEntry(GeoHelpers.ET_GetETSVersion("") & My.Resources.cdl_21623 & retStr, frmTitle, True)
-                Dim test3 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
+                Dim errorLogged As Boolean = LogWriter.ET_WriteLogEntry(GeoHelpers.ET_GetETSVersion("") & My.Resources.cdl_21623 & retStr, frmTitle, True)
+                Dim endLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
             End If
         Else
             MsgBox(My.Resources.str62723, MsgBoxStyle.OkOnly)
