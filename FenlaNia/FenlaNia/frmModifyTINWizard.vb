@@ -148,7 +148,6 @@ Public Class frmModifyTINWizard
             Dim outTinSurface As ESRI.ArcGIS.Carto.ITinLayer
             Dim newExtent As ESRI.ArcGIS.Geometry.IEnvelope
             Dim newSR As ESRI.ArcGIS.Geometry.ISpatialReference
-            Dim outLayer As ESRI.ArcGIS.Carto.ILayer
 
             tinLyr = LayerQueries.ET_GetTinLayer(sourceSurfaceLyr)
             If tinLyr Is Nothing Then
@@ -199,8 +198,7 @@ Public Class frmModifyTINWizard
             If newTin IsNot Nothing Then
                 outTinSurface = New ESRI.ArcGIS.Carto.TinLayer
                 outTinSurface.Dataset = newTin
-                outLayer = outTinSurface
-                outLayer.Name = m_OutputName
+                outTinSurface.Name = m_OutputName
 
                 m_Map.AddLayer(outTinSurface)
                 modifyTINFrm.txtResult.Text = My.Resources.str71636
@@ -302,9 +300,7 @@ Public Class frmModifyTINWizard
         Me.ResultLabel.Visible = True
         Me.txtResult.Visible = True
         Me.cmdResultShape.Visible = True
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
 
         If sourceSurfaceLyrType = "TIN" Then
             Me.TriangulateLabel.Visible = True
@@ -347,9 +343,7 @@ Public Class frmModifyTINWizard
     ''' an ET TIN ("TIN "). Cancelling clears the path, which disables Next.
     ''' </summary>
     Private Sub cmdResultShape_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdResultShape.Click
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
         If sourceSurfaceLyrType = "TIN" Then
             If ETHelperFunctions.PickTinSaveLocation(My.Resources.str71651, m_FWdetails, m_OutputFolder, m_OutputName, Me) Then
                 Me.txtResult.Text = m_FWdetails.wsName
@@ -409,9 +403,7 @@ Public Class frmModifyTINWizard
             SurfaceWizard.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
 
         If sourceSurfaceLyrType = "TIN" Then
             If Me.cmbTriangulate.SelectedIndex < 0 Then
@@ -500,9 +492,7 @@ Public Class frmModifyTINWizard
         ' cdl_70492 is always offered. The other two methods appear only for point or multipoint
         ' targets when the source is a TIN.
         Me.cmbTriangulate.Items.Add(My.Resources.cdl_70492)
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
 
         If shapeType = "Point" Or shapeType = "Multipoint" Then
 
