@@ -466,7 +466,7 @@ Public Class frmModifyTINWizard
                 pField = pFields.Field(i)
                 ' In esriFieldType, the values below 4 are small integer, integer, single and
                 ' double, so only numeric fields are offered as heights.
-                If pField.Type < 4 Then
+                If pField.Type < ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString Then
                     Me.ZFieldComboBox.Items.Add(pField.Name)
                 End If
             Next i
