@@ -11,7 +11,7 @@ Imports App.Support
 Namespace FenlaNia
 Public Class frmTINSlopeAspect
     Dim FC_Details As ETHelperFunctions.FCdetails
-    Dim sName As String
+    Dim sMode As String
 
     ''' <summary>
     ''' sFun selects the mode and must be "Slope" or "Aspect". Any other value keeps the designer
@@ -20,7 +20,7 @@ Public Class frmTINSlopeAspect
     Public Sub New(ByVal sFun As String)
         System.Windows.Forms.Application.DoEvents()
         InitializeComponent()
-        sName = sFun
+        sMode = sFun
 
         Dim i As Int32
         Dim tempLayers As New Collection
@@ -49,7 +49,7 @@ Public Class frmTINSlopeAspect
             CoreHolder.g_pETS = New ETS41_101.ETS_Core
         End If
 
-        Select Case sName
+        Select Case sMode
             Case "Slope"
                 Me.Text = "TIN Slope"
                 Wizard.HelpTitle = "TIN Slope"
@@ -70,7 +70,7 @@ Public Class frmTINSlopeAspect
         'Use the F1 key to pick up help for this form
         Select Case e.KeyCode
             Case (System.Windows.Forms.Keys.F1)
-                Select Case sName
+                Select Case sMode
                     Case "Slope"
                         Call HtmlHelpModule.ET_ShowHelp(Me.Handle.ToInt32, ET_Globals.g_help3DTinSlope)
                     Case "Aspect"
@@ -80,7 +80,7 @@ Public Class frmTINSlopeAspect
     End Sub
 
     Private Sub Wizard_HelpClick() Handles Wizard.HelpClick
-        Select Case sName
+        Select Case sMode
             Case "Slope"
                 Call HtmlHelpModule.ET_ShowHelp(Me.Handle.ToInt32, ET_Globals.g_help3DTinSlope)
             Case "Aspect"
@@ -111,10 +111,10 @@ Public Class frmTINSlopeAspect
         Dim pMap As IMap = pMxDoc.FocusMap
         ' The form title set in the constructor doubles as the function name written to the log.
         Dim sFuncName As String = Me.Text
-        Dim sOL As String = Me.cmbLay.Text
+        Dim sSurfaceLayer As String = Me.cmbLay.Text
         ' FC_Details is filled only by the output picker. Finish can be enabled only after the
         ' picker has succeeded, so it is set by the time this runs.
-        Dim sOF As String = Me.FC_Details.fullName
+        Dim sOutFName As String = Me.FC_Details.fullName
         Dim pOutFc As IFeatureClass = Nothing
 
         Try
@@ -135,10 +135,10 @@ Public Class frmTINSlopeAspect
             End If
 
 DoAction:
-            Dim strWorkingLayer As String
+            Dim strLayerType As String
             Dim strQAFilePath As String
             Dim m_outFilePath As String
-            strWorkingLayer = LayerQueries.ET_SurfaceLayerType(sOL)
+            strLayerType = LayerQueries.ET_SurfaceLayerType(sSurfaceLayer)
             strQAFilePath = String.Empty
             m_outFilePath = ET_Globals.g_outFilePaths
 
@@ -156,7 +156,7 @@ DoAction:
                 LogWriter.ET_WriteLogEntry(g_strLoad, sFuncName, True)
                 Exit Sub
             End If
-            If sName = "Slope" Then
+            If sMode = "Slope" Then
                 ' Percent is used only when its radio button is checked. Degrees is checked when
                 ' the form opens.
                 Dim bIsPer As Boolean = PercentRadioButton.Checked
@@ -170,10 +170,10 @@ DoAction:
                     breakDic = ClassBreaksProvider.ET_GetDefaultClassBreaks(bIsPer)
                 End If
 
-                bResult = ET_TinSlopeRun(sOL, sOF, breakDic, bIsPer, _
+                bResult = ET_TinSlopeRun(sSurfaceLayer, sOutFName, breakDic, bIsPer, _
                                 m_outFilePath)
-            ElseIf sName = "Aspect" Then
-                bResult = ET_TinAspectRun(sOL, sOF, m_outFilePath)
+            ElseIf sMode = "Aspect" Then
+                bResult = ET_TinAspectRun(sSurfaceLayer, sOutFName, m_outFilePath)
             End If
 
             ' When the run failed (bResult False), the dialog shows g_error3D and the log gets
@@ -222,14 +222,14 @@ DoAction:
         labS1.Visible = True
         txtResult.Visible = True
         cmdResultShape.Visible = True
-        If sName = "Slope" Then
+        If sMode = "Slope" Then
             SlopeGroupBox.Visible = True
             BreaksGroupBox.Visible = True
         Else
             SlopeGroupBox.Visible = False
             BreaksGroupBox.Visible = False
         End If
-        Call bFinish_Enabled()
+        Call SetFinishButtonState()
     End Sub
     ''' <summary>
     ''' An output class cannot be picked until a surface layer is selected. A cancelled pick clears
@@ -249,13 +249,13 @@ DoAction:
         Else
             txtResult.Text = String.Empty
         End If
-        Call bFinish_Enabled()
+        Call SetFinishButtonState()
 
     End Sub
     ''' <summary>
     ''' Finish is enabled only when a layer is selected and an output name is present.
     ''' </summary>
-    Private Sub bFinish_Enabled()
+    Private Sub SetFinishButtonState()
         Dim itm As Integer
         itm = cmbLay.SelectedIndex
         If itm < 0 Then
@@ -661,10 +661,10 @@ DoAction:
                 .UseDefaultSymbol = True
 
                 Dim i As Int64 = 0
-                Dim index As String
+                Dim sClassValue As String
                 Dim prev As Double = 0.0
                 For Each key As Object In breakDic.Keys
-                    index = breakDic(key)
+                    sClassValue = breakDic(key)
                     pSimpFillSymbol = New SimpleFillSymbol
                     pSimpFillSymbol.Style = esriSimpleFillStyle.esriSFSSolid
                     pSimpFillSymbol.Outline.Width = 0.4
@@ -675,14 +675,14 @@ DoAction:
 
                     ' The class value matched against the field is the dictionary value, not the
                     ' key. The key only feeds the label.
-                    .AddValue(index, "Slope", pSimpFillSymbol)
+                    .AddValue(sClassValue, "Slope", pSimpFillSymbol)
                     ' The key 1000000 marks the open top class. For keys 10, 20, 1000000 the
                     ' labels are "0 - 10", "10 - 20" and "> 20", because prev starts at 0 and
                     ' takes each key in turn. This assumes the keys enumerate in ascending order.
                     If key <> 1000000 Then
-                        .Label(index) = CType(prev, String) & " - " & CType(key, String)
+                        .Label(sClassValue) = CType(prev, String) & " - " & CType(key, String)
                     Else
-                        .Label(index) = "> " & CType(prev, String)
+                        .Label(sClassValue) = "> " & CType(prev, String)
                     End If
                     prev = key
                     i = i + 1
