@@ -236,9 +236,7 @@ DoAction:
     ''' the output name, which disables Finish.
     ''' </summary>
     Private Sub cmdResultShape_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdResultShape.Click
-        Dim itm As Integer
-        itm = cmbLay.SelectedIndex
-        If itm < 0 Then
+        If cmbLay.SelectedIndex < 0 Then
             Dim Msg As MsgBoxResult
             Msg = MsgBox(g_requireOutLayer, MsgBoxStyle.OkOnly, "ERROR")
             Exit Sub
@@ -256,9 +254,7 @@ DoAction:
     ''' Finish is enabled only when a layer is selected and an output name is present.
     ''' </summary>
     Private Sub SetFinishButtonState()
-        Dim itm As Integer
-        itm = cmbLay.SelectedIndex
-        If itm < 0 Then
+        If cmbLay.SelectedIndex < 0 Then
             Wizard.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
@@ -680,9 +676,9 @@ DoAction:
                     ' labels are "0 - 10", "10 - 20" and "> 20", because prev starts at 0 and
                     ' takes each key in turn. This assumes the keys enumerate in ascending order.
                     If key <> 1000000 Then
-                        .Label(sClassValue) = CType(prev, String) & " - " & CType(key, String)
+                        .Label(sClassValue) = prev & " - " & CType(key, String)
                     Else
-                        .Label(sClassValue) = "> " & CType(prev, String)
+                        .Label(sClassValue) = "> " & prev
                     End If
                     prev = key
                     i = i + 1
