@@ -78,7 +78,7 @@ Public Class frmZCharsWizard
 
     Private Sub MainWizard_FinishClick() Handles MainWizard.FinishClick
         Dim oMap As ESRI.ArcGIS.Carto.IMap, oMxdoc As ESRI.ArcGIS.ArcMapUI.IMxDocument
-        Dim isTin As Boolean, isProg As Boolean, Z As Double, ptString As String
+        Dim isNewClass As Boolean, isPercent As Boolean, noDataValue As Double, ptString As String
         Dim App As ESRI.ArcGIS.Framework.IApplication, polyFC As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim fLayer As ESRI.ArcGIS.Carto.IFeatureLayer
         Dim intFC As ESRI.ArcGIS.Geodatabase.IFeatureClass, linInt As Long, angInt As Long
@@ -93,20 +93,20 @@ Public Class frmZCharsWizard
         angInt = CLng(AngleTextBox.Text)
         ' The no-data box starts as "empty"; any non-numeric text falls back to -1,000,000,000.
         If IsNumeric(NoDataTextBox.Text) Then
-            Z = CDbl(NoDataTextBox.Text)
+            noDataValue = CDbl(NoDataTextBox.Text)
         Else
-            Z = -1000000000.0
+            noDataValue = -1000000000.0
         End If
         ' True means a new polyline class, which is also the only case where the result is added
         ' to the map.
-        isTin = NewRadioButton.Checked
+        isNewClass = NewRadioButton.Checked
         '
         Dim strResult As String
         Dim strShapeName As String
         strShapeName = m_PolyLinez.fullName
         ' An existing class is deleted before a run into a new class; if deletion fails, the error
         ' shows in red and the form stays open.
-        If isTin And m_PolyLinez.classReplace Then
+        If isNewClass And m_PolyLinez.classReplace Then
             If ETHelperFunctions.ET_DeleteFC(m_PolyLinez.locationPath, m_PolyLinez.baseName, m_PolyLinez.locationCategory) = False Then
                 Me.MainWizard.labDescription.Text = ResourceStrings.GetThemeString(37045) & m_PolyLinez.fullName & ResourceStrings.GetThemeString(128147)
                 Me.MainWizard.labDescription.ForeColor = Color.Red
@@ -114,11 +114,11 @@ Public Class frmZCharsWizard
                 Exit Sub
             End If
         End If
-        ' isProg True asks for slope in percent, False for degrees.
+        ' isPercent True asks for slope in percent, False for degrees.
         If PercentRadio.Checked Then
-            isProg = True
+            isPercent = True
         Else
-            isProg = False
+            isPercent = False
         End If
         strResult = String.Empty
         ptString = "sfc"
@@ -137,11 +137,11 @@ Public Class frmZCharsWizard
         intFC = fLayer.FeatureClass
 
 
-        polyFC = CoreHolder.gW.PolylineZCharacteristics(intFC, isTin, strShapeName, linInt, angInt, Z, strResult, isProg)
+        polyFC = CoreHolder.gW.PolylineZCharacteristics(intFC, isNewClass, strShapeName, linInt, angInt, noDataValue, strResult, isPercent)
 
         ' On failure, strResult is shown when it holds text; otherwise a generic message is used.
         If Not polyFC Is Nothing Then
-            If isTin = True Then LayerQueries.ET_AddLayerToMap(polyFC, oMap)
+            If isNewClass = True Then LayerQueries.ET_AddLayerToMap(polyFC, oMap)
             log.lblResultName.Text = ResourceStrings.GetThemeString(92111)
             sux = LogWriter.ET_WriteLogEntry(ResourceStrings.GetThemeString(92180), TitleString, True)
             sux = LogWriter.ET_WriteLogEntry(ResourceStrings.GetThemeString(92216), "", False)
