@@ -15,7 +15,6 @@ Public Class frmZCharsWizard
     Sub New()
 
         Dim i As Integer
-        Dim lCount As Integer
 
         Application.DoEvents()
         ' This call is required by the Windows Form Designer.
@@ -29,9 +28,8 @@ Public Class frmZCharsWizard
             Exit Sub
         End If
 
-        lCount = lays.Count
         i = 0
-        If lCount = i Then
+        If lays.Count = i Then
             MsgBox(ResourceStrings.GetThemeString(91294), MsgBoxStyle.OkOnly, ResourceStrings.GetThemeString(208))
             Me.Close()
             Exit Sub
@@ -48,8 +46,7 @@ Public Class frmZCharsWizard
         PageOne.HelpText = ResourceStrings.GetThemeString(142606)
     End Sub
     Private Sub Form_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
-        Dim KeyCode As Integer = eventArgs.KeyCode
-        Select Case KeyCode
+        Select Case eventArgs.KeyCode
             Case System.Windows.Forms.Keys.F1
                 HtmlHelpModule.ET_ShowHelp(Me.Handle.ToInt32(), ResourceStrings.GetThemeString(140728))
 
