@@ -90,7 +90,7 @@ Public Class frmModifyTINWizard
     End Sub
     Private Sub SurfaceWizard_OnMoveNext(ByVal sender As ETwizard.WizardPage) Handles SurfaceWizard.OnMoveNext
         If sender Is TriangulationPage Then
-            SetFinishVisibleForm()
+            SetFinishButtonState()
 
         End If
     End Sub
@@ -387,10 +387,10 @@ Public Class frmModifyTINWizard
             Me.ZFieldLabel.Visible = False
             Me.ZFieldComboBox.Visible = False
         End If
-        SetFinishVisibleForm()
+        SetFinishButtonState()
     End Sub
     Private Sub ZFieldComboBox_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ZFieldComboBox.SelectedIndexChanged, AzimuthTextBox.TextChanged, AltitudeTextBox.TextChanged
-        Me.SetFinishVisibleForm()
+        Me.SetFinishButtonState()
 
     End Sub
     ''' <summary>
@@ -398,7 +398,7 @@ Public Class frmModifyTINWizard
     ''' unrecognised method text keeps Finish off. For an ET TIN ("TIN "), Finish needs a Z field and
     ''' numeric azimuth and altitude text.
     ''' </summary>
-    Private Sub SetFinishVisibleForm()
+    Private Sub SetFinishButtonState()
         If Me.TargetLayerComboBox.SelectedIndex < 0 Then
             SurfaceWizard.CurrentPage.FinishEnabled = False
             Exit Sub
