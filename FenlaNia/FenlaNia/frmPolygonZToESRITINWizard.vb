@@ -188,7 +188,7 @@ Partial Public Class frmPolygonZToESRITINWizard
         Me.labS1.Visible = True
         Me.txtResult.Visible = True
         Me.cmdResultShape.Visible = True
-        ShapeControl()
+        SetFinishButtonState()
     End Sub
 
     Private Sub cmdResultShape_Click(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdResultShape.Click
@@ -206,13 +206,13 @@ Partial Public Class frmPolygonZToESRITINWizard
             Me.txtResult.Text = String.Empty
         End If
 
-        ShapeControl()
+        SetFinishButtonState()
     End Sub
 
     ''' <summary>
     ''' Finish is enabled only with both a selected layer and a non-empty target path.
     ''' </summary>
-    Private Sub ShapeControl()
+    Private Sub SetFinishButtonState()
         If cmbLay.SelectedIndex < 0 Then
             Me.MainWizard.CurrentPage.FinishEnabled = False
             Exit Sub
