@@ -107,8 +107,8 @@ Public Class TinBuilderTests
         AddLayer(fc, "ettin")
         Assert.Equal("TIN ", LayerQueries.ET_SurfaceLayerType("ettin"))
 
-        ' hr: the ET TIN's vertices make the same TIN again.
-        Dim t = TinBuilder.hr(fc, m_dir & "\back", err)
+        ' ET_CreateTINFromPolygonZ: the ET TIN's vertices make the same TIN again.
+        Dim t = TinBuilder.ET_CreateTINFromPolygonZ(fc, m_dir & "\back", err)
         Assert.NotNull(t)
         Assert.Equal(4, CType(t, Tin).TinData.dtriangles)
         Assert.Equal({1.0F, 2.0F, 3.0F, 4.0F, 5.0F}, Heights(t))
@@ -141,7 +141,7 @@ Public Class TinBuilderTests
                                           Finish(b, "Wizard1_Click_FinishClick", "TextFWdetails", outBuild)
                                           Dim p As New FenlaNia.frmPolygonZToESRITINWizard
                                           p.cmbLay.SelectedItem = "ettin"
-                                          Finish(p, "MainWizard_FinishClick", "FWz", outPolyZ)
+                                          Finish(p, "MainWizard_FinishClick", "m_FWdetails", outPolyZ)
                                       End Sub)
         Assert.Equal({"CREATE TIN Wizard: " & GeoHelpers.sNotLicensedMsg,
                       "Surface Creation Wizard - Create TIN from Polygon Z Class: " & GeoHelpers.sNotLicensedMsg}, seen)

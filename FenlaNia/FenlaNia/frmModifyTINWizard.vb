@@ -90,7 +90,7 @@ Public Class frmModifyTINWizard
     End Sub
     Private Sub SurfaceWizard_OnMoveNext(ByVal sender As ETwizard.WizardPage) Handles SurfaceWizard.OnMoveNext
         If sender Is TriangulationPage Then
-            SetFinishVisibleForm()
+            SetFinishButtonState()
 
         End If
     End Sub
@@ -116,8 +116,8 @@ Public Class frmModifyTINWizard
         Dim sourceSurfaceLyr As String = Me.LayerComboBox.Text
         Dim sourceDatasetName As String = String.Empty
         Dim strFilename As String = String.Empty
-        Dim baseFeatureLayer As String = Me.TargetLayerComboBox.Text
-        alignLayer = LayerQueries.ET_getLayer(baseFeatureLayer)
+        Dim baseLayerName As String = Me.TargetLayerComboBox.Text
+        alignLayer = LayerQueries.ET_getLayer(baseLayerName)
         baseFeatureClass = alignLayer.FeatureClass
         FCads = baseFeatureClass
         FCsr = FCads.SpatialReference
@@ -128,7 +128,7 @@ Public Class frmModifyTINWizard
         modifyTINFrm = New ProgressDialog
         modifyTINFrm.Text = frmTitle
 
-        Dim test1 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21620, frmTitle, True)
+        Dim startLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21620, frmTitle, True)
 
         ' The wizard goes on only when this weighted sum of license codes equals 28. Otherwise it
         ' logs the refusal and returns before any layer is touched.
@@ -142,13 +142,12 @@ Public Class frmModifyTINWizard
         Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
         If sourceSurfaceLyrType = "TIN" Then
             Dim tinLyr As ESRI.ArcGIS.Carto.ITinLayer
-            Dim tin0 As ESRI.ArcGIS.Geodatabase.ITin
+            Dim sourceTin As ESRI.ArcGIS.Geodatabase.ITin
             Dim inDataset As ESRI.ArcGIS.Geodatabase.IGeoDataset
-            Dim target_tin2 As ESRI.ArcGIS.Geodatabase.ITin
+            Dim newTin As ESRI.ArcGIS.Geodatabase.ITin
             Dim outTinSurface As ESRI.ArcGIS.Carto.ITinLayer
             Dim newExtent As ESRI.ArcGIS.Geometry.IEnvelope
             Dim newSR As ESRI.ArcGIS.Geometry.ISpatialReference
-            Dim outLayer As ESRI.ArcGIS.Carto.ILayer
 
             tinLyr = LayerQueries.ET_GetTinLayer(sourceSurfaceLyr)
             If tinLyr Is Nothing Then
@@ -157,10 +156,10 @@ Public Class frmModifyTINWizard
                 txtResult.Text = ""
                 Exit Sub
             End If
-            tin0 = tinLyr.Dataset
-            Dim pDS As ESRI.ArcGIS.Geodatabase.IDataset = tin0
+            sourceTin = tinLyr.Dataset
+            Dim pDS As ESRI.ArcGIS.Geodatabase.IDataset = sourceTin
             sourceDatasetName = pDS.BrowseName
-            inDataset = tin0
+            inDataset = sourceTin
             newSR = inDataset.SpatialReference
             ' The coordinate systems are compared before the extents, because the extent test only
             ' means something when both layers share a coordinate system.
@@ -182,10 +181,10 @@ Public Class frmModifyTINWizard
             ' For a TIN the output goes to the workspace chosen with cmdResultShape. A read-only
             ' existing folder stops the run. A folder that does not exist yet passes this check.
             strFilename = m_FWdetails.wsName
-            Dim shapeFileCheck As System.IO.DirectoryInfo
-            shapeFileCheck = My.Computer.FileSystem.GetDirectoryInfo(strFilename)
-            If shapeFileCheck.Exists Then
-                If (shapeFileCheck.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
+            Dim outFolderInfo As System.IO.DirectoryInfo
+            outFolderInfo = My.Computer.FileSystem.GetDirectoryInfo(strFilename)
+            If outFolderInfo.Exists Then
+                If (outFolderInfo.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
                     ' Show msg and exit
                     MsgBox(My.Resources.ET_Folder, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Application.ProductName)
                     Exit Sub
@@ -195,17 +194,16 @@ Public Class frmModifyTINWizard
             ' This method hides the Z field combo, so any value left in it is replaced by a fixed
             ' resource value.
             If triType = My.Resources.cdl_70493 Then zField = My.Resources.str71642
-            target_tin2 = TinBuilder.ET_ModifyTin(sourceDatasetName, baseFeatureClass, strFilename, inDataset, zField, triType, retStr)
-            If target_tin2 IsNot Nothing Then
+            newTin = TinBuilder.ET_ModifyTin(sourceDatasetName, baseFeatureClass, strFilename, inDataset, zField, triType, retStr)
+            If newTin IsNot Nothing Then
                 outTinSurface = New ESRI.ArcGIS.Carto.TinLayer
-                outTinSurface.Dataset = target_tin2
-                outLayer = outTinSurface
-                outLayer.Name = m_OutputName
+                outTinSurface.Dataset = newTin
+                outTinSurface.Name = m_OutputName
 
                 m_Map.AddLayer(outTinSurface)
                 modifyTINFrm.txtResult.Text = My.Resources.str71636
-                Dim test2 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
-                Dim test3 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
+                Dim doneLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
+                Dim endLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
             Else
                 ' An empty retStr after a failure falls back to the generic message, so the
                 ' progress dialog never shows a blank result.
@@ -262,16 +260,16 @@ Public Class frmModifyTINWizard
             If outputFC IsNot Nothing Then
                 LayerQueries.ET_AddLayerToMap(outputFC, m_Map)
                 modifyTINFrm.txtResult.Text = My.Resources.str71636
-                Dim test2 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
-                Dim test3 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
+                Dim doneLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.str71637, frmTitle, True)
+                Dim endLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
             Else
                 If retStr = String.Empty Then
                     modifyTINFrm.txtResult.Text = My.Resources.str43036
                 Else
                     modifyTINFrm.txtResult.Text = retStr
                 End If
-                Dim test2 As Boolean = LogWriter.ET_WriteLogEntry(GeoHelpers.ET_GetETSVersion("") & My.Resources.cdl_21623 & retStr, frmTitle, True)
-                Dim test3 As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
+                Dim errorLogged As Boolean = LogWriter.ET_WriteLogEntry(GeoHelpers.ET_GetETSVersion("") & My.Resources.cdl_21623 & retStr, frmTitle, True)
+                Dim endLogged As Boolean = LogWriter.ET_WriteLogEntry(My.Resources.cdl_21630, "", False)
             End If
         Else
             MsgBox(My.Resources.str62723, MsgBoxStyle.OkOnly)
@@ -302,9 +300,7 @@ Public Class frmModifyTINWizard
         Me.ResultLabel.Visible = True
         Me.txtResult.Visible = True
         Me.cmdResultShape.Visible = True
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
 
         If sourceSurfaceLyrType = "TIN" Then
             Me.TriangulateLabel.Visible = True
@@ -347,9 +343,7 @@ Public Class frmModifyTINWizard
     ''' an ET TIN ("TIN "). Cancelling clears the path, which disables Next.
     ''' </summary>
     Private Sub cmdResultShape_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdResultShape.Click
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
         If sourceSurfaceLyrType = "TIN" Then
             If ETHelperFunctions.PickTinSaveLocation(My.Resources.str71651, m_FWdetails, m_OutputFolder, m_OutputName, Me) Then
                 Me.txtResult.Text = m_FWdetails.wsName
@@ -393,10 +387,10 @@ Public Class frmModifyTINWizard
             Me.ZFieldLabel.Visible = False
             Me.ZFieldComboBox.Visible = False
         End If
-        SetFinishVisibleForm()
+        SetFinishButtonState()
     End Sub
     Private Sub ZFieldComboBox_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ZFieldComboBox.SelectedIndexChanged, AzimuthTextBox.TextChanged, AltitudeTextBox.TextChanged
-        Me.SetFinishVisibleForm()
+        Me.SetFinishButtonState()
 
     End Sub
     ''' <summary>
@@ -404,14 +398,12 @@ Public Class frmModifyTINWizard
     ''' unrecognised method text keeps Finish off. For an ET TIN ("TIN "), Finish needs a Z field and
     ''' numeric azimuth and altitude text.
     ''' </summary>
-    Private Sub SetFinishVisibleForm()
+    Private Sub SetFinishButtonState()
         If Me.TargetLayerComboBox.SelectedIndex < 0 Then
             SurfaceWizard.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
 
         If sourceSurfaceLyrType = "TIN" Then
             If Me.cmbTriangulate.SelectedIndex < 0 Then
@@ -474,7 +466,7 @@ Public Class frmModifyTINWizard
                 pField = pFields.Field(i)
                 ' In esriFieldType, the values below 4 are small integer, integer, single and
                 ' double, so only numeric fields are offered as heights.
-                If pField.Type < 4 Then
+                If pField.Type < ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeString Then
                     Me.ZFieldComboBox.Items.Add(pField.Name)
                 End If
             Next i
@@ -500,9 +492,7 @@ Public Class frmModifyTINWizard
         ' cdl_70492 is always offered. The other two methods appear only for point or multipoint
         ' targets when the source is a TIN.
         Me.cmbTriangulate.Items.Add(My.Resources.cdl_70492)
-        Dim sourceSurfaceLyr As String
-        sourceSurfaceLyr = Me.LayerComboBox.Text
-        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(sourceSurfaceLyr)
+        Dim sourceSurfaceLyrType As String = LayerQueries.ET_SurfaceLayerType(Me.LayerComboBox.Text)
 
         If shapeType = "Point" Or shapeType = "Multipoint" Then
 
