@@ -46,7 +46,7 @@ Public Class DialogCommandTests
 
     <Fact>
     Public Sub SettingsDialogSavesWhatItEdits()
-        Dim s = Configuration2.Settings
+        Dim s = Global.My.Settings
         Dim saved = (s.SampleDistance, s.TinUseSample, s.helpDisplay)
         Dim folder = Path.Combine(Path.GetTempPath(), "wf" & Guid.NewGuid().ToString("N"))
         Try

@@ -51,8 +51,8 @@ Public Class ProfileOutputTests
     Private Function MapDialog(left As Boolean) As frmETS_ProfileOnView
         ' The dialog takes each kind's style and width from the settings (as a run may have stored them).
         For Each k In {"Line", "Cross", "Vert", "Data"}
-            Configuration2.Settings("Gr" & k & "Style") = "Solid"
-            Configuration2.Settings("Gr" & k & "Width") = "1"
+            Global.My.Settings("Gr" & k & "Style") = "Solid"
+            Global.My.Settings("Gr" & k & "Width") = "1"
         Next
         Dim v As New frmETS_ProfileOnView(m_main)
         v.pPolyline = m_main.ProfileLine

@@ -110,8 +110,8 @@ Public Class ProfileTests
         Assert.Equal(nd, ProfileGeometry.ET_GfenlaNiaHorizontalResolution("nothing", Pt(5, 15)))
 
         ' TIN folder and ET TIN: linear within the triangles (height = x).
-        Configuration2.Settings.TinUseSample = True
-        Configuration2.Settings.SampleDistance = 20
+        Global.My.Settings.TinUseSample = True
+        Global.My.Settings.SampleDistance = 20
         Try
             For Each layer In {"surf", "ettin"}
                 pts = Sampled(layer, Line(10, 50, 90, 50, 90, 130))
@@ -119,8 +119,8 @@ Public Class ProfileTests
                 Assert.Equal({10.0, 30, 50, 70, 90, 90, 90, nd, nd}, pts.Select(Function(p) Math.Round(p.Height, 6)))
             Next
         Finally
-            Configuration2.Settings.TinUseSample = False
-            Configuration2.Settings.SampleDistance = 100
+            Global.My.Settings.TinUseSample = False
+            Global.My.Settings.SampleDistance = 100
         End Try
     End Sub
 
@@ -181,11 +181,11 @@ Public Class ProfileTests
         Dim flat = Prof(Enumerable.Range(0, 11).SelectMany(Function(k) New Double() {k * 1000, 100}).ToArray)
         chart.BuildVisibility(flat)
         Assert.Equal({ChartConstants.ES_LINESIGHT}, zones().Select(Function(z) z.Description))
-        Configuration2.Settings.VisEarthCurv = True
+        Global.My.Settings.VisEarthCurv = True
         Try
             chart.BuildVisibility(flat)
         Finally
-            Configuration2.Settings.VisEarthCurv = False
+            Global.My.Settings.VisEarthCurv = False
         End Try
         Assert.Equal({ChartConstants.ES_LINESIGHT, ChartConstants.ES_LINEOBSTRUCT}, zones().Select(Function(z) z.Description))
         Assert.Contains(4000.0F, zones()(0).pList.Select(Function(p) p.X))

@@ -27,7 +27,7 @@ Public Class frmETS_Profile
         For Each h As Double In New Double() {0, 1, 1.5, 2, 5, 10}
             COMBOBOXObserverHeight.Items.Add(h.ToString)
         Next
-        COMBOBOXObserverHeight.Text = Configuration2.Settings.VisObserverOffset.ToString
+        COMBOBOXObserverHeight.Text = My.Settings.VisObserverOffset.ToString
     End Sub
 
     ''' <summary>
@@ -63,7 +63,7 @@ Public Class frmETS_Profile
     Private Sub COMBOBOXObserverHeight_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles COMBOBOXObserverHeight.TextChanged
         Dim h As Double
         If Not Double.TryParse(COMBOBOXObserverHeight.Text, h) Then Exit Sub
-        Configuration2.Settings.VisObserverOffset = h
+        My.Settings.VisObserverOffset = h
         If m_profile IsNot Nothing Then ShowVisibility()
     End Sub
 

@@ -2178,22 +2178,22 @@ Public Class frmETS_ProfileOnLayout
             pMainLine = createChartLine(xSymbol.line)
 
             pRGB = New RgbColor
-            pRGB.Red = Configuration2.Settings.VisColorVisible.R
-            pRGB.Green = Configuration2.Settings.VisColorVisible.G
-            pRGB.Blue = Configuration2.Settings.VisColorVisible.B
+            pRGB.Red = My.Settings.VisColorVisible.R
+            pRGB.Green = My.Settings.VisColorVisible.G
+            pRGB.Blue = My.Settings.VisColorVisible.B
             pMainLine.Color = pRGB
             pBackLine = createChartLine(xSymbol.line)
             pRGB = New RgbColor
-            pRGB.Red = Configuration2.Settings.VisColorInvisible.R
-            pRGB.Green = Configuration2.Settings.VisColorInvisible.G
-            pRGB.Blue = Configuration2.Settings.VisColorInvisible.B
+            pRGB.Red = My.Settings.VisColorInvisible.R
+            pRGB.Green = My.Settings.VisColorInvisible.G
+            pRGB.Blue = My.Settings.VisColorInvisible.B
             pBackLine.Color = pRGB
 
             pNoDLine = createChartLine(xSymbol.line)
             pRGB = New RgbColor
-            pRGB.Red = Configuration2.Settings.VisColorNoData.R
-            pRGB.Green = Configuration2.Settings.VisColorNoData.G
-            pRGB.Blue = Configuration2.Settings.VisColorNoData.B
+            pRGB.Red = My.Settings.VisColorNoData.R
+            pRGB.Green = My.Settings.VisColorNoData.G
+            pRGB.Blue = My.Settings.VisColorNoData.B
             pNoDLine.Color = pRGB
 
             For Each col As Object In xCollection
@@ -2228,8 +2228,8 @@ Public Class frmETS_ProfileOnLayout
 
                 ' Widths are reset for every item because the breakline drawing below sets the
                 ' same symbol objects to width 1.
-                pMainLine.Width = Configuration2.Settings.VisLineWidth
-                pBackLine.Width = Configuration2.Settings.VisLineWidth
+                pMainLine.Width = My.Settings.VisLineWidth
+                pBackLine.Width = My.Settings.VisLineWidth
                 ' ES_LINESIGHT gets the visible color and ES_LINEOBSTRUCT the invisible color. Any
                 ' other description draws no main line.
                 If vProf.Description = ETprofile.ES_LINESIGHT Then
@@ -2239,7 +2239,7 @@ Public Class frmETS_ProfileOnLayout
                 ElseIf vProf.Description = ETprofile.ES_DEPRESSION Then
                 End If
 
-                If Configuration2.Settings.VisDrawBreaklines Then
+                If My.Settings.VisDrawBreaklines Then
 
                     If Not vProf.vList Is Nothing Then
                         Dim pList2 As List(Of System.Drawing.PointF)

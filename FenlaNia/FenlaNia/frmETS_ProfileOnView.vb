@@ -213,10 +213,10 @@ Public Class frmETS_ProfileOnView
             Me.cmbDataStyle.Items.AddRange(styleStrings)
 
             ' SelectedItem, not Text: under Mono a drop-down list's Text selects no item.
-            Me.cmbLineStyle.SelectedItem = Configuration2.Settings.GrLineStyle
-            Me.cmbCrossStyle.SelectedItem = Configuration2.Settings.GrCrossStyle
-            Me.cmbVertStyle.SelectedItem = Configuration2.Settings.GrVertStyle
-            Me.cmbDataStyle.SelectedItem = Configuration2.Settings.GrDataStyle
+            Me.cmbLineStyle.SelectedItem = My.Settings.GrLineStyle
+            Me.cmbCrossStyle.SelectedItem = My.Settings.GrCrossStyle
+            Me.cmbVertStyle.SelectedItem = My.Settings.GrVertStyle
+            Me.cmbDataStyle.SelectedItem = My.Settings.GrDataStyle
 
             Me.cmbLineWidth.Items.Clear()
             Me.cmbCrossWidth.Items.Clear()
@@ -232,15 +232,15 @@ Public Class frmETS_ProfileOnView
                 Me.cmbDataWidth.Items.Add(w.ToString())
             Next
 
-            Me.cmbLineWidth.SelectedItem = Configuration2.Settings.GrLineWidth
-            Me.cmbCrossWidth.SelectedItem = Configuration2.Settings.GrCrossWidth
-            Me.cmbVertWidth.SelectedItem = Configuration2.Settings.GrVertWidth
-            Me.cmbDataWidth.SelectedItem = Configuration2.Settings.GrDataWidth
+            Me.cmbLineWidth.SelectedItem = My.Settings.GrLineWidth
+            Me.cmbCrossWidth.SelectedItem = My.Settings.GrCrossWidth
+            Me.cmbVertWidth.SelectedItem = My.Settings.GrVertWidth
+            Me.cmbDataWidth.SelectedItem = My.Settings.GrDataWidth
 
-            Me.cmdLineColor.BackColor = Configuration2.Settings.GrLineColor
-            Me.cmdCrossColor.BackColor = Configuration2.Settings.GrCrossColor
-            Me.cmdVertColor.BackColor = Configuration2.Settings.GrVertColor
-            Me.cmdDataColor.BackColor = Configuration2.Settings.GrDataColor
+            Me.cmdLineColor.BackColor = My.Settings.GrLineColor
+            Me.cmdCrossColor.BackColor = My.Settings.GrCrossColor
+            Me.cmdVertColor.BackColor = My.Settings.GrVertColor
+            Me.cmdDataColor.BackColor = My.Settings.GrDataColor
 
         Catch ex As Exception
 
@@ -538,24 +538,24 @@ Public Class frmETS_ProfileOnView
     End Sub
 
     ''' <summary>
-    ''' Writes the current symbology to Configuration2.Settings, which setupStyleStrings reads when
+    ''' Writes the current symbology to My.Settings, which setupStyleStrings reads when
     ''' the dialog opens again. Only Preview calls this.
     ''' </summary>
     Private Sub UpdateLayoutParams()
 
         Try
-            Configuration2.Settings.GrLineStyle = cmbLineStyle.Text
-            Configuration2.Settings.GrCrossStyle = cmbCrossStyle.Text
-            Configuration2.Settings.GrVertStyle = cmbVertStyle.Text
-            Configuration2.Settings.GrDataStyle = cmbDataStyle.Text
-            Configuration2.Settings.GrLineWidth = cmbLineWidth.Text
-            Configuration2.Settings.GrCrossWidth = cmbCrossWidth.Text
-            Configuration2.Settings.GrVertWidth = cmbVertWidth.Text
-            Configuration2.Settings.GrDataWidth = cmbDataWidth.Text
-            Configuration2.Settings.GrLineColor = cmdLineColor.BackColor
-            Configuration2.Settings.GrCrossColor = cmdCrossColor.BackColor
-            Configuration2.Settings.GrVertColor = cmdVertColor.BackColor
-            Configuration2.Settings.GrDataColor = cmdDataColor.BackColor
+            My.Settings.GrLineStyle = cmbLineStyle.Text
+            My.Settings.GrCrossStyle = cmbCrossStyle.Text
+            My.Settings.GrVertStyle = cmbVertStyle.Text
+            My.Settings.GrDataStyle = cmbDataStyle.Text
+            My.Settings.GrLineWidth = cmbLineWidth.Text
+            My.Settings.GrCrossWidth = cmbCrossWidth.Text
+            My.Settings.GrVertWidth = cmbVertWidth.Text
+            My.Settings.GrDataWidth = cmbDataWidth.Text
+            My.Settings.GrLineColor = cmdLineColor.BackColor
+            My.Settings.GrCrossColor = cmdCrossColor.BackColor
+            My.Settings.GrVertColor = cmdVertColor.BackColor
+            My.Settings.GrDataColor = cmdDataColor.BackColor
 
         Catch ex As Exception
 

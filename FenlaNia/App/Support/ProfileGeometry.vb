@@ -85,8 +85,8 @@ Module ProfileGeometry
                 Return Nothing
         End Select
         If s.Triangles.Count = 0 Then Return Nothing
-        If Configuration2.Settings.TinUseSample Then
-            s.Resolution = Configuration2.Settings.SampleDistance
+        If My.Settings.TinUseSample Then
+            s.Resolution = My.Settings.SampleDistance
         Else
             s.Resolution = Math.Sqrt(2 * s.Extent.Width * s.Extent.Height / s.Triangles.Count)
         End If
@@ -117,7 +117,7 @@ Module ProfileGeometry
     Private Function SampleProfile(ByVal pLine As IPolyline, ByVal sLayer As String) As Profile
         Dim s As Surface = OpenSurface(sLayer)
         If s Is Nothing Then Return Nothing
-        Dim dStep As Double = If(s.Resolution > 0, s.Resolution, Configuration2.Settings.SampleDistance)
+        Dim dStep As Double = If(s.Resolution > 0, s.Resolution, My.Settings.SampleDistance)
         Dim prof As New Profile With {.Name = sLayer, .Type = s.Kind}
         Dim pPoints As IPointCollection = CType(pLine, IPointCollection)
         Dim dStart As Double = 0

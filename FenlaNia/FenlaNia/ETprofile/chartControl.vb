@@ -496,43 +496,43 @@ Public Class chartControl
             'Configurando los objetos del chart y sub-objetos.
             'Titulo del chart
             m_chartTitle = New Title
-            m_chartTitle.titleText = Configuration2.Settings.TitleText
-            m_chartTitle.titleFont = Configuration2.Settings.TitleFont
-            m_chartTitle.titleColor = Configuration2.Settings.TitleColor
-            m_chartTitle.Fill = New Fill(Configuration2.Settings.TitleBackColor)
-            m_chartTitle.Fill.pType = StyleParsingModule.getFillStyle(Configuration2.Settings.TitleBackFillType)
-            m_chartTitle.Border = New BaseLine(Configuration2.Settings.TitleBackLineColor, 2, True)
-            m_chartTitle.displayBack = Configuration2.Settings.TitleBackDisplay
-            m_chartTitle.Visible = Configuration2.Settings.TitleVisible
-            m_chartTitle.Left = Configuration2.Settings.TitleLeft
-            m_chartTitle.Top = Configuration2.Settings.TitleTop
+            m_chartTitle.titleText = My.Settings.TitleText
+            m_chartTitle.titleFont = My.Settings.TitleFont
+            m_chartTitle.titleColor = My.Settings.TitleColor
+            m_chartTitle.Fill = New Fill(My.Settings.TitleBackColor)
+            m_chartTitle.Fill.pType = StyleParsingModule.getFillStyle(My.Settings.TitleBackFillType)
+            m_chartTitle.Border = New BaseLine(My.Settings.TitleBackLineColor, 2, True)
+            m_chartTitle.displayBack = My.Settings.TitleBackDisplay
+            m_chartTitle.Visible = My.Settings.TitleVisible
+            m_chartTitle.Left = My.Settings.TitleLeft
+            m_chartTitle.Top = My.Settings.TitleTop
 
             'Línea del chart
-            m_chartLine = New BaseLine(Configuration2.Settings.ChartLineColor)
-            m_chartLine.style = StyleParsingModule.getDashStyle(Configuration2.Settings.ChartLineStyle)
-            m_chartLine.width = Configuration2.Settings.ChartLineWidth
+            m_chartLine = New BaseLine(My.Settings.ChartLineColor)
+            m_chartLine.style = StyleParsingModule.getDashStyle(My.Settings.ChartLineStyle)
+            m_chartLine.width = My.Settings.ChartLineWidth
             m_chartLine.visible = True
 
             'Relleno del chart
-            m_chartFill = New Fill(Configuration2.Settings.ChartFillColor)
-            m_chartFill.pColor2 = Configuration2.Settings.ChartFillColor2
-            m_chartFill.pType = StyleParsingModule.getFillStyle(Configuration2.Settings.ChartFillType)
-            m_chartFill.pHatch = StyleParsingModule.getHatchStyle(Configuration2.Settings.ChartFillHatchStyle)
-            m_chartFill.pGradientMode = StyleParsingModule.getGradientStyle(Configuration2.Settings.ChartFillGradientStyle)
+            m_chartFill = New Fill(My.Settings.ChartFillColor)
+            m_chartFill.pColor2 = My.Settings.ChartFillColor2
+            m_chartFill.pType = StyleParsingModule.getFillStyle(My.Settings.ChartFillType)
+            m_chartFill.pHatch = StyleParsingModule.getHatchStyle(My.Settings.ChartFillHatchStyle)
+            m_chartFill.pGradientMode = StyleParsingModule.getGradientStyle(My.Settings.ChartFillGradientStyle)
 
             'Pane de dibujo
-            m_controlPane = New BasePane(Configuration2.Settings.TitleText, gRect)
+            m_controlPane = New BasePane(My.Settings.TitleText, gRect)
             ' Top and right margins are fixed. Left and bottom are recalculated from label sizes
             ' in configChart and on each paint.
             m_controlPane.Margin.Top = 50
             m_controlPane.Margin.Right = 20
             m_controlPane.Border.width = 2
             m_controlPane.Border.color = Color.Blue
-            m_controlPane.Fill.pColor = Configuration2.Settings.ControlFillColor
-            m_controlPane.Fill.pColor2 = Configuration2.Settings.ControlFillColor2
-            m_controlPane.Fill.pType = StyleParsingModule.getFillStyle(Configuration2.Settings.ControlFillType)
-            m_controlPane.Fill.pGradientMode = StyleParsingModule.getGradientStyle(Configuration2.Settings.ControlFillGradientStyle)
-            m_controlPane.Fill.pHatch = StyleParsingModule.getHatchStyle(Configuration2.Settings.ControlFillHatchStyle)
+            m_controlPane.Fill.pColor = My.Settings.ControlFillColor
+            m_controlPane.Fill.pColor2 = My.Settings.ControlFillColor2
+            m_controlPane.Fill.pType = StyleParsingModule.getFillStyle(My.Settings.ControlFillType)
+            m_controlPane.Fill.pGradientMode = StyleParsingModule.getGradientStyle(My.Settings.ControlFillGradientStyle)
+            m_controlPane.Fill.pHatch = StyleParsingModule.getHatchStyle(My.Settings.ControlFillHatchStyle)
 
             'Configurar los ejes X y Y
             ConfigAxisX()
@@ -607,8 +607,8 @@ Public Class chartControl
             m_chartPane.paneHeight = m_controlPane.Rect.Height - m_controlPane.Margin.Top - m_controlPane.Margin.Bottom
             m_chartPane.pxRight = m_chartPane.pxLeft + m_chartPane.paneWidth
             m_chartPane.pxBottom = m_chartPane.pxTop + m_chartPane.paneHeight
-            m_chartPane.zScaleAuto = Configuration2.Settings.ZScaleAuto
-            m_chartPane.userZScale = Configuration2.Settings.UserZScale
+            m_chartPane.zScaleAuto = My.Settings.ZScaleAuto
+            m_chartPane.userZScale = My.Settings.UserZScale
 
             'Configurar la extensión de despliegue del chart
             configExtent()
@@ -695,32 +695,32 @@ Public Class chartControl
         'Configurar los ejes
         Try
             m_xAxis = New AxisX
-            m_xAxis.axizFont = Configuration2.Settings.AxisXFont
-            m_xAxis.tColor = Configuration2.Settings.AxisXFontColor
+            m_xAxis.axizFont = My.Settings.AxisXFont
+            m_xAxis.tColor = My.Settings.AxisXFontColor
             m_xAxis.majorScale = 200
             m_xAxis.minorScale = 5
             m_xAxis.decimals = 0
             m_xAxis.numLabels = 8
 
-            m_xAxis.majorTick = New BaseLine(Configuration2.Settings.XmajorTickColor)
+            m_xAxis.majorTick = New BaseLine(My.Settings.XmajorTickColor)
             m_xAxis.majorTick.style = Drawing2D.DashStyle.Solid
-            m_xAxis.majorTickLength = Configuration2.Settings.XmajorTickLength
-            m_xAxis.majorTick.visible = Configuration2.Settings.XmajorTickVisible
+            m_xAxis.majorTickLength = My.Settings.XmajorTickLength
+            m_xAxis.majorTick.visible = My.Settings.XmajorTickVisible
 
-            m_xAxis.minorTick = New BaseLine(Configuration2.Settings.XminorTickColor)
+            m_xAxis.minorTick = New BaseLine(My.Settings.XminorTickColor)
             m_xAxis.minorTick.style = Drawing2D.DashStyle.Solid
-            m_xAxis.minorTickLength = Configuration2.Settings.XminorTickLength
-            m_xAxis.minorTick.visible = Configuration2.Settings.XminorTickVisible
+            m_xAxis.minorTickLength = My.Settings.XminorTickLength
+            m_xAxis.minorTick.visible = My.Settings.XminorTickVisible
 
-            m_xAxis.majorGrid = New BaseLine(Configuration2.Settings.XmajorGridColor)
-            m_xAxis.majorGrid.style = StyleParsingModule.getDashStyle(Configuration2.Settings.XmajorGridStyle)
-            m_xAxis.majorGrid.width = Configuration2.Settings.XmajorGridWidth
-            m_xAxis.majorGrid.visible = Configuration2.Settings.XmajorGridVisible
+            m_xAxis.majorGrid = New BaseLine(My.Settings.XmajorGridColor)
+            m_xAxis.majorGrid.style = StyleParsingModule.getDashStyle(My.Settings.XmajorGridStyle)
+            m_xAxis.majorGrid.width = My.Settings.XmajorGridWidth
+            m_xAxis.majorGrid.visible = My.Settings.XmajorGridVisible
 
-            m_xAxis.minorGrid = New BaseLine(Configuration2.Settings.XminorGridColor)
-            m_xAxis.minorGrid.style = StyleParsingModule.getDashStyle(Configuration2.Settings.XminorGridStyle)
-            m_xAxis.minorGrid.width = Configuration2.Settings.XminorGridWidth
-            m_xAxis.minorGrid.visible = Configuration2.Settings.XminorGridVisible
+            m_xAxis.minorGrid = New BaseLine(My.Settings.XminorGridColor)
+            m_xAxis.minorGrid.style = StyleParsingModule.getDashStyle(My.Settings.XminorGridStyle)
+            m_xAxis.minorGrid.width = My.Settings.XminorGridWidth
+            m_xAxis.minorGrid.visible = My.Settings.XminorGridVisible
 
         Catch ex As Exception
             'Escribir log de errores
@@ -735,32 +735,32 @@ Public Class chartControl
         'Configurar los ejes
         Try
             m_yAxis = New AxisY
-            m_yAxis.axizFont = Configuration2.Settings.AxisYFont
-            m_yAxis.tColor = Configuration2.Settings.AxisYFontColor
+            m_yAxis.axizFont = My.Settings.AxisYFont
+            m_yAxis.tColor = My.Settings.AxisYFontColor
             m_yAxis.majorScale = 200
             m_yAxis.minorScale = 5
             m_yAxis.decimals = 0
             m_yAxis.numLabels = 8
 
-            m_yAxis.majorTick = New BaseLine(Configuration2.Settings.YmajorTickColor)
+            m_yAxis.majorTick = New BaseLine(My.Settings.YmajorTickColor)
             m_yAxis.majorTick.style = Drawing2D.DashStyle.Solid
-            m_yAxis.majorTick.visible = Configuration2.Settings.YmajorTickVisible
-            m_yAxis.majorTickLength = Configuration2.Settings.YmajorTickLength
+            m_yAxis.majorTick.visible = My.Settings.YmajorTickVisible
+            m_yAxis.majorTickLength = My.Settings.YmajorTickLength
 
-            m_yAxis.minorTick = New BaseLine(Configuration2.Settings.YminorTickColor)
+            m_yAxis.minorTick = New BaseLine(My.Settings.YminorTickColor)
             m_yAxis.minorTick.style = Drawing2D.DashStyle.Solid
-            m_yAxis.minorTickLength = Configuration2.Settings.YminorTickLength
-            m_yAxis.minorTick.visible = Configuration2.Settings.YminorTickVisible
+            m_yAxis.minorTickLength = My.Settings.YminorTickLength
+            m_yAxis.minorTick.visible = My.Settings.YminorTickVisible
 
-            m_yAxis.majorGrid = New BaseLine(Configuration2.Settings.YmajorGridColor)
-            m_yAxis.majorGrid.style = StyleParsingModule.getDashStyle(Configuration2.Settings.YmajorGridStyle)
-            m_yAxis.majorGrid.width = Configuration2.Settings.YmajorGridWidth
-            m_yAxis.majorGrid.visible = Configuration2.Settings.YmajorGridVisible
+            m_yAxis.majorGrid = New BaseLine(My.Settings.YmajorGridColor)
+            m_yAxis.majorGrid.style = StyleParsingModule.getDashStyle(My.Settings.YmajorGridStyle)
+            m_yAxis.majorGrid.width = My.Settings.YmajorGridWidth
+            m_yAxis.majorGrid.visible = My.Settings.YmajorGridVisible
 
-            m_yAxis.minorGrid = New BaseLine(Configuration2.Settings.YminorGridColor)
-            m_yAxis.minorGrid.style = StyleParsingModule.getDashStyle(Configuration2.Settings.YminorGridStyle)
-            m_yAxis.minorGrid.width = Configuration2.Settings.YminorGridWidth
-            m_yAxis.minorGrid.visible = Configuration2.Settings.YminorGridVisible
+            m_yAxis.minorGrid = New BaseLine(My.Settings.YminorGridColor)
+            m_yAxis.minorGrid.style = StyleParsingModule.getDashStyle(My.Settings.YminorGridStyle)
+            m_yAxis.minorGrid.width = My.Settings.YminorGridWidth
+            m_yAxis.minorGrid.visible = My.Settings.YminorGridVisible
         Catch ex As Exception
             'Escribir log de errores
             Dim pError As String = ES_MWARNING & ex.Message & ET_GetVerString()
@@ -847,10 +847,10 @@ Public Class chartControl
             m_chartPane.yMax = max
 
             'Configurar base del chart
-            If Configuration2.Settings.ChartBaseAuto Then
+            If My.Settings.ChartBaseAuto Then
                 m_chartPane.chartBase = m_chartPane.yMin
             Else
-                m_chartPane.chartBase = Configuration2.Settings.ChartBase
+                m_chartPane.chartBase = My.Settings.ChartBase
             End If
 
             'Inicializar escalas y desplazamientos
@@ -918,10 +918,10 @@ Public Class chartControl
             m_chartPane.yMax = max
 
             'Configurar base del chart
-            If Configuration2.Settings.ChartBaseAuto Then
+            If My.Settings.ChartBaseAuto Then
                 m_chartPane.chartBase = m_chartPane.yMin
             Else
-                m_chartPane.chartBase = Configuration2.Settings.ChartBase
+                m_chartPane.chartBase = My.Settings.ChartBase
             End If
 
             Dim definitelyMaxY As Double = Math.Max(m_chartPane.yMax, m_chartPane.chartBase)
@@ -1599,10 +1599,10 @@ Public Class chartControl
             Dim [cStr] As String 'Cadena auxiliar para definir el objeto visible
             vloG = New Collection
             ptoList = New List(Of PointF)
-            curvTerr = Configuration2.Settings.VisEarthCurv
+            curvTerr = My.Settings.VisEarthCurv
             curvTerr0 = 0
-            vGOff2 = Configuration2.Settings.VisObserverOffset
-            vGOff = Configuration2.Settings.VisTargetOffset
+            vGOff2 = My.Settings.VisObserverOffset
+            vGOff = My.Settings.VisTargetOffset
 
             'Definir primer elemento de la serie de puntos
             Dim pProfile As profPoint = visProfile.pointList.Item(0)
@@ -1799,8 +1799,8 @@ Public Class chartControl
             Dim Rvf As Double
             Dim Crf As Double
             Dim kRef As Double
-            Rfr = Configuration2.Settings.VisRefraction : Rref = Configuration2.Settings.VisRefractionValue
-            Rv = Configuration2.Settings.VisRadio : Rvf = Configuration2.Settings.VisRadioValue
+            Rfr = My.Settings.VisRefraction : Rref = My.Settings.VisRefractionValue
+            Rv = My.Settings.VisRadio : Rvf = My.Settings.VisRadioValue
             'Si no hay índice no se aplica corrección
             If refractionIndex <> 0 Then
                 Crf = 12740000 * refractionIndex

@@ -390,23 +390,23 @@ Restore:
                 Dim bPath As New System.Drawing.Drawing2D.GraphicsPath
                 bPath.AddLines(vSegment.pList.ToArray)
                 bPath.Transform(trMatrix)
-                line.width = Configuration2.Settings.VisLineWidth
-                line.style = getDashStyle(Configuration2.Settings.VisLineStyle)
+                line.width = My.Settings.VisLineWidth
+                line.style = getDashStyle(My.Settings.VisLineStyle)
                 ' The status is matched against localised resource text, so Description must come
                 ' from the same resource strings.
                 If vSegment.Description = ResourceStrings.GetString(50878) Then
-                    line.color = Configuration2.Settings.VisColorVisible
+                    line.color = My.Settings.VisColorVisible
                     line.Draw(g, bPath)
 
                 ElseIf vSegment.Description = ResourceStrings.GetString(50906) Then
-                    line.color = Configuration2.Settings.VisColorInvisible
+                    line.color = My.Settings.VisColorInvisible
                     line.Draw(g, bPath)
                 Else
                     ' No-data segments are not drawn. The colour is only set, so the breaklines
                     ' below use it.
-                    If vSegment.Description = ResourceStrings.GetString(50893) Then line.color = Configuration2.Settings.VisColorNoData
+                    If vSegment.Description = ResourceStrings.GetString(50893) Then line.color = My.Settings.VisColorNoData
                 End If
-                If Configuration2.Settings.VisDrawBreaklines = False Then Exit Sub
+                If My.Settings.VisDrawBreaklines = False Then Exit Sub
                 Dim bPath2 As New System.Drawing.Drawing2D.GraphicsPath
                 If vSegment.vList Is Nothing Then Exit Sub
                 ' A breakline needs at least two points.
