@@ -113,7 +113,7 @@ Namespace FenlaNia
 
         Public Overrides Sub OnClick()
 
-            Dim f As New SettingsDialog
+            Dim f As New frmETSettings
 
             If Not f Is Nothing And Not f.Disposing Then
                 ' Modal: ArcMap waits until the settings dialog closes, and the result is not

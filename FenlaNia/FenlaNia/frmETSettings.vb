@@ -5,7 +5,7 @@ Namespace FenlaNia
 ''' The extension's settings that no other dialog edits: the profile sample distance, whether TIN
 ''' surfaces are sampled at it, whether help is shown (My.Settings, saved on OK), and the working
 ''' folder for temporary data (PathHelper.ETG_GetDir reads it). ETSSettings opens it, and
-''' ETSCommandAlternative under the name SettingsDialog.
+''' ETSCommandAlternative.
 ''' </summary>
 Partial Friend Class frmETSettings
 
