@@ -56,7 +56,7 @@ Public Class LORBEVANReleaseLicense
     Public ReadOnly Property HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
             'Return the help file name, with the path if not installed into the system directory.
-            Return b.InstallInfo.Info.DirectoryPath & "WELMELOR_CH.chm"
+            Return InstallInfo.Info.DirectoryPath & "WELMELOR_CH.chm"
         End Get
     End Property
 

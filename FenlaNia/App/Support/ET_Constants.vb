@@ -34,7 +34,7 @@ Partial Module ET_Constants
     ''' <summary>The help file of the tools, as HtmlHelpModule opens it.</summary>
     Public ReadOnly Property ETLHelpFile() As String
         Get
-            Return b.InstallInfo.Info.DirectoryPath & ResourceStrings.uj(6770)
+            Return InstallInfo.Info.DirectoryPath & ResourceStrings.uj(6770)
         End Get
     End Property
 

@@ -19,7 +19,7 @@ Module HtmlHelpModule
     Sub ET_ShowHelp(ByVal hwndCaller As Integer, ByRef sTopic As String)
         ' The help file path is the install directory joined directly to the resource text, with
         ' no separator added here.
-        hwndHelp = b.InstallInfo.Info.DirectoryPath + ResourceStrings.uj(6770)
+        hwndHelp = InstallInfo.Info.DirectoryPath + ResourceStrings.uj(6770)
 
         returnValue = HtmlHelpA(hwndCaller, hwndHelp, HH_DISPLAY_TOPIC, sTopic)
 

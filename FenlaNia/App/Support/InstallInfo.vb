@@ -1,6 +1,5 @@
 Namespace App.Support
-''' <summary>Where the extension is installed: b.InstallInfo.Info.DirectoryPath.</summary>
-Friend Class b
+''' <summary>Where the extension is installed: InstallInfo.Info.DirectoryPath.</summary>
     Friend Class InstallInfo
         Private Shared ReadOnly s_info As New InstallInfo
 
@@ -17,5 +16,4 @@ Friend Class b
             End Get
         End Property
     End Class
-End Class
 End Namespace
