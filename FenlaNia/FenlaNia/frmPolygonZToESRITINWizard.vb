@@ -64,7 +64,7 @@ Partial Public Class frmPolygonZToESRITINWizard
         Next iLayers
 
         '-- Initializing COM objects
-        If CoreHolder.gw Is Nothing Then CoreHolder.gw = New ETS41_101.ETS_Core
+        If CoreHolder.gWizardCore Is Nothing Then CoreHolder.gWizardCore = New ETS41_101.ETS_Core
 
         '--Help Screen
         CType(DetailsPage, WizardPage).HelpText = "The TIN File Method processes a polygonZ geodatabase feature layer to the TIN that will be stored in " & _

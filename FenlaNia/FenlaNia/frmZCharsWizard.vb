@@ -44,7 +44,7 @@ Public Class frmZCharsWizard
         Next i
         ' The core object is created once and shared through CoreHolder; an existing instance is
         ' reused.
-        If CoreHolder.gW Is Nothing Then CoreHolder.gW = New ETS41_101.ETS_Core
+        If CoreHolder.gWizardCore Is Nothing Then CoreHolder.gWizardCore = New ETS41_101.ETS_Core
         PageOne.HelpText = ResourceStrings.GetThemeString(142606)
     End Sub
     Private Sub Form_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -137,7 +137,7 @@ Public Class frmZCharsWizard
         intFC = fLayer.FeatureClass
 
 
-        polyFC = CoreHolder.gW.PolylineZCharacteristics(intFC, isTin, strShapeName, linInt, angInt, Z, strResult, isProg)
+        polyFC = CoreHolder.gWizardCore.PolylineZCharacteristics(intFC, isTin, strShapeName, linInt, angInt, Z, strResult, isProg)
 
         ' On failure, strResult is shown when it holds text; otherwise a generic message is used.
         If Not polyFC Is Nothing Then
