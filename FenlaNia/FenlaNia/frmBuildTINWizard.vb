@@ -33,10 +33,10 @@ Public Class frmBuildTINWizard
 
         ' HaveSoilLY is set by this call when an unprojected layer was left out. The user is only
         ' told, and the dialog still opens.
-        FLnames = ET_GetProjectedFL(ET_GetMapString(ETMapStrings.lyrPolygon), HaveSoilLY)
+        FLnames = ET_GetProjectedFL(ET_GetMapString(ETMapStrings.lyrPointLinePolygon), HaveSoilLY)
 
         If HaveSoilLY Then
-            Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_NoSoilSelected))
+            Dim msgResult As MsgBoxResult = MsgBox(ET_GetMapString(ETMapStrings.info_UnprojectedLeftOut))
         End If
 
         'If no polygon layer, notify user and exit
@@ -67,7 +67,7 @@ Public Class frmBuildTINWizard
 
 
         'Set help texts of the wizard pages
-        Me.FirstPage.HelpText = ET_GetMapString(ETMapStrings.HelpString_BuildPolygonsReadme)
+        Me.FirstPage.HelpText = ET_GetMapString(ETMapStrings.HelpString_BuildTinReadme)
         ' Both pages show the same help text, replacing the designer's texts.
         Me.SecondPage.HelpText = Me.FirstPage.HelpText
 
@@ -350,7 +350,7 @@ Public Class frmBuildTINWizard
                 txtResult.Text = String.Empty
             End If
         Else
-            If ETHelperFunctions.PickFeatureClassOutput(ET_GetMapString(ETMapStrings.title_ExportSelectFeatureClass2), GridFcDetails, Me) Then
+            If ETHelperFunctions.PickFeatureClassOutput(ET_GetMapString(ETMapStrings.title_ExportSelectFeatureClass), GridFcDetails, Me) Then
                 txtResult.Text = GridFcDetails.fullName
             Else
                 txtResult.Text = String.Empty

@@ -1,10 +1,10 @@
 Namespace App.Support
 ''' <summary>The texts of the Build TIN wizard, looked up with ET_GetMapString.</summary>
 Public Enum ETMapStrings
-    lyrPolygon
-    info_NoSoilSelected
+    lyrPointLinePolygon
+    info_UnprojectedLeftOut
     info_NoPolygonLayers
-    HelpString_BuildPolygonsReadme
+    HelpString_BuildTinReadme
     help_HelpDocument
     info_ConfirmCancel
     m_AppName
@@ -18,7 +18,7 @@ Public Enum ETMapStrings
     info_SharingViolation
     info_CreateLayerFirst
     title_ExportSelectTinWorkspace
-    title_ExportSelectFeatureClass2
+    title_ExportSelectFeatureClass
     info_None
     info_shp_Polygon
     info_shp_Poly
@@ -31,16 +31,16 @@ Module MapStrings
     Public Const m_AppName As String = "FenlaNia"
 
     ''' <summary>
-    ''' The text of one entry. lyrPolygon is the ET_GetProjectedFL key listing point, line and
+    ''' The text of one entry. lyrPointLinePolygon is the ET_GetProjectedFL key listing point, line and
     ''' polygon layers (the sources of a TIN); info_shp_Polygon/Poly are ET_GetShapeType's polygon
     ''' name; info_None is the Z-field entry meaning the shape's own Z.
     ''' </summary>
     Public Function ET_GetMapString(ByVal sKey As ETMapStrings) As String
         Select Case sKey
-            Case ETMapStrings.lyrPolygon : Return "esriGeometryLine"
-            Case ETMapStrings.info_NoSoilSelected : Return "At least one layer without a projected coordinate system was left out of the list."
+            Case ETMapStrings.lyrPointLinePolygon : Return "esriGeometryLine"
+            Case ETMapStrings.info_UnprojectedLeftOut : Return "At least one layer without a projected coordinate system was left out of the list."
             Case ETMapStrings.info_NoPolygonLayers : Return "There is no point, line or polygon layer with a projected coordinate system in the map."
-            Case ETMapStrings.HelpString_BuildPolygonsReadme
+            Case ETMapStrings.HelpString_BuildTinReadme
                 Return "Pick a layer and the output: a TIN folder, or a PolygonZ ET TIN (one triangle per feature). " & _
                        "Heights: the shape's Z (None) or a numeric field. PolygonZ: one node per pixel of the pixel " & _
                        "resolution; triangles with a side longer than the edge length are left out."
@@ -57,7 +57,7 @@ Module MapStrings
             Case ETMapStrings.info_SharingViolation : Return ": it is in use."
             Case ETMapStrings.info_CreateLayerFirst : Return "Select a layer first."
             Case ETMapStrings.title_ExportSelectTinWorkspace : Return "Specify the folder and name of the new TIN"
-            Case ETMapStrings.title_ExportSelectFeatureClass2 : Return "Specify the PolygonZ feature class to create"
+            Case ETMapStrings.title_ExportSelectFeatureClass : Return "Specify the PolygonZ feature class to create"
             Case ETMapStrings.info_None : Return "None"
             Case ETMapStrings.info_shp_Polygon, ETMapStrings.info_shp_Poly : Return "Polygon"
             Case ETMapStrings.info_linear : Return "Linear"
