@@ -145,7 +145,7 @@ DoAction:
             Dim myForm As New ProgressDialog
             myForm.Text = Me.Text
 
-            LogWriter.ET_WriteLogEntry(ET_Globals.g_strOpandArgs, sFuncName, True)
+            LogWriter.ET_WriteLogEntry(ET_Globals.g_strStart, sFuncName, True)
 
             ' The run goes ahead only when this weighted sum of four settings equals 28. Otherwise
             ' the settings check is run and logged, and the sub exits with nothing built and no
@@ -273,7 +273,7 @@ DoAction:
     ''' A blank file name here makes Finish fall back to the default breaks.
     ''' </summary>
     Private Sub cmdSource_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSource.Click
-        txtSource.Text = ETHelperFunctions.ET_GetUserFileName(g_chooseCodeFile, Me)
+        txtSource.Text = ETHelperFunctions.ET_GetUserFileName(g_chooseBreakFile, Me)
 
     End Sub
 

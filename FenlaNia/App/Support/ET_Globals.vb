@@ -19,7 +19,7 @@ Module ET_Globals
     Public Const g_csUseAnother As String = " could not be replaced. Please choose another name."
     ''' <summary>Handed to the core with each run; the core's surface members do not use it.</summary>
     Public g_outFilePaths As String = String.Empty
-    Public Const g_strOpandArgs As String = "Start"
+    Public Const g_strStart As String = "Start"
     Public Const g_csExec3Derr As String = "The operation failed."
     Public Const g_sDash As String = "----------------------------------------"
     Public Const g_strQAok As String = "The operation completed successfully."
@@ -30,6 +30,6 @@ Module ET_Globals
     Public Const g_strLoad As String = "Exit: the tool is not licensed."
     Public Const g_requireOutLayer As String = "Please select a surface layer first."
     Public Const g_csResultFC As String = "Output feature class"
-    Public Const g_chooseCodeFile As String = "Class break file"
+    Public Const g_chooseBreakFile As String = "Class break file"
 End Module
 End Namespace
