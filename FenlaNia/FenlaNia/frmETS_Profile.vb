@@ -11,8 +11,8 @@ Namespace FenlaNia
 ''' </summary>
 Public Class frmETS_Profile
 
-    ''' <summary>ET_Constants.strChartArea (the 3D type) shows the sight-line zones.</summary>
-    Public DisplayType As String = ET_Constants.strChartArea
+    ''' <summary>ET_Constants.strDisplayType3D (the 3D type) shows the sight-line zones.</summary>
+    Public DisplayType As String = ET_Constants.strDisplayType3D
     ''' <summary>The line of the profile shown last, along which chart stations lie on the map.</summary>
     Public ProfileLine As IPolyline
     Private m_profile As Profile
@@ -46,7 +46,7 @@ Public Class frmETS_Profile
     End Sub
 
     Private Sub ShowVisibility()
-        If DisplayType = ET_Constants.strChartArea Then
+        If DisplayType = ET_Constants.strDisplayType3D Then
             cControl.BuildVisibility(m_profile)
         Else
             cControl.visCollection = Nothing

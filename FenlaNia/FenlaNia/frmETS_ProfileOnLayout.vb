@@ -384,7 +384,7 @@ Public Class frmETS_ProfileOnLayout
             Next
 
             'Add vEnclosures
-            If mainForm.DisplayType = ET_Constants.strChartArea Then
+            If mainForm.DisplayType = ET_Constants.strDisplayType3D Then
                 ETS_CollectionProfileLayout(mainForm.cControl.visCollection, mainForm.cControl.visSymbology)
             End If
 

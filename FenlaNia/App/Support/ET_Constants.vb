@@ -53,6 +53,6 @@ Partial Module ET_Constants
     ''' The display type of the profile window that shows sight-line zones. It must equal
     ''' GlobalStrings.g_fprofile_strDisplayType_3D, the type the visibility tools open it with.
     ''' </summary>
-    Public Const strChartArea As String = "3D"
+    Public Const strDisplayType3D As String = "3D"
 End Module
 End Namespace

@@ -33,7 +33,7 @@ Module GlobalStrings
     Public Const embStartPointCustomProperty As String = "ETS_SightLineObserver"
     Public Const embEndPointCustomProperty As String = "ETS_SightLineTarget"
 
-    ''' <summary>The profile window's display type that shows sight-line zones (ET_Constants.strChartArea).</summary>
-    Public Const g_fprofile_strDisplayType_3D As String = ET_Constants.strChartArea
+    ''' <summary>The profile window's display type that shows sight-line zones (ET_Constants.strDisplayType3D).</summary>
+    Public Const g_fprofile_strDisplayType_3D As String = ET_Constants.strDisplayType3D
 End Module
 End Namespace
