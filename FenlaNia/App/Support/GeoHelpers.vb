@@ -891,7 +891,7 @@ Partial Module GeoHelpers
                     Dim outvalued As String = ConfigValues.bGetRegValue(-2147483647, "Software\FenlaNia", "OutValued", "")
 
                     'write to registry
-                    Dim bSuc As Boolean = PathHelper.bSetRegValue(sConnections, invalued, outvalued) 'write 3.0 OK
+                    Dim bSuc As Boolean = PathHelper.bWriteSettings30(sConnections, invalued, outvalued) 'write 3.0 OK
                 End If
             Else
                 'Read the Key-Values
@@ -899,7 +899,7 @@ Partial Module GeoHelpers
                 Dim outvalued As String = ConfigValues.bGetRegValue(-2147483646, "SOFTWARE\FenlaNia", "OutValued", "")
 
                 'write to registry
-                Dim bSuc As Boolean = PathHelper.bSetRegValue(sConnections, invalued, outvalued) 'write 3.0 OK
+                Dim bSuc As Boolean = PathHelper.bWriteSettings30(sConnections, invalued, outvalued) 'write 3.0 OK
             End If
 
         Catch

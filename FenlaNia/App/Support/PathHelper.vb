@@ -35,7 +35,7 @@ Module PathHelper
     ''' Writes the settings migrated from 2.0 (connections, in and out values) as the 3.0 settings
     ''' file, one "name=value" line each. Returns False when the file cannot be written.
     ''' </summary>
-    Public Function bSetRegValue(ByVal sConnections As String, ByVal sInValued As String, ByVal sOutValued As String) As Boolean
+    Public Function bWriteSettings30(ByVal sConnections As String, ByVal sInValued As String, ByVal sOutValued As String) As Boolean
         Try
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Settings30Path))
             IO.File.WriteAllLines(Settings30Path, New String() {"Connections=" & sConnections, "InValued=" & sInValued, "OutValued=" & sOutValued})
