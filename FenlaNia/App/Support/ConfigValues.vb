@@ -34,9 +34,9 @@ Module ConfigValues
 
     Friend Function HiveKey(ByVal lHive As Integer) As RegistryKey
         Select Case lHive
-            Case -2147483646
+            Case RegistryHive.LocalMachine
                 Return Registry.LocalMachine
-            Case -2147483647
+            Case RegistryHive.CurrentUser
                 Return Registry.CurrentUser
             Case Else
                 Return Nothing

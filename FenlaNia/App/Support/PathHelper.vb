@@ -50,7 +50,7 @@ Module PathHelper
     ''' settings dialog, else FenlaNia in the system's temporary folder.
     ''' </summary>
     Public Function ETG_GetDir() As String
-        Dim sDir As String = ConfigValues.bGetRegValue(-2147483647, RegistryPath, "TempFolder", "")
+        Dim sDir As String = ConfigValues.bGetRegValue(RegistryHive.CurrentUser, RegistryPath, "TempFolder", "")
         If sDir = "" Then sDir = IO.Path.Combine(IO.Path.GetTempPath(), "FenlaNia")
         IO.Directory.CreateDirectory(sDir)
         Return sDir
