@@ -37,7 +37,7 @@ Partial Public Class ETS_Core
 
     ''' <summary>The triangles inside the TIN's data area, as rings of three points; the TIN's folder is read through clsTin.</summary>
     Private Shared Function TinFacets(ByVal pTin As ITin) As IEnumerable(Of List(Of IPoint))
-        Dim pDS As IDataset = CType(pTin, IDataset)
+        Dim pDS As IDataset = pTin
         Dim tin As New TaldeLia.clsTin(IO.Path.Combine(pDS.Workspace.PathName, pDS.Name))
         Dim facets As New List(Of List(Of IPoint))
         For Each tri As TaldeLia.clsTriangle In tin.tList
