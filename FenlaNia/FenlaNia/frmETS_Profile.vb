@@ -11,8 +11,8 @@ Namespace FenlaNia
 ''' </summary>
 Public Class frmETS_Profile
 
-    ''' <summary>ET_Constants.strChartArea (the 3D type) shows the sight-line zones.</summary>
-    Public DisplayType As String = ET_Constants.strChartArea
+    ''' <summary>ET_Constants.strDisplayType3D (the 3D type) shows the sight-line zones.</summary>
+    Public DisplayType As String = ET_Constants.strDisplayType3D
     ''' <summary>The line of the profile shown last, along which chart stations lie on the map.</summary>
     Public ProfileLine As IPolyline
     Private m_profile As Profile
@@ -27,7 +27,7 @@ Public Class frmETS_Profile
         For Each h As Double In New Double() {0, 1, 1.5, 2, 5, 10}
             COMBOBOXObserverHeight.Items.Add(h.ToString)
         Next
-        COMBOBOXObserverHeight.Text = Configuration2.Settings.VisObserverOffset.ToString
+        COMBOBOXObserverHeight.Text = My.Settings.VisObserverOffset.ToString
     End Sub
 
     ''' <summary>
@@ -46,7 +46,7 @@ Public Class frmETS_Profile
     End Sub
 
     Private Sub ShowVisibility()
-        If DisplayType = ET_Constants.strChartArea Then
+        If DisplayType = ET_Constants.strDisplayType3D Then
             cControl.BuildVisibility(m_profile)
         Else
             cControl.visCollection = Nothing
@@ -63,7 +63,7 @@ Public Class frmETS_Profile
     Private Sub COMBOBOXObserverHeight_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles COMBOBOXObserverHeight.TextChanged
         Dim h As Double
         If Not Double.TryParse(COMBOBOXObserverHeight.Text, h) Then Exit Sub
-        Configuration2.Settings.VisObserverOffset = h
+        My.Settings.VisObserverOffset = h
         If m_profile IsNot Nothing Then ShowVisibility()
     End Sub
 

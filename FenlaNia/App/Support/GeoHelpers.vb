@@ -881,7 +881,7 @@ Partial Module GeoHelpers
                     Dim outvalued As String = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\FenlaNia", "OutValued", "")
 
                     'write to registry
-                    Dim bSuc As Boolean = PathHelper.bSetRegValue(sConnections, invalued, outvalued) 'write 3.0 OK
+                    Dim bSuc As Boolean = PathHelper.bWriteSettings30(sConnections, invalued, outvalued) 'write 3.0 OK
                 End If
             Else
                 'Read the Key-Values
@@ -889,7 +889,7 @@ Partial Module GeoHelpers
                 Dim outvalued As String = ConfigValues.bGetRegValue(Microsoft.Win32.RegistryHive.LocalMachine, "SOFTWARE\FenlaNia", "OutValued", "")
 
                 'write to registry
-                Dim bSuc As Boolean = PathHelper.bSetRegValue(sConnections, invalued, outvalued) 'write 3.0 OK
+                Dim bSuc As Boolean = PathHelper.bWriteSettings30(sConnections, invalued, outvalued) 'write 3.0 OK
             End If
 
         Catch

@@ -19,7 +19,7 @@ Module HtmlHelpModule
     Sub ET_ShowHelp(ByVal hwndCaller As Integer, ByRef sTopic As String)
         ' The help file path is the install directory joined directly to the resource text, with
         ' no separator added here.
-        sHelpFile = b.InstallInfo.Info.DirectoryPath + ResourceStrings.uj(6770)
+        sHelpFile = InstallInfo.Info.DirectoryPath + ResourceStrings.uj(6770)
 
         returnValue = HtmlHelpA(hwndCaller, sHelpFile, HH_DISPLAY_TOPIC, sTopic)
 
